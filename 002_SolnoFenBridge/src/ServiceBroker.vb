@@ -1,0 +1,60 @@
+Imports System.IO
+
+Partial Friend NotInheritable Class ServiceBroker
+    Implements SolnoFen.[Global].I_Broker
+
+    Private ReadOnly _services As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+    Private _accessByModule As New Dictionary(Of String, SolnoFen.[Global].C_Access)(StringComparer.OrdinalIgnoreCase)
+    Private _relayResponse As SolnoFen.Engine.C_RelayResponse
+    Private _refreshCallback As Action
+    Private ReadOnly _syncRoot As New Object()
+    Private _device As SolnoFen.Engine.C_Device
+    Private _pack As SolnoFen.Engine.C_Pack
+    Private _courier As SolnoFen.Engine.C_Courier
+    Private _store As SolnoFen.Engine.C_Store
+    Private _passport As SolnoFen.Engine.C_Passport
+    Private _catalogClient As SolnoFen.Engine.C_CatalogClient
+    Private _trialClient As SolnoFen.Engine.C_TrialClient
+    Private _install As SolnoFen.Engine.C_Install
+    Private _watcher As FileSystemWatcher
+    Private _lastChange As DateTime = DateTime.MinValue
+    Private ReadOnly _watcherLock As New Object
+
+    Friend Sub Publish(ByVal key As String, ByVal value As Object, ByVal source As System.Reflection.Assembly) Implements SolnoFen.[Global].I_Broker.Publish
+        If String.IsNullOrEmpty(key) Then Return
+        _services(key) = value
+    End Sub
+
+    Friend Function Resolve(ByVal key As String) As Object Implements SolnoFen.[Global].I_Broker.Resolve
+        If String.IsNullOrEmpty(key) Then Return Nothing
+        Dim value As Object = Nothing
+        _services.TryGetValue(key, value)
+        Return value
+    End Function
+
+    Friend Function CanDo(ByVal key As String, ByVal action As String) As Boolean Implements SolnoFen.[Global].I_Broker.CanDo
+        Return True
+    End Function
+
+    Private Iterator Function GetModuleNames() As IEnumerable(Of String)
+        Dim oResult As HashSet(Of String) = New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+        Try
+            Dim sBase As String = Path.Combine(SettingsHelpers.GetRootFolder(), StringResolver.Resolve(-2098214112))
+            If QuaneRia.oGF.f_Directory_exists(sBase) Then
+                Dim dirs() As String = Directory.GetDirectories(sBase)
+                For Each dir As String In dirs
+                    Dim sId As String = QuaneRia.oGF.f_FileNameWithExtension(dir)
+                    If Not String.IsNullOrEmpty(sId) AndAlso (Not IsExcludedModule(sId)) Then oResult.Add(sId)
+                Next
+            End If
+            For Each sDllModule As String In SolnoFen.Engine.M_Settings.f_moduleIds()
+                If Not IsExcludedModule(sDllModule) Then oResult.Add(sDllModule)
+            Next
+        Catch
+        End Try
+        For Each result As String In oResult
+            Yield result
+        Next
+    End Function
+
+End Class

@@ -1,0 +1,700 @@
+Imports System.IO
+Imports System.Reflection
+Imports Inventor
+
+Imports SolnoFen.Engine
+Imports SolnoFen.Global
+
+Namespace Host
+Partial Public Class C_Host
+    Implements Inventor.ApplicationAddInServer
+
+#Region "Members"
+
+    Private _inventorApp As Inventor.Application
+    Private Channel As String
+
+    'Core objects
+    Private Device As C_Device
+    Private Pack As C_Pack
+    Private Courier As C_Courier
+    Private CacheStore As C_Store
+    Private _vault As C_Vault
+    Private Guard As C_Guard
+    Private _relayResponse As C_RelayResponse
+    Private _vaultRecord As C_VaultRecord
+    Private _autoLink As Boolean
+    Private IsStopping As Boolean
+
+    Private ServiceBroker As ModuleBroker
+    Private ModuleLoader As ModuleLoader
+
+    'Loaded modules
+    Private Modules As List(Of ModuleInfo)
+
+    'Pulse — periodic heartbeat manager
+    Private Heartbeat As HeartbeatScheduler
+
+    Private ServerMomentReady As Integer
+    Private _refreshCallback As Action
+    Private ReadOnly _syncLock As Object
+    Private ReadOnly AccessJsonCache As Dictionary(Of String, String)
+    Private ReadOnly LaunchedModules As Dictionary(Of String, Boolean)
+    Private ReadOnly Leadership As LeaderElection
+    Private LeaderTimer As System.Threading.Timer
+    Private Shared ReadOnly RetryInterval As TimeSpan
+
+#End Region
+
+#Region "Boot sequenced"
+
+    ''' <summary>Background boot sequence: startup housekeeping, guard check,
+    '''   access state, and leader/follower pulse setup.</summary>
+    Private Sub Boot()
+        ' Any exception escaping the steps below is only logged. The rest of boot is skipped,
+        ' including leader election, pulse and SaveBootState.
+        Try
+            Logger.Write(E_Level.Info, "C_Host: boot sequence started (background)")
+
+            'One-time startup housekeeping — runs off the UI thread
+            Try
+                ' Each housekeeping step has its own Try, so one failure neither skips the others
+                ' nor aborts boot.
+                RemoveLegacyVaultFiles()
+            Catch ex As Exception
+                Logger.Write(E_Level.Warning, $"C_Host.s_cleanLegacyVaultFiles: {ex.Message}")
+            End Try
+            Try
+                C_Install.s_sweepPending()
+            Catch ex As Exception
+                Logger.Write(E_Level.Warning, $"C_Host.s_sweepPending: {ex.Message}")
+            End Try
+            Try
+                MaintainShims()
+            Catch ex As Exception
+                Logger.Write(E_Level.Warning, $"C_Host.s_maintainShims: {ex.Message}")
+            End Try
+
+            RunStartup()
+
+            'Bail if load was aborted during startup
+            If IsStopping Then Return
+
+            'Guard integrity check
+            Dim asBoot As Date? = Nothing
+            ' CompareExchange with 0 replacing 0 never changes the flag; it is only an atomic,
+            ' fenced read. ServerMoment is trusted only once another thread has set the flag to 1;
+            ' otherwise the guard gets Nothing.
+            If _relayResponse IsNot Nothing AndAlso Threading.Interlocked.CompareExchange(ServerMomentReady, 0, 0) = 1 Then
+                asBoot = _relayResponse.ServerMoment
+            End If
+            ' The guard result is only logged. Issues never stop boot or change the access applied
+            ' below.
+            Dim guardResult As C_GuardResult = Guard.f_evaluate(_vaultRecord, asBoot)
+            If Not guardResult.Clean Then
+                Logger.Write(E_Level.Debug, $"C_Host: guard flagged {guardResult.Issues.Count} issue(s)")
+            End If
+
+            'Without a usable response, force every module Inactive so the
+            'locked icons render.
+            If _relayResponse Is Nothing OrElse HasUnusableResponse() Then
+                Logger.Write(E_Level.Info, "C_Host: boot has no usable response — forcing Inactive so locked icons render")
+                ApplyBootAccess(True)
+            Else
+                ApplyBootAccess(False)
+            End If
+
+            'The leader owns the Pulse timer; a follower arms a takeover timer.
+            Dim mLeader As Boolean = Leadership.TryLead()
+            ' Only the host that wins TryLead runs the heartbeat and updates. Every other running
+            ' copy arms a takeover timer instead.
+            If mLeader Then
+                StartPulse()
+            Else
+                Logger.Write(E_Level.Info, "C_Host: follower — heartbeat/auto-update owned by another live host")
+                ArmLeaderTakeover()
+            End If
+
+            ' Boot state is saved by the leader and by followers alike.
+            SaveBootState()
+
+            Logger.Write(E_Level.Info, "C_Host: boot sequence complete (updates scheduled)")
+
+            'Leader-only: run the update work in the background.
+            If mLeader Then
+                ' The order is consent prompt first, then deferred boot work, then the update
+                ' check. CheckUpdates(Nothing) means modules with auto-update off are skipped.
+                ' Failures end the task quietly after logging, and the boot thread never waits for
+                ' it.
+                Threading.Tasks.Task.Run(New Action(
+                    Sub()
+                        Try
+                            MaybeOfferUpdateConsent()
+                            RunDeferredBootWork()
+                            CheckUpdates(Nothing)
+                        Catch ex As Exception
+                            Logger.Write(E_Level.Error, $"C_Host: boot update task failed — {ex.Message}")
+                        End Try
+                    End Sub))
+            End If
+
+        Catch ex As Exception
+            Logger.Write(E_Level.Error, $"C_Host.s_bootAsync: {ex.Message}")
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Pulse"
+
+    ''' <summary>The follower's fallback timer. Ticks every 60s and tries to
+    '''   take over leadership.</summary>
+    Private Sub ArmLeaderTakeover()
+        Try
+            ' Arming twice is a no-op, so at most one takeover timer exists.
+            If LeaderTimer IsNot Nothing Then Return
+            ' The first tick comes 60 s after arming, then every 60 s, on a thread-pool thread. A
+            ' tick can overlap the previous one if TakeOverLeadership takes longer than the
+            ' period.
+            LeaderTimer = New Threading.Timer(
+                Sub(state As Object)
+                    TakeOverLeadership()
+                End Sub, Nothing, 60000, 60000)
+        Catch ex As Exception
+            Logger.Write(E_Level.Warning, $"C_Host.s_armLeaderTakeover: {ex.Message}")
+        End Try
+    End Sub
+
+    ''' <summary>Create the heartbeat scheduler and start the recurring heartbeat.
+    '''   Interval: <c>Pulse_Minutes</c> from Nexus (2 hours default).</summary>
+    Private Sub StartPulse()
+        Try
+            ' When either skip below applies, Heartbeat stays Nothing even though this host leads.
+            If Not _autoLink Then
+                Logger.Write(E_Level.Info, "C_Host: AutoLink=false — heartbeat skipped")
+                Return
+            End If
+
+            If _relayResponse Is Nothing OrElse Logger.IsBlank(_relayResponse.RelayToken) Then
+                Logger.Write(E_Level.Warning, "C_Host: no RelayToken — heartbeat skipped")
+                Return
+            End If
+
+            'Default to 2 hours if Nexus didn't send Pulse_Minutes
+            Dim mMin As Integer = If(_relayResponse.Pulse_Minutes > 0, _relayResponse.Pulse_Minutes, 120)
+
+            'Hot callback — runs directly on the tick
+            Dim mHot As Action = Sub() OnPulseTick()
+
+            'Cold callback — runs on a background Task
+            Dim mCold As Action = Sub() Threading.Tasks.Task.Run(Sub() OnPulseIdleWork())
+
+            ' The scheduler receives the token, interval and callbacks as they are at this moment.
+            ' With Pulse_Minutes = 0 it gets 120, i.e. one heartbeat every two hours.
+            Heartbeat = New HeartbeatScheduler(Courier, Pack, Device, _vault, Guard, ServiceBroker, Modules, _vaultRecord, _relayResponse.RelayToken, mMin, mHot, mCold)
+            Heartbeat.Start()
+        Catch ex As Exception
+            Logger.Write(E_Level.Error, $"C_Host.s_startPulse: {ex.Message}")
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Load Modules"
+
+    ''' <summary>Publish the host services on the Broker, load the modules and
+    '''   launch every loaded module with its access.</summary>
+    Private Sub LoadModules()
+        Try
+            'Create Broker
+            ServiceBroker = New ModuleBroker()
+
+            'Scope = the Host's own Assembly
+            Try
+                ' Every service is published with the host assembly as its scope.
+                Dim vlHost As Assembly = Me.GetType().Assembly
+                ServiceBroker.Publish("Inventor.Application", _inventorApp, vlHost)
+
+                'CheckUpdates action — runs on a background thread to avoid
+                'freezing the Inventor UI.
+                Dim mCheckUpdates As Action = Sub() Threading.Tasks.Task.Run(Sub() RunUpdateCheck(Nothing))
+                ' If any Publish in this block throws, the remaining services are not published,
+                ' but module loading still continues below.
+                ServiceBroker.Publish("Action:CheckUpdates", mCheckUpdates, vlHost)
+
+                'CheckUpdatesEx — same, for a list of keys.
+                Dim mCheckUpdatesEx As Action(Of IList(Of String)) =
+                    Sub(keys)
+                        Threading.Tasks.Task.Run(Sub() RunUpdateCheck(keys))
+                    End Sub
+                ServiceBroker.Publish("Action:CheckUpdatesEx", mCheckUpdatesEx, vlHost)
+
+                'RefreshAccess — runs in the background; callers fire-and-forget.
+                Dim mRefreshAccess As Action =
+                    Sub()
+                        ' Fire-and-forget: the caller gets no completion signal and never sees
+                        ' exceptions from RefreshAccessNow.
+                        Threading.Tasks.Task.Run(Sub() RefreshAccessNow())
+                    End Sub
+                ServiceBroker.Publish("Action:RefreshAccess", mRefreshAccess, vlHost)
+
+                'RefreshAccessSync — same work, on the caller's thread.
+                Dim mRefreshAccessSync As Action =
+                    Sub()
+                        ' This blocks the caller until the refresh completes. Called from the UI
+                        ' thread, it blocks the Inventor UI.
+                        RefreshAccessNow()
+                    End Sub
+                ServiceBroker.Publish("Action:RefreshAccessSync", mRefreshAccessSync, vlHost)
+
+                'Access snapshot — Key = ModuleId, Value = last known C_Access.
+                Dim mAccessStore As Func(Of Dictionary(Of String, C_Access)) =
+                    Function() GetAccessSnapshot()
+                ServiceBroker.Publish("Access:Snapshot", mAccessStore, vlHost)
+
+                Dim mLastBundleSiblings As Func(Of String, List(Of String)) =
+                    Function(moduleId As String) GetLastBundleSiblings(moduleId)
+                ServiceBroker.Publish("Action:LastBundleSiblings", mLastBundleSiblings, vlHost)
+
+                Dim mAdoptBundleKey As Func(Of String, Integer) =
+                    Function(oldModuleID As String) AdoptBundleKey(oldModuleID)
+                ServiceBroker.Publish("Action:AdoptBundleKey", mAdoptBundleKey, vlHost)
+
+                Dim mRemoveLicenseKey As Func(Of String, Integer) =
+                    Function(oldModuleID As String) RemoveLicenseKey(oldModuleID)
+                ServiceBroker.Publish("Action:RemoveLicenseKey", mRemoveLicenseKey, vlHost)
+
+                'Engine read-only accessors
+                Dim mConnSnapshot As Func(Of C_ConnectivityState) =
+                    Function() C_Connectivity.f_read()
+                ServiceBroker.Publish("Connectivity:Snapshot", mConnSnapshot, vlHost)
+
+                Dim mIsOnline As Func(Of Boolean) =
+                    Function() C_NetStatus.f_isOnlineNow(700)
+                ServiceBroker.Publish("Net:IsOnline", mIsOnline, vlHost)
+
+                Dim mProbe As Action =
+                    Sub() C_NetStatus.s_probeAsync(2000)
+                ServiceBroker.Publish("Net:Probe", mProbe, vlHost)
+
+                Dim mSubscribe As Action(Of Action) =
+                    Sub(callback As Action)
+                        ' Only one subscriber is held; each subscribe replaces the previous
+                        ' callback.
+                        SyncLock _syncLock
+                            _refreshCallback = callback
+                        End SyncLock
+                    End Sub
+                ServiceBroker.Publish("AccessRefresh:Subscribe", mSubscribe, vlHost)
+
+                Dim mEnsureFreshAccess As Action =
+                    Sub() EnsureFreshAccess()
+                ServiceBroker.Publish("Action:EnsureFreshAccess", mEnsureFreshAccess, vlHost)
+
+                Dim mOpenDesk As Action =
+                    Sub() OpenDesk()
+                ServiceBroker.Publish("Action:OpenDesk", mOpenDesk, vlHost)
+
+                Dim mDeskAvailable As Func(Of Boolean) =
+                    Function() IsDeskAvailable()
+                ServiceBroker.Publish("Net:DeskAvailable", mDeskAvailable, vlHost)
+
+                Dim mTryReactivate As Action =
+                    Sub() Threading.Tasks.Task.Run(Sub() TryReactivate())
+                ServiceBroker.Publish("Action:TryReactivate", mTryReactivate, vlHost)
+
+                Dim mStartTrial As Func(Of String, String, C_TrialResult) =
+                    Function(moduleId As String, email As String) StartTrial(moduleId, email)
+                ServiceBroker.Publish("Action:StartTrial", mStartTrial, vlHost)
+
+                Dim mGetCatalog As Func(Of List(Of C_CatalogItem)) =
+                    Function() GetCatalog()
+                ServiceBroker.Publish("Action:GetCatalog", mGetCatalog, vlHost)
+
+                Dim mInstallCatalogItem As Func(Of C_CatalogItem, String) =
+                    Function(item As C_CatalogItem) InstallCatalogItem(item)
+                ServiceBroker.Publish("Action:InstallCatalogItem", mInstallCatalogItem, vlHost)
+
+                Dim mBestFitDowngrade As Func(Of String, String) =
+                    Function(moduleId As String) BestFitDowngrade(moduleId)
+                ServiceBroker.Publish("Action:BestFitDowngrade", mBestFitDowngrade, vlHost)
+
+                Dim mInstallPinVersion As Func(Of String, String) =
+                    Function(spec As String) InstallPinVersion(spec)
+                ServiceBroker.Publish("Action:InstallPinVersion", mInstallPinVersion, vlHost)
+
+                Dim mInstallFromFile As Func(Of String, String) =
+                    Function(filePath As String) InstallFromFile(filePath)
+                ServiceBroker.Publish("Action:InstallFromFile", mInstallFromFile, vlHost)
+
+                Dim mNudgeIfOffline As Action =
+                    Sub() NotifyIfMachineOffline()
+                ServiceBroker.Publish("Action:NudgeIfOffline", mNudgeIfOffline, vlHost)
+
+                Dim mNudgeIfExpiring As Action =
+                    Sub() CheckPlanExpiry()
+                ServiceBroker.Publish("Action:NudgeIfExpiring", mNudgeIfExpiring, vlHost)
+
+                Dim mInfoSnapshot As Func(Of Dictionary(Of String, C_ModuleInfo)) =
+                    Function() GetModuleInfoSnapshot()
+                ServiceBroker.Publish("Modules:InfoSnapshot", mInfoSnapshot, vlHost)
+
+                Dim mLoadState As Func(Of Dictionary(Of String, String)) =
+                    Function() GetModuleLoadState()
+                ServiceBroker.Publish("Modules:LoadState", mLoadState, vlHost)
+
+                Dim mSetModuleEnabled As Action(Of String, Boolean) =
+                    Sub(moduleId As String, enabled As Boolean)
+                        ' Disabling only toggles the setting. Enabling also starts a background
+                        ' launch pass.
+                        ToggleModuleEnabled(moduleId, enabled, True, True)
+                        If enabled Then
+                            Threading.Tasks.Task.Run(Sub() LaunchEnabledModules())
+                        End If
+                    End Sub
+                ServiceBroker.Publish("Action:SetModuleEnabled", mSetModuleEnabled, vlHost)
+
+                Dim mInvokeOnUi As Action(Of Action) =
+                    Sub(work As Action) InvokeOnUi(work)
+                ServiceBroker.Publish("Action:InvokeOnUI", mInvokeOnUi, vlHost)
+
+                Dim mTrySignIn As Func(Of String, E_SignInResult) =
+                    Function(user As String) TrySignInBlocking(user)
+                ServiceBroker.Publish("Action:TrySignInBlocking", mTrySignIn, vlHost)
+
+                PublishUiServices(vlHost)
+                PublishModuleServices(vlHost)
+            Catch ex As Exception
+                Logger.Write(E_Level.Warning, $"C_Host: could not publish broker services: {ex.Message}")
+            End Try
+
+            ' The loader receives _relayResponse as it is now. The cache warm further down runs
+            ' after this call, so at this point it may still be Nothing.
+            ModuleLoader = New ModuleLoader(ServiceBroker, Channel, _relayResponse, Nothing)
+
+            'Skip modules whose legacy add-in is still loaded
+            ModuleLoader.SetFilter(
+                Function(name As String) As Boolean
+                    ' True means skip: any module whose name resolves to a non-blank legacy
+                    ' ClientId is kept from loading.
+                    Return Not Logger.IsBlank(FindLoadedLegacyClientId(name))
+                End Function)
+
+            'Keep the Inventor UI pumping while modules load
+            ModuleLoader.SetProgress(Sub() QuaneRia.oGF.S_App_UserInterfaceManager_DoEvents())
+
+            ' DoEvents in the progress callback lets Inventor UI events run re-entrantly while
+            ' modules load. Modules is replaced here, so code touching the old list before this
+            ' line sees a different instance.
+            Modules = ModuleLoader.LoadModules()
+
+            Dim vlDeviceModule As ModuleInfo = CreateDeviceModule()
+            ' The device module goes to index 0, so it launches before every loaded module and is
+            ' visited first by update checks.
+            If vlDeviceModule IsNot Nothing Then
+                Modules.Insert(0, vlDeviceModule)
+            End If
+
+            'Modules deferred before load because a legacy predecessor is
+            'still loaded go into the batched migration prompt.
+            For Each vlPreMod As ModuleInfo In Modules.Where(Function(m) Not m.IsLoaded() AndAlso String.Equals(m.GetStatus(), "deferred — legacy predecessor still loaded", StringComparison.Ordinal))
+                ' This status text must match the loader's wording exactly, because the comparison
+                ' is ordinal. If the wording changes, deferred modules silently stop reaching the
+                ' migration prompt.
+                Try
+                    Logger.Write(E_Level.Info, $"C_Host[{vlPreMod.GetName()}]: pre-load-deferred by legacy — queuing batched migration prompt")
+                    QueueLegacyMigration(vlPreMod.GetName())
+                Catch exPreDefer As Exception
+                    Logger.Write(E_Level.Warning, $"C_Host[{vlPreMod.GetName()}]: queue pre-load legacy defer — {exPreDefer.Message}")
+                End Try
+            Next
+
+            'Cache-first cold start — populate the response from the prior
+            'session's persisted response before modules launch, so buttons
+            'paint real icons before the first sync.
+            If _relayResponse Is Nothing Then
+                Try
+                    Dim resRecall As C_RelayResponse = CacheStore.f_recall()
+                    If resRecall IsNot Nothing Then
+                        _relayResponse = resRecall
+                        _autoLink = resRecall.AutoLink
+                        ' An existing vault record is kept. It is fetched from the vault only when
+                        ' none was loaded, while AutoLink always comes from the recalled response.
+                        If _vaultRecord Is Nothing Then
+                            _vaultRecord = _vault.f_retrieve()
+                        End If
+                        Logger.Write(E_Level.Info, "C_Host.s_loadModules: warmed access from cache — buttons paint real icons pre-sync")
+                    End If
+                Catch exRecall As Exception
+                    Logger.Write(E_Level.Warning, $"C_Host.s_loadModules: cache warm failed ({exRecall.Message}) — placeholder icons, sync corrects")
+                End Try
+            End If
+
+            For Each vlDeferModule As ModuleInfo In Modules.Where(Function(m) m.IsLoaded())
+                Try
+                    ' A module blocked by a legacy add-in gets neither broker access nor Launch,
+                    ' and is not marked in LaunchedModules. It stays unlaunched until a later
+                    ' start finds the legacy add-in gone.
+                    If HasConflictingLegacyAddin(vlDeferModule.GetModule()) Then
+                        Logger.Write(E_Level.Info, $"C_Host[{vlDeferModule.GetName()}]: legacy add-in with matching ClientId is loaded — " &
+                            "deferring Launch. The migration sweep will offer to disable it; after Inventor restart the Lorlato module will load normally.")
+                        Try
+                            Dim vlDefSettings As C_Settings = M_Settings.f_get(vlDeferModule.GetName())
+                            If vlDefSettings IsNot Nothing Then
+                                ' The settings are written only when something would change: it is
+                                ' still enabled, or not yet marked deferred. Repeated boots with
+                                ' the legacy add-in present then cause no extra writes.
+                                If vlDefSettings.Enabled OrElse Not vlDefSettings.DeferredByLegacy Then
+                                    vlDefSettings.Enabled = False
+                                    vlDefSettings.DeferredByLegacy = True
+                                    M_Settings.s_write(vlDeferModule.GetName(), vlDefSettings)
+                                End If
+                            End If
+                        Catch exPersist As Exception
+                            Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetName()}]: marking deferred — {exPersist.Message}")
+                        End Try
+                        'Queue the module for the batched migration prompt.
+                        QueueLegacyMigration(vlDeferModule.GetName())
+                        Continue For
+                    Else
+                        Try
+                            Dim vlClearSettings As C_Settings = M_Settings.f_get(vlDeferModule.GetName())
+                            ' Only a module that was deferred earlier is re-enabled here. A module
+                            ' the user disabled without a legacy deferral keeps Enabled = False.
+                            If vlClearSettings IsNot Nothing AndAlso vlClearSettings.DeferredByLegacy Then
+                                vlClearSettings.DeferredByLegacy = False
+                                If Not vlClearSettings.Enabled Then vlClearSettings.Enabled = True
+                                M_Settings.s_write(vlDeferModule.GetName(), vlClearSettings)
+                                Logger.Write(E_Level.Info, $"C_Host[{vlDeferModule.GetName()}]: legacy gone — cleared DeferredByLegacy + restored Enabled")
+                            End If
+                        Catch exClear As Exception
+                            Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetName()}]: clearing deferred — {exClear.Message}")
+                        End Try
+                        Try
+                            ' Settings are re-read rather than reusing vlClearSettings, so this
+                            ' block sees the write made just above.
+                            Dim vlPendingSettings As C_Settings = M_Settings.f_get(vlDeferModule.GetName())
+                            If vlPendingSettings IsNot Nothing AndAlso Not Logger.IsBlank(vlPendingSettings.PendingLegacyConfigSource) Then
+                                Dim vlLegacyMig As I_LegacyMigrator = TryCast(vlDeferModule.GetModule(), I_LegacyMigrator)
+                                If vlLegacyMig IsNot Nothing Then
+                                    Try
+                                        Logger.Write(E_Level.Info, $"C_Host[{vlDeferModule.GetName()}]: deferred MigrateLegacyState({vlPendingSettings.PendingLegacyConfigSource})")
+                                        vlLegacyMig.MigrateLegacyState(vlPendingSettings.PendingLegacyConfigSource)
+                                    Catch exMig As Exception
+                                        Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetName()}]: deferred MigrateLegacyState — {exMig.Message}")
+                                    End Try
+                                End If
+                                ' The pending source is cleared after one attempt, even if
+                                ' migration threw or the module does not implement
+                                ' I_LegacyMigrator. Migration therefore runs at most once per
+                                ' recorded source.
+                                vlPendingSettings.PendingLegacyConfigSource = String.Empty
+                                M_Settings.s_write(vlDeferModule.GetName(), vlPendingSettings)
+                            End If
+                        Catch exPendingChk As Exception
+                            Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetName()}]: deferred-migration check — {exPendingChk.Message}")
+                        End Try
+                    End If
+                    'Compute module-specific C_Access
+                    Dim vlAccess As C_Access = ComputeAccess(vlDeferModule.GetName(), _relayResponse)
+
+                    'Publish the module's access on the Broker
+                    ServiceBroker.PublishAccess(vlDeferModule.GetName(), vlAccess)
+
+                    'Launch — without a response the module gets a placeholder access
+                    Dim vlLaunchAccess As C_Access = If(_relayResponse IsNot Nothing,
+                                                        vlAccess,
+                                                        New C_Access() With {
+                                                            .ModuleId = vlDeferModule.GetName(),
+                                                            .State = E_Access.NothingRecalled})
+                    ' The broker may hold computed access while the module is launched with the
+                    ' NothingRecalled placeholder; the launch log reports both states. The launch
+                    ' uses the placeholder whenever there was no response, including when the
+                    ' cache warm failed.
+                    vlDeferModule.GetModule().Launch(vlLaunchAccess)
+                    ' This is set only after Launch returns. A module whose Launch throws is never
+                    ' recorded as launched.
+                    LaunchedModules(vlDeferModule.GetName()) = True
+
+                    'Remember what we handed this module at boot
+                    If _relayResponse IsNot Nothing Then
+                        Try
+                            ' The JSON is cached only when a response existed. Serialization
+                            ' errors are swallowed, so a module can be launched with no cache
+                            ' entry. Passing Nothing for the options means default
+                            ' System.Text.Json settings.
+                            Dim vpJsonSer As String = System.Text.Json.JsonSerializer.Serialize(Of C_Access)(vlLaunchAccess, CType(Nothing, System.Text.Json.JsonSerializerOptions))
+                            SyncLock AccessJsonCache
+                                AccessJsonCache(vlDeferModule.GetName()) = vpJsonSer
+                            End SyncLock
+                        Catch
+                        End Try
+                    End If
+
+                    Logger.Write(E_Level.Info, $"C_Host[{vlDeferModule.GetName()}]: launched (icon={vlLaunchAccess.State}, broker={vlAccess.State})")
+
+                Catch ex As Exception
+                    Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetName()}] launch failed: {ex.Message}")
+                End Try
+            Next
+
+        Catch ex As Exception
+            Logger.Write(E_Level.Error, $"C_Host.s_loadModules: {ex.Message}")
+        End Try
+    End Sub
+
+#End Region
+
+#Region "Check Updates"
+
+    ''' <summary>Compares every loaded module's revision against the
+    '''   <c>LatestRev</c> offered by Nexus. When a newer version is offered,
+    '''   fetches and installs it; the update applies on the next Inventor
+    '''   restart.</summary>
+    Private Sub CheckUpdates(ByVal keys As IList(Of String))
+        Try
+            ' With no response, no module map or no loaded modules, the check returns without
+            ' logging.
+            If _relayResponse Is Nothing OrElse _relayResponse.Modules Is Nothing Then Return
+            If Modules Is Nothing Then Return
+
+            Dim vlInstaller As New C_Install(Pack)
+
+            'Per-call collection of freshly-installed (moduleId, newVersion)
+            'pairs, handled in one block after the module loop.
+            Dim vlInstalled As New List(Of KeyValuePair(Of String, String))()
+
+            ' Only modules with a loaded instance are checked. The device module is included when
+            ' it is loaded.
+            For Each vlMod As ModuleInfo In Modules.Where(Function(m) m.IsLoaded() AndAlso m.GetModule() IsNot Nothing)
+                Try
+                    'Look up the Nexus module info for this key
+                    Dim vlNexusMod As C_ModRelay = Nothing
+                    ' A module Nexus does not list, or lists without a newer LatestRev, is skipped
+                    ' silently.
+                    If Not _relayResponse.Modules.TryGetValue(vlMod.GetName(), vlNexusMod) Then Continue For
+                    If vlNexusMod Is Nothing OrElse Not vlNexusMod.HasUpdate Then Continue For
+                    If Logger.IsBlank(vlNexusMod.LatestRev) Then Continue For
+
+                    'Skip updates for modules with auto-update off, unless requested.
+                    If Not IsAutoUpdateEnabled(vlMod.GetName()) Then
+                        ' Keys only override auto-update being off; they do not narrow the loop.
+                        ' Modules with auto-update on are updated whether listed or not. Key
+                        ' matching is case-sensitive. With keys Nothing, modules with auto-update
+                        ' off are always skipped.
+                        If keys Is Nothing OrElse Not keys.Any(Function(x) x.Equals(vlMod.GetName())) Then
+                            Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetName()}]: auto-update off — skipping")
+                            Continue For
+                        End If
+                    End If
+
+                    Dim vlCurrentRev As String = vlMod.GetModule().ModuleRev
+
+                    'Skip if already at or beyond the latest version
+                    'If currentRev is empty (not yet installed) or older, proceed
+                    If Not Logger.IsBlank(vlCurrentRev) AndAlso Not Logger.IsOlder(vlCurrentRev, vlNexusMod.LatestRev) Then
+                        Continue For
+                    End If
+
+                    'Skip the download if this version is already staged.
+                    Try
+                        ' Staged versions live under modules root\name\channel. LatestRev "3.2"
+                        ' matches any folder starting with "v3.2_".
+                        Dim vlModFolder As String = Path.Combine(Logger.GetModulesRoot(), vlMod.GetName(), Channel)
+                        If Directory.Exists(vlModFolder) Then
+                            ' If the staged check throws, it is logged and the download goes ahead
+                            ' anyway.
+                            Dim vlStagedVersion As String = Directory.EnumerateDirectories(vlModFolder, $"v{vlNexusMod.LatestRev}_*").FirstOrDefault()
+                            If vlStagedVersion IsNot Nothing Then
+                                Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetName()}]: v{vlNexusMod.LatestRev} already staged ({Path.GetFileName(vlStagedVersion)}) — skip download")
+                                Continue For
+                            End If
+                        End If
+                    Catch exStaged As Exception
+                        Logger.Write(E_Level.Warning, $"C_Host[{vlMod.GetName()}] staged-version check: {exStaged.Message}")
+                    End Try
+
+                    Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetName()}]: update available {vlCurrentRev} → {vlNexusMod.LatestRev}")
+
+                    Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetName()}]: fetching {vlNexusMod.LatestRev} ({Channel})…")
+
+                    Dim vlFetchResult As C_FetchResponse = FetchPackage(
+                        vlMod.GetName(),
+                        Channel,
+                        vlNexusMod.LatestRev)
+
+                    ' A failed fetch affects only this module; the loop moves on to the next one.
+                    If vlFetchResult Is Nothing OrElse Not vlFetchResult.Ok Then
+                        Dim vlErrMsg As String = If(vlFetchResult IsNot Nothing, vlFetchResult.Reason, "no response")
+                        Logger.Write(E_Level.Warning, $"C_Host[{vlMod.GetName()}]: fetch failed — {vlErrMsg}")
+                        Continue For
+                    End If
+
+                    ' Sha256 may be Nothing. Math.Min keeps Substring from throwing on hashes
+                    ' shorter than 12 characters.
+                    Dim vlShaText As String = If(vlFetchResult.Sha256, "?")
+                    Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetName()}]: fetch ok — sha256={vlShaText.Substring(0, Math.Min(12, vlShaText.Length))}…")
+
+                    'Support date from the module's plan, when there is one.
+                    Dim mModDate As Date? = Nothing
+                    Try
+                        Dim mAccess As C_Access = ComputeAccess(vlMod.GetName(), _relayResponse)
+                        If mAccess IsNot Nothing AndAlso mAccess.Plan IsNot Nothing Then
+                            mModDate = mAccess.Plan.Support
+                        End If
+                    Catch
+                    End Try
+
+                    Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetName()}]: installing {vlNexusMod.LatestRev}…")
+                    ' Install and finalize use the version the fetch reports, while logs and the
+                    ' notification list use LatestRev. The support date may be Nothing when the
+                    ' plan could not be computed.
+                    Dim vlUpdateResult As C_InstallResult = vlInstaller.f_update(
+                        vlMod.GetName(),
+                        Channel,
+                        vlFetchResult.Version,
+                        vlFetchResult.Url,
+                        vlFetchResult.Sha256,
+                        mModDate,
+                        Nothing)
+
+                    If vlUpdateResult.Success Then
+                        Logger.Write(E_Level.Info,
+                            $"C_Host[{vlMod.GetName()}]: {vlNexusMod.LatestRev} ready — applies on next restart")
+                        vlInstalled.Add(New KeyValuePair(Of String, String)(
+                            vlMod.GetName(), vlNexusMod.LatestRev))
+                        FinalizeInstall(vlInstaller, vlMod.GetName(), vlFetchResult.Version, mModDate)
+                    Else
+                        Logger.Write(E_Level.Warning,
+                            $"C_Host[{vlMod.GetName()}]: install failed — {vlUpdateResult.Reason}")
+                    End If
+
+                Catch ex As Exception
+                    Logger.Write(E_Level.Error, $"C_Host[{vlMod.GetName()}] update: {ex.Message}")
+                End Try
+            Next
+
+            ' This runs before the notification, so whatever it leaves in the list is what gets
+            ' notified.
+            FilterPackageEntries(vlInstalled)
+
+            'Notify once for all modules installed this cycle; empty batches stay silent.
+            If vlInstalled.Count > 0 Then
+                ' The background notifier gets its own copy of the list.
+                Dim capturedList As List(Of KeyValuePair(Of String, String)) =
+                    vlInstalled.ToList()
+                Threading.Tasks.Task.Run(
+                    Sub()
+                        InstallNotifier.s_fire_BMA_Installed(capturedList)
+                    End Sub)
+            End If
+
+        Catch ex As Exception
+            Logger.Write(E_Level.Error, $"C_Host.s_checkUpdates: {ex.Message}")
+        End Try
+    End Sub
+
+#End Region
+
+End Class
+End Namespace
