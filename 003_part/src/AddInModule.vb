@@ -16,7 +16,9 @@ Partial Friend NotInheritable Class AddInModule
     Private WithEvents oUIEvents As Inventor.UserInterfaceEvents
 
     Private Shared frm As MainForm
-    Private Shared bm_Button As String
+    Private WithEvents bm_Button As Inventor.ButtonDefinition
+    ' The ribbons that carry the Bridge Workshop button.
+    Private Shared ReadOnly bm_Ribbons As String() = {"ZeroDoc", "Part", "Assembly", "Drawing"}
 
     Friend ReadOnly Property ModuleId As String Implements SolnoFen.Global.I_Module.ModuleId
         Get
@@ -107,7 +109,9 @@ Partial Friend NotInheritable Class AddInModule
     Friend Sub Retire() Implements SolnoFen.Global.I_Module.Retire
         Try
             Try : AppSettings2.uw() : Catch : End Try
-            Remove_BridgeWorkshopButton()
+            For Each sRibbon As String In bm_Ribbons
+                Remove_BridgeWorkshopButton(sRibbon)
+            Next
             ' Setting the WithEvents field to Nothing detaches the ribbon reset handler.
             oUIEvents = Nothing
 
@@ -123,6 +127,14 @@ Partial Friend NotInheritable Class AddInModule
         ' Only the "Main" capability is reported.
         Return New List(Of String) From {"Main"}
     End Function
+
+    ' Defines the Bridge Workshop command once, then puts its button on each ribbon.
+    Private Sub bm_Tab_resolve()
+        If bm_Button Is Nothing Then QuaneRia.oGF.S_App_Add_ButtonToControlDefs(oApp.CommandManager.ControlDefinitions, bm_Button, "Bridge Workshop", "cmd_BM_BridgeWorkshop", Description, QuaneRia.AddInClientID())
+        For Each sRibbon As String In bm_Ribbons
+            Insert_BridgeWorkshopButton(sRibbon)
+        Next
+    End Sub
 
     Private Sub Insert_BridgeWorkshopButton(oApp As String)
         Try
@@ -165,7 +177,7 @@ Partial Friend NotInheritable Class AddInModule
     End Sub
 
     Private Function Insert_BridgeTab(oRibbon As Inventor.Ribbon, ByVal sApplication As String) As Inventor.RibbonTab
-        Return M_BMRibbon.f_resolveBMTab(oRibbon, sApplication, QuaneRia.AddInClientID(), "BM.Ribbon.Tab.Main", Sub(s) FileAndHashHelpers.WriteLogEntry(SolnoFen.Global.E_Level.Information, s), Sub(s) FileAndHashHelpers.WriteLogEntry(SolnoFen.Global.E_Level.Warning, s))
+        Return M_BMRibbon.f_resolveBMTab(oRibbon, "BM.Ribbon.Tab.Main", QuaneRia.AddInClientID(), sApplication, Sub(s) FileAndHashHelpers.WriteLogEntry(SolnoFen.Global.E_Level.Information, s), Sub(s) FileAndHashHelpers.WriteLogEntry(SolnoFen.Global.E_Level.Warning, s))
     End Function
 
     Private Function Insert_BridgePanel(oTab As Inventor.RibbonTab, ByVal sApplication As String) As Inventor.RibbonPanel
@@ -217,7 +229,7 @@ Partial Friend NotInheritable Class AddInModule
         Try
             Dim oRibbon As Inventor.Ribbon = QuaneRia.oGF.f_App_Ribbon(sApplication)
             If oRibbon Is Nothing Then Exit Sub
-            Dim oTab As Inventor.RibbonTab = QuaneRia.oGF.f_App_RibbonTab(oRibbon, False, "cBM_TabMain", "Bridge")
+            Dim oTab As Inventor.RibbonTab = QuaneRia.oGF.f_App_RibbonTab(oRibbon, False, "BM.Ribbon.Tab.Main")
             If oTab Is Nothing Then Exit Sub
 
             Dim oPanel As Inventor.RibbonPanel = Nothing
@@ -259,7 +271,7 @@ Partial Friend NotInheritable Class AddInModule
         End Try
     End Sub
 
-    Private Sub bm_Button_BridgeWorkshop_Click(p0 As Inventor.NameValueMap)
+    Private Sub bm_Button_BridgeWorkshop_Click(p0 As Inventor.NameValueMap) Handles bm_Button.OnExecute
         Try
             ' DoEvents lets queued UI messages run before the window opens. Its failure does not
             ' block opening.

@@ -174,7 +174,7 @@ Partial Friend NotInheritable Class CatalogForm
   Private Sub Select_All_Modules(sender As Object, e As EventArgs)
     Try
       Call Me.MultiSelect_Line()
-      Me.CatalogGrid?.BeginInvoke(New InvokeDelegate(Sub() Me.MultiSelect_Line()))
+      Me.CatalogGrid?.BeginInvoke(New MethodInvoker(Sub() Me.MultiSelect_Line()))
     Catch ex As Exception
       Call FileAndHashHelpers.WriteLogEntry(E_Level.Warning, String.Format("", ex.Message))
     End Try
@@ -302,7 +302,7 @@ Partial Friend NotInheritable Class CatalogForm
                    Call FileAndHashHelpers.WriteLogEntry(E_Level.Warning, String.Format("Erreur_Chargement_Catalogue", ex.Message))
                  End Try
 
-                 Me.BeginInvoke(New InvokeDelegate(Sub()
+                 Me.BeginInvoke(New MethodInvoker(Sub()
                                                      Try
                                                        Me.Button_New.Enabled = True
                                                        Me.RefreshButton.Enabled = True
@@ -402,7 +402,7 @@ Partial Friend NotInheritable Class CatalogForm
 
     'DPI effectif de la fenêtre
     '
-    Dim dpi_Value As Single = If(Me.DeviceDpi > 0, Me.DeviceDpi, 96.0F)
+    Dim dpi_Value As Single = If(Me.CurrentAutoScaleDimensions.Width > 0, Me.CurrentAutoScaleDimensions.Width, 96.0F)
     ' At 144 DPI the factor is 1.5, so a 180 base width becomes 270.
     Dim dpi_Scale_Factor As Single = dpi_Value / 96.0F
     Dim scale_Width As Func(Of Integer, Integer) = Function(base_Width As Integer) CInt(base_Width * dpi_Scale_Factor)
@@ -451,7 +451,7 @@ Partial Friend NotInheritable Class CatalogForm
       Try
         ' The key is built from the column name, e.g. "DataGridView_Modules_Version_Header". An
         ' empty translation keeps the current header text.
-        Dim Column_Header_Text As String = Localization.f_t("#Lst#", "DataGridView_Modules_" & gridColumn.Name & "_Header", Nothing)
+        Dim Column_Header_Text As String = Localization.Translate("#Lst#", "DataGridView_Modules_" & gridColumn.Name & "_Header", Nothing)
 
         If Not String.IsNullOrEmpty(Column_Header_Text) Then gridColumn.HeaderText = Column_Header_Text
 
@@ -461,8 +461,8 @@ Partial Friend NotInheritable Class CatalogForm
     Return
   End Sub
 
-  Protected Overrides Sub OnDpiChanged(e As DpiChangedEventArgs)
-    MyBase.OnDpiChanged(e)
+  Protected Overrides Sub OnFontChanged(e As EventArgs)
+    MyBase.OnFontChanged(e)
 
     Try
       ' Only column widths are rescaled here. The icon column width and row minimum height keep
@@ -635,7 +635,7 @@ Partial Friend NotInheritable Class CatalogForm
 
       Me.CatalogGrid.Columns.Remove(old_column)
 
-      Dim dpiScale As Single = If(Me.DeviceDpi > 0, Me.DeviceDpi, 96.0F)
+      Dim dpiScale As Single = If(Me.CurrentAutoScaleDimensions.Width > 0, Me.CurrentAutoScaleDimensions.Width, 96.0F)
       ' At 120 DPI: 110 × 1.25 = 137.5, which CInt rounds to the even 138.
       Dim Combo_Minimum_Width As Integer = CInt(110 * (dpiScale / 96.0F))
 
@@ -771,7 +771,7 @@ Partial Friend NotInheritable Class CatalogForm
 
       If Me.CatalogGrid Is Nothing Then Return
 
-      Dim dpiScale As Single = If(Me.DeviceDpi > 0, Me.DeviceDpi, 96.0F)
+      Dim dpiScale As Single = If(Me.CurrentAutoScaleDimensions.Width > 0, Me.CurrentAutoScaleDimensions.Width, 96.0F)
       Dim icon_Scale_Factor As Single = dpiScale / 96.0F
       Dim scale_Size As Func(Of Integer, Integer) = Function(base_Size As Integer) CInt(base_Size * icon_Scale_Factor)
 
@@ -894,7 +894,7 @@ Partial Friend NotInheritable Class CatalogForm
                              ' Rows are looked up by ModuleId when the update runs. If the list
                              ' was reloaded meanwhile, the icon lands on the new row with the same
                              ' id.
-                             owner_Form.BeginInvoke(New InvokeDelegate(Sub() Me.Thumbnail_Row_Update(Module_Id, downloaded_Icon)))
+                             owner_Form.BeginInvoke(New MethodInvoker(Sub() Me.Thumbnail_Row_Update(Module_Id, downloaded_Icon)))
                            End If
                          Catch
                          End Try
@@ -1090,7 +1090,7 @@ Partial Friend NotInheritable Class CatalogForm
                    Call FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format("", ex.Message))
                  End Try
 
-                 Me.BeginInvoke(New InvokeDelegate(Sub()
+                 Me.BeginInvoke(New MethodInvoker(Sub()
                                                      Call Me.Set_Busy_State(False, String.Empty)
 
                                                      If FileAndHashHelpers.IsBlank(install_Result) Then
@@ -1319,7 +1319,7 @@ Partial Friend NotInheritable Class CatalogForm
                    report_Lines.Add(String.Format("{0} : {1}", Get_Module_Display_Name(Row_To_Install), Describe_Install_Error(install_Result)))
                  Next
 
-                 Me.BeginInvoke(New InvokeDelegate(Sub()
+                 Me.BeginInvoke(New MethodInvoker(Sub()
                                                      ' The status reads successes/failures, e.g. "3/1"
                                                      ' for three installed and one failed.
                                                      Call Me.Set_Busy_State(False, $"{updated_Count}/{failed_Count}")

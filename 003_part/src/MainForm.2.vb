@@ -3,8 +3,6 @@ Imports SolnoFen.Global
 Partial Friend NotInheritable Class MainForm
     Inherits Form
 
-    Private Declare Function SetForegroundWindow Lib "user32.dll" Alias "SetForegroundWindow" (ByVal hWnd As IntPtr) As Boolean
-    Private Declare Function ShowWindow Lib "user32.dll" Alias "ShowWindow" (ByVal hWnd As IntPtr, ByVal nCmdShow As Integer) As Boolean
 
 
     Private Sub ConfigureButtons()
@@ -16,7 +14,7 @@ Partial Friend NotInheritable Class MainForm
             SetButtonIcon(updateButton, StringTable.tt(1110153878), False, False)
             SetButtonIcon(installButton, StringTable.tt(1110153865), False, False)
             SetButtonIcon(disableButton, StringTable.tt(1110153913), False, False)
-            SetButtonIcon(disableAllButton, StringTable.tt(1110153913), False, False)
+            SetButtonIcon(importButton, StringTable.tt(1110153913), False, False)
             SetButtonIcon(exportButton, StringTable.tt(1110153896), True, False)
             SetButtonIcon(reloadButton, StringTable.tt(1110153890), False, False)
             SetButtonIcon(browseButton, StringTable.tt(1110153559), False, True)
@@ -32,7 +30,7 @@ Partial Friend NotInheritable Class MainForm
         ApplyOutlineButtonStyle(searchButton, False)
         ApplyOutlineButtonStyle(browseButton, False)
         ApplyOutlineButtonStyle(applyButton, False)
-        ApplyOutlineButtonStyle(disableAllButton, False)
+        ApplyOutlineButtonStyle(importButton, False)
         ApplyOutlineButtonStyle(exportButton, False)
         ApplyOutlineButtonStyle(reloadButton, False)
         ApplyOutlineButtonStyle(enableButton, False)
@@ -46,10 +44,10 @@ Partial Friend NotInheritable Class MainForm
         ApplyPrimaryButtonStyle(browseButton)
         ApplyAccentButtonStyle(updateButton)
         ApplyAccentButtonStyle(saveProfileButton)
-        ApplyAccentButtonStyle(disableAllButton)
+        ApplyAccentButtonStyle(importButton)
         Dim i As Int32
         Dim box As GroupBox
-        Dim groups() As GroupBox = {gridGroup, detailsGroup, actionsGroup, moduleGroup}
+        Dim groups() As GroupBox = {gridGroup, detailsGroup, optionsGroup, moduleGroup}
         For i = 0 To groups.Length - 1
             box = groups(i)
             ' Each group has its own Try and null entries are skipped, so one bad group does not
@@ -66,7 +64,7 @@ Partial Friend NotInheritable Class MainForm
             Dim rowHeight As Int32
             ' Row height is 44 pixels at 96 DPI, scaled to the device; at 144 DPI that is 66. A
             ' DeviceDpi of zero falls back to a scale of 1.
-            Dim scale As Single = If(Me.DeviceDpi > 0, Me.DeviceDpi, 96.0F) / 96.0F
+            Dim scale As Single = If(Me.CurrentAutoScaleDimensions.Width > 0, Me.CurrentAutoScaleDimensions.Width, 96.0F) / 96.0F
             rowHeight = CInt(44 * scale)
             moduleGrid.RowTemplate.Height = rowHeight
             ' Setting the minimum as well keeps rows from being shrunk below the scaled height.
@@ -82,17 +80,17 @@ Partial Friend NotInheritable Class MainForm
         AddHandler searchButton.Click, AddressOf OnSearchClick
         AddHandler browseButton.Click, AddressOf OnBrowseClick
         AddHandler applyButton.Click, AddressOf OnApplyClick
-        AddHandler disableAllButton.Click, AddressOf OnDisableAllClick
+        AddHandler importButton.Click, AddressOf OnDisableAllClick
         AddHandler exportButton.Click, AddressOf OnExportModulesClick
         AddHandler reloadButton.Click, AddressOf OnReloadClick
         AddHandler enableButton.Click, AddressOf OnEnableClick
         AddHandler updateButton.Click, AddressOf OnUpdateClick
         AddHandler disableButton.Click, AddressOf OnDisableClick
-        AddHandler autoStartCheck.CheckedChanged, AddressOf OnAutoStartChanged
+        AddHandler autoStartCheck.CheckedChanged, AddressOf OnAutoStartCheckedChanged
         AddHandler installButton.Click, AddressOf OnInstallClick
         AddHandler uninstallButton.Click, AddressOf OnUninstallClick
         AddHandler saveProfileButton.Click, AddressOf OnSaveProfileClick
-        AddHandler primaryActionButton.Click, AddressOf OnPrimaryActionClick
+        AddHandler openFolderButton.Click, AddressOf OnPrimaryActionClick
         ' checkButton starts the folder backup, repairButton the import, resetButton the support
         ' export and scanButton opens a website.
         AddHandler checkButton.Click, AddressOf OnBackupToFolderClick
@@ -174,7 +172,7 @@ Partial Friend NotInheritable Class MainForm
             ' Checked before touching controls, since a call can arrive after the form is closed.
             If Me.IsDisposed Then Return
             If Me.InvokeRequired Then
-                Me.BeginInvoke(New InvokeDelegate(Sub() SetBusyState(busy, text)))
+                Me.BeginInvoke(New MethodInvoker(Sub() SetBusyState(busy, text)))
                 Return
             End If
 
@@ -230,7 +228,7 @@ Partial Friend NotInheritable Class MainForm
     End Sub
     Private Sub OnImportClick(sender As Object, e As EventArgs)
         Try
-            Dim selected As IReadOnlyList(Of String) = FileSelector.us(Me.Handle, StringTable.tt(1110153161), True, _lastOpenDirectory)
+            Dim selected As IReadOnlyList(Of String) = ShellDialogHelper.CollectSelectedPaths(Me.Handle, StringTable.tt(1110153161), True, _lastOpenDirectory)
             If selected Is Nothing OrElse selected.Count = 0 Then Return
             ' Failing to remember the folder is ignored so it never stops the import.
             Try

@@ -15,18 +15,6 @@ Partial Friend NotInheritable Class MainForm
 
 #End Region
 
-#Region "Legacy Window Helpers"
-
-	<System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="SetForegroundWindow", SetLastError:=True)>
-	Private Shared Function SetForegroundWindow(ByVal FP_hWnd As IntPtr) As Boolean
-	End Function
-
-	<System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="ShowWindow", SetLastError:=True)>
-	Private Shared Function ShowWindow(ByVal FP_hWnd As IntPtr, ByVal FP_nCmdShow As Integer) As Boolean
-	End Function
-
-#End Region
-
 #Region "Dump Export"
 
 	Private Shared Sub WriteModuleReport(ByVal as_SW As StreamWriter, ByVal ay_Bro As I_Broker)
@@ -411,7 +399,7 @@ Partial Friend NotInheritable Class MainForm
 			' For a module already accepted by the legacy session, only a message is shown and
 			' activation does not start.
 			If M_LegacySession.f_isAccepted(lor_Mod.ModuleId) Then
-				MessageBox.Show(Me, String.Format(Localization.f_t(StringTable.GetString(1110159192), StringTable.GetString(1110173543), StringTable.GetString(1110173500)), lor_Mod.ModuleId.Replace(StringTable.GetString(1110173234), String.Empty)), Localization.f_t(StringTable.GetString(1110159192), StringTable.GetString(1110173218), StringTable.GetString(1110173432)), MessageBoxButtons.OK, MessageBoxIcon.Information)
+				MessageBox.Show(Me, String.Format(Localization.Translate(StringTable.GetString(1110159192), StringTable.GetString(1110173543), StringTable.GetString(1110173500)), lor_Mod.ModuleId.Replace(StringTable.GetString(1110173234), String.Empty)), Localization.Translate(StringTable.GetString(1110159192), StringTable.GetString(1110173218), StringTable.GetString(1110173432)), MessageBoxButtons.OK, MessageBoxIcon.Information)
 				Exit Sub
 			End If
 
@@ -422,7 +410,7 @@ Partial Friend NotInheritable Class MainForm
 				If lo_Cb IsNot Nothing Then
 					lo_Cb(lor_Mod.ModuleId, True)
 				Else
-					MessageBox.Show(Me, String.Format(Localization.f_t(StringTable.GetString(1110159192), StringTable.GetString(1110173351), StringTable.GetString(1110173044)), lor_Mod.ModuleId.Replace(StringTable.GetString(1110173234), String.Empty)), Localization.f_t(StringTable.GetString(1110159192), StringTable.GetString(1110173121), StringTable.GetString(1110173079)), MessageBoxButtons.OK, MessageBoxIcon.Information)
+					MessageBox.Show(Me, String.Format(Localization.Translate(StringTable.GetString(1110159192), StringTable.GetString(1110173351), StringTable.GetString(1110173044)), lor_Mod.ModuleId.Replace(StringTable.GetString(1110173234), String.Empty)), Localization.Translate(StringTable.GetString(1110159192), StringTable.GetString(1110173121), StringTable.GetString(1110173079)), MessageBoxButtons.OK, MessageBoxIcon.Information)
 				End If
 			Catch ex As Exception
 				FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format(StringTable.GetString(1110172760), lor_Mod.ModuleId, ex.Message))

@@ -7,14 +7,6 @@ Imports SolnoFen.Global
 Partial Friend NotInheritable Class MainForm
     Inherits Form
 
-    <DllImport("user32.dll", EntryPoint:="SetForegroundWindow", SetLastError:=True)>
-    Private Shared Function SetForegroundWindow(hWnd As IntPtr) As Boolean
-    End Function
-
-    <DllImport("user32.dll", EntryPoint:="ShowWindow", SetLastError:=True)>
-    Private Shared Function ShowWindow(hWnd As IntPtr, nCmdShow As Integer) As Boolean
-    End Function
-
     '--------------------------------------------------------------------------------------------------------------------
 
     Private Sub RefreshModules()
@@ -326,9 +318,9 @@ Partial Friend NotInheritable Class MainForm
                                 dgCbx.Style.ForeColor = Nothing
                                 '** A deferred row that the legacy session has accepted gets its own tooltip.
                                 If M_LegacySession.f_isAccepted(mrSev.ModuleId) Then
-                                    dgCbx.ToolTipText = Localization.f_t(cc_LblEnvironFile, cc_LblEnvironEnableCellAcceptedTooltip, cc_LblEnvironEnableCellAcceptedFixedResource)
+                                    dgCbx.ToolTipText = Localization.Translate(cc_LblEnvironFile, cc_LblEnvironEnableCellAcceptedTooltip, cc_LblEnvironEnableCellAcceptedFixedResource)
                                 Else
-                                    dgCbx.ToolTipText = Localization.f_t(cc_LblEnvironFile, cc_LblEnvironEnableCellDeferredTooltip, cc_LblEnvironEnableCellDeferredTemplate)
+                                    dgCbx.ToolTipText = Localization.Translate(cc_LblEnvironFile, cc_LblEnvironEnableCellDeferredTooltip, cc_LblEnvironEnableCellDeferredTemplate)
                                 End If
                             Else
                                 dgCbx.ReadOnly = False
@@ -338,12 +330,12 @@ Partial Friend NotInheritable Class MainForm
                                 ' shown as the fallback reason constant, so the placeholder is
                                 ' never left empty.
                                 If mrSev.LoadBlocked Then
-                                    dgCbx.ToolTipText = Localization.f_t(cc_LblEnvironFile, cc_LblEnvironEnableCellLoadBlockedTooltip, cc_LblEnvironEnableCellLoadBlockedTemplate).Replace( _
+                                    dgCbx.ToolTipText = Localization.Translate(cc_LblEnvironFile, cc_LblEnvironEnableCellLoadBlockedTooltip, cc_LblEnvironEnableCellLoadBlockedTemplate).Replace( _
                                           cc_Placeholder_Reason, If(FileAndHashHelpers.IsBlank(mrSev.LoadReason), cc_LblEnvironEnableCellLoadBlockedReasonFallback, mrSev.LoadReason))
                                 ElseIf mrSev.Enabled Then
-                                    dgCbx.ToolTipText = Localization.f_t(cc_LblEnvironFile, cc_LblEnvironEnableCellEnabledTooltip, cc_LblEnvironEnableCellEnabledResource)
+                                    dgCbx.ToolTipText = Localization.Translate(cc_LblEnvironFile, cc_LblEnvironEnableCellEnabledTooltip, cc_LblEnvironEnableCellEnabledResource)
                                 Else
-                                    dgCbx.ToolTipText = Localization.f_t(cc_LblEnvironFile, cc_LblEnvironEnableCellDisabledTooltip, cc_LblEnvironEnableCellDisabledResource)
+                                    dgCbx.ToolTipText = Localization.Translate(cc_LblEnvironFile, cc_LblEnvironEnableCellDisabledTooltip, cc_LblEnvironEnableCellDisabledResource)
                                 End If
                             End If
                         End If
@@ -389,7 +381,7 @@ Partial Friend NotInheritable Class MainForm
         If moduleGrid IsNot Nothing Then
 
             ' A DeviceDpi of 0 is treated as 96, which gives a scale of 1.0.
-            Dim _fDpi As Single = If(Me.DeviceDpi > 0, Me.DeviceDpi, 96.0F)
+            Dim _fDpi As Single = If(Me.CurrentAutoScaleDimensions.Width > 0, Me.CurrentAutoScaleDimensions.Width, 96.0F)
             _dDPI_Scale = _fDpi / 96.0F
             ' CInt rounds half to even. At 120 DPI the scale is 1.25, so 44 becomes 55, 28 becomes
             ' 35, and 90 becomes 112.5, which rounds to 112. At 144 DPI the scale is 1.5, so 44
@@ -482,7 +474,7 @@ Partial Friend NotInheritable Class MainForm
                 moduleGrid.Columns(cc_LblEnvironToggleEnable).AutoSizeMode = DataGridViewAutoSizeColumnMode.ColumnHeader
                 moduleGrid.Columns(cc_LblEnvironToggleEnable).MinimumWidth = fScale(70)
                 moduleGrid.Columns(cc_LblEnvironToggleEnable).Resizable = DataGridViewTriState.False
-                moduleGrid.Columns(cc_LblEnvironToggleEnable).ToolTipText = Localization.f_t(cc_LblEnvironFile, cc_LblEnvironToggleEnableTooltip, cc_LblEnvironToggleEnableTooltipResource)
+                moduleGrid.Columns(cc_LblEnvironToggleEnable).ToolTipText = Localization.Translate(cc_LblEnvironFile, cc_LblEnvironToggleEnableTooltip, cc_LblEnvironToggleEnableTooltipResource)
             End If
 
             '** Environmentmodule key width
@@ -504,7 +496,7 @@ Partial Friend NotInheritable Class MainForm
                     ' including the empty icon header. An empty or missing translation keeps the
                     ' earlier text, and each column is tried on its own so one failed lookup does
                     ' not stop the rest.
-                    Dim sDataGrid_ As String = Localization.f_t(cc_LblEnvironFile, "DataGridColumnName_" & dgoColumn_.Name, Nothing)
+                    Dim sDataGrid_ As String = Localization.Translate(cc_LblEnvironFile, "DataGridColumnName_" & dgoColumn_.Name, Nothing)
                     If Not String.IsNullOrEmpty(sDataGrid_) Then dgoColumn_.HeaderText = sDataGrid_
                 Catch
                 End Try
@@ -514,8 +506,8 @@ Partial Friend NotInheritable Class MainForm
 
     End Sub
 
-    Protected Overrides Sub OnDpiChanged(e As DpiChangedEventArgs)
-        MyBase.OnDpiChanged(e)
+    Protected Overrides Sub OnFontChanged(e As EventArgs)
+        MyBase.OnFontChanged(e)
         Try
             ' Re-applies the scaled widths and heights for the new DPI. Exceptions are swallowed
             ' so a DPI change never fails the window.

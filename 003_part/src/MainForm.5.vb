@@ -7,14 +7,6 @@ Imports System.Runtime.InteropServices
 Partial Friend NotInheritable Class MainForm
 	Inherits Form
 
-	<DllImport("user32.dll", EntryPoint:="SetForegroundWindow", SetLastError:=True)>
-	Private Shared Function SetForegroundWindow(ByVal hWnd As IntPtr) As Boolean
-	End Function
-
-	<DllImport("user32.dll", EntryPoint:="ShowWindow", SetLastError:=True)>
-	Private Shared Function ShowWindow(ByVal hWnd As IntPtr, ByVal nCmdShow As Integer) As Boolean
-	End Function
-
 	Friend Shared Function LoadImageResource(ByVal Project As String) As Image
 		'Verifica se o módulo é carregada como Assembly
 		Try
@@ -548,7 +540,7 @@ Partial Friend NotInheritable Class MainForm
 				fillColor = Color.FromArgb(150, 156, 164)
 			End If
 
-			Dim dpiScale As Single = If(Me.DeviceDpi > 0, Me.DeviceDpi, 96.0F) / 96.0F
+			Dim dpiScale As Single = If(Me.CurrentAutoScaleDimensions.Width > 0, Me.CurrentAutoScaleDimensions.Width, 96.0F) / 96.0F
 			' 20 pixels at 96 DPI, e.g. 30 at 144 DPI.
 			Dim indicatorSize As Integer = CInt(20.0F * dpiScale)
 			Dim centerX As Integer = e.CellBounds.Left + (e.CellBounds.Width - indicatorSize) \ 2

@@ -1,14 +1,6 @@
 Partial Friend NotInheritable Class MainForm
     Inherits Form
 
-    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="SetForegroundWindow", SetLastError:=True)>
-    Private Shared Function SetForegroundWindow(hWnd As IntPtr) As Boolean
-    End Function
-
-    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="ShowWindow", SetLastError:=True)>
-    Private Shared Function ShowWindow(hWnd As IntPtr, nCmdShow As Integer) As Boolean
-    End Function
-
     ' ============================================================
     '  REFRESH UI FROM SELECTED MODULE
     ' ============================================================
@@ -28,7 +20,7 @@ Partial Friend NotInheritable Class MainForm
                 retryLabel.Text = StringTable.Lookup(1110148190) : retryLabel.ForeColor = System.Drawing.Color.FromArgb(120, 120, 120)
                 authorLabel.Text = StringTable.Lookup(1110148190)
                 dateLabel.Text = StringTable.Lookup(1110148190)
-                capsLabel.Text = StringTable.Lookup(1110148190)
+                pathValueLabel.Text = StringTable.Lookup(1110148190)
                 countLabel.Text = StringTable.Lookup(1110148190)
                 supportLink.Text = StringTable.Lookup(1110148190)
                 detailsPathBox.Text = String.Empty
@@ -47,7 +39,7 @@ Partial Friend NotInheritable Class MainForm
             ' A blocked load overrides the access text, colour and reason set above. Without a
             ' LoadReason, a fixed fallback text is used.
             If module_row.LoadBlocked Then
-                retryLabel.Text = Localization.f_t(StringTable.Lookup(1110159192), StringTable.Lookup(1110177709), StringTable.Lookup(1110177356))
+                retryLabel.Text = Localization.Translate(StringTable.Lookup(1110159192), StringTable.Lookup(1110177709), StringTable.Lookup(1110177356))
                 retryLabel.ForeColor = System.Drawing.Color.FromArgb(200, 56, 48)
                 reason_text = If(FileAndHashHelpers.IsBlank(module_row.LoadReason), StringTable.Lookup(1110179424), module_row.LoadReason)
             End If
@@ -74,7 +66,7 @@ Partial Friend NotInheritable Class MainForm
             helpLink.Visible = (module_row.State <> SolnoFen.Global.E_Access.Trial) AndAlso Not IsActivationPending(module_row) AndAlso
                          (has_stored_key OrElse has_candidates)
             dateLabel.Text = DescribeExpiry(effective_state, module_row.Plan, module_row.Trial)
-            capsLabel.Text = If(module_row.Caps Is Nothing OrElse module_row.Caps.Count = 0,
+            pathValueLabel.Text = If(module_row.Caps Is Nothing OrElse module_row.Caps.Count = 0,
                         StringTable.Lookup(1110148190), String.Join(StringTable.Lookup(1110156872), module_row.Caps))
 
             ' This step has its own Try so a failing version lookup only blanks countLabel and the
@@ -340,7 +332,7 @@ Partial Friend NotInheritable Class MainForm
         Catch
         End Try
         Try
-            Return If(RuntimeMode.IsHosted(), StringTable.Lookup(1110176732), StringTable.Lookup(1110176727))
+            Return If(IsHostProcess(), StringTable.Lookup(1110176732), StringTable.Lookup(1110176727))
         Catch
             Return StringTable.Lookup(1110149856)
         End Try

@@ -73,14 +73,6 @@ Partial Friend NotInheritable Class MainForm
    Private _isInitialized As Boolean = False
    Private _allowAutoStart As Boolean = True
 
-   <DllImport("user32.dll", EntryPoint:="SetForegroundWindow", SetLastError:=True)>
-   Private Shared Function SetForegroundWindow(ByVal hWnd As IntPtr) As Boolean
-   End Function
-
-   <DllImport("user32.dll", EntryPoint:="ShowWindow", SetLastError:=True)>
-   Private Shared Function ShowWindow(ByVal hWnd As IntPtr, ByVal nCmdShow As Integer) As Boolean
-   End Function
-
    Private Shared ReadOnly _pidFilePath As String = QuaneRia.oGF.f_Path_Combine(New String() {QuaneRia.oGF.f_Path_GetTempPath(), StringTable.tt(1110149267)})
    Private Shared _lastOpenDirectory As String = String.Empty
    Private Shared ReadOnly _imageCache As New Dictionary(Of String, Image)(StringComparer.OrdinalIgnoreCase)

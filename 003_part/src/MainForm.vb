@@ -289,7 +289,7 @@ Partial Friend NotInheritable Class MainForm
         Try
             ' Posted to the message queue, so it runs after the current event has finished
             ' changing the selection.
-            BeginInvoke(New InvokeDelegate(Sub()
+            BeginInvoke(New MethodInvoker(Sub()
                                                Try
                                                    profileNameBox.SelectionLength = 0
                                                    profileNameBox.SelectionStart = profileNameBox.Text.Length
@@ -644,7 +644,7 @@ Partial Friend NotInheritable Class MainForm
                 Return
             End If
             Dim iconSize As Integer
-            Dim dpi As Integer = Me.DeviceDpi
+            Dim dpi As Integer = Me.CurrentAutoScaleDimensions.Width
             ' At 96 dpi the icon is 16 px; at 144 dpi it is 24 px.
             iconSize = CInt(16.0 * dpi / 96.0)
             Dim canvasHeight As Integer

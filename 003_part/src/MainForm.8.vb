@@ -1,0 +1,207 @@
+Imports SolnoFen.Engine
+Imports SolnoFen.Global
+
+Partial Friend NotInheritable Class MainForm
+    Inherits Form
+
+    ' Columns of the modules grid: the ModuleRow properties they are bound to.
+    Private Const _VERSION_COLUMN_NAME As String = "Version"
+    Private Const _BRANCH_COLUMN_NAME As String = _VERSION_COLUMN_NAME
+    Private Const _ENABLED_COLUMN_NAME As String = "Enabled"
+    Private Const cc_ColSort As String = "Selected"
+    Private Const cc_ColState As String = "Status"
+    Private Const cc_LblEnvironEnableCheck As String = "AutoUpdate"
+    Private Const cc_LblEnvironicon As String = "Icon"
+    Private Const cc_LblEnvironModuleId As String = "ModuleId"
+    Private Const cc_LblEnvironForceVersionCheck As String = "ForceVersion"
+    Private Const cc_LblEnvironVersionCombo As String = _VERSION_COLUMN_NAME
+    Private Const cc_LblEnvironToggleEnable As String = _ENABLED_COLUMN_NAME
+    Private Const cc_LblEnvironLicenseKey As String = "LicenseKey"
+
+    ' Texts: the module's translation file, then each key with its English fallback.
+    Private Shared ReadOnly cc_LblEnvironFile As String = StringTable.Lookup(1110159192)
+    Private Const cc_LblEnvironOrder As String = "#"
+    Private Const cc_LblEnvironToggleEnableTooltip As String = "ToggleEnableTooltip"
+    Private Const cc_LblEnvironToggleEnableTooltipResource As String = "Load this module in the CAD program"
+    Private Const cc_LblEnvironEnableCellEnabledTooltip As String = "EnableCellEnabledTooltip"
+    Private Const cc_LblEnvironEnableCellEnabledResource As String = "Enabled: the module loads with the CAD program"
+    Private Const cc_LblEnvironEnableCellDisabledTooltip As String = "EnableCellDisabledTooltip"
+    Private Const cc_LblEnvironEnableCellDisabledResource As String = "Disabled: the module does not load"
+    Private Const cc_LblEnvironEnableCellDeferredTooltip As String = "EnableCellDeferredTooltip"
+    Private Const cc_LblEnvironEnableCellDeferredTemplate As String = "Deferred while its older add-in is loaded"
+    Private Const cc_LblEnvironEnableCellAcceptedTooltip As String = "EnableCellAcceptedTooltip"
+    Private Const cc_LblEnvironEnableCellAcceptedFixedResource As String = "Switch accepted: restart the CAD program"
+    Private Const cc_LblEnvironEnableCellLoadBlockedTooltip As String = "EnableCellLoadBlockedTooltip"
+    Private Const cc_Placeholder_Reason As String = "{reason}"
+    Private Const cc_LblEnvironEnableCellLoadBlockedTemplate As String = "Not loaded: " & cc_Placeholder_Reason
+    Private Const cc_LblEnvironEnableCellLoadBlockedReasonFallback As String = "refused by the host"
+    Private Const cc_LblLicenseAccessStateNotAuthorized As String = "Not authorized"
+    Private Const cc_LblLicenseAccessStateAuthorized As String = "Authorized"
+    Private Const cc_LblLicenseAccessStateUnmanaged As String = "Unmanaged"
+    Private Const cc_LblLicenseAccessStateSponsored As String = "Sponsored"
+    Private Const _BRANCH_CANARY As String = "canary"
+    Private Const _BRANCH_CANARY_LABEL As String = "Canary"
+
+    ' The host's load state of a module that may load (CanLoadModule).
+    Private Const cc_Ok As String = "Success"
+
+    ' Module folder layout: <module>\<build folder>\<version folder>\<module>.dll.
+    Private Const cc_FoldName As String = "build.net"
+    Private Const cc_FoldNameLeg As String = "build.netframework"
+    Private Const cc_FileDLL As String = ".dll"
+
+    Private _inputsLocked As Boolean
+
+    Private Sub SetInputsLocked(locked As Boolean)
+        _inputsLocked = locked
+        gridGroup.Enabled = Not locked
+        detailsGroup.Enabled = Not locked
+        optionsGroup.Enabled = Not locked
+    End Sub
+
+    Private Sub SetLoading(loading As Boolean)
+        SetInputsLocked(loading)
+    End Sub
+
+    Private Function IsActivationPending(row As ModuleRow) As Boolean
+        Return _inputsLocked
+    End Function
+
+    Private Sub RequestClose()
+        Close()
+    End Sub
+
+    ' Writes every row's settings and makes them the saved state; notify asks the host to re-read them.
+    Private Sub SaveChanges(notify As Boolean)
+        If _moduleRows Is Nothing Then Return
+        For Each row As ModuleRow In _moduleRows
+            Dim s As C_Settings = M_Settings.f_get(row.ModuleId)
+            s.Enabled = row.Enabled
+            s.AutoUpdate = row.AutoUpdate
+            s.AutoSignIn = row.AutoSignIn
+            s.ForceVersion = row.ForceVersion
+            s.PinnedVersion = If(row.ForceVersion, row.Version, String.Empty)
+            s.LicenseKey = If(row.LicenseKey, String.Empty).Trim()
+            M_Settings.s_write(row.ModuleId, s)
+            row.WasEnabled = row.Enabled
+            row.WasAutoUpdate = row.AutoUpdate
+            row.WasAutoSignIn = row.AutoSignIn
+            row.WasForceVersion = row.ForceVersion
+            row.WasKey = s.LicenseKey
+            row.WasVersion = row.Version
+        Next
+        If notify Then ReloadModuleStates(True)
+    End Sub
+
+    ' Asks the host to recompute the modules' access from their settings.
+    Private Sub ReloadModuleStates(wait As Boolean)
+        TryCast(_broker?.Resolve(StringTable.Lookup(1110176800)), Action)?.Invoke()
+    End Sub
+
+    Private Sub LoadModule(name As String)
+        TryCast(_broker?.Resolve(StringTable.GetString(1110150005)), Func(Of String, Integer))?.Invoke(name)
+    End Sub
+
+    Private Sub RefreshCatalog()
+        If _fallbackDescriptions.Count > 0 Then RefreshDetails()
+    End Sub
+
+    Private Sub RunDeferredChecks(force As Boolean)
+    End Sub
+
+    Private Sub UpdateDescription(row As ModuleRow)
+        supportLink.Text = GetModuleDescription(row)
+    End Sub
+
+    Private Sub UpdateActionButtons()
+        Dim hasRow As Boolean = GetSelectedModule() IsNot Nothing
+        For Each b As Button In {enableButton, disableButton, uninstallButton}
+            b.Enabled = hasRow
+        Next
+    End Sub
+
+    Private Sub ReapplyCurrentLanguage()
+    End Sub
+
+    Private Sub SelectModuleRow(moduleId As String)
+        For Each r As DataGridViewRow In moduleGrid.Rows
+            If String.Equals(TryCast(r.DataBoundItem, ModuleRow)?.ModuleId, moduleId, StringComparison.OrdinalIgnoreCase) Then moduleGrid.CurrentCell = r.Cells(0)
+        Next
+    End Sub
+
+    Private Sub NotifyModuleStarted(moduleId As String)
+        progressLabel.Text = moduleId
+    End Sub
+
+    Private Shared Function DescribeTrialReason(reason As String) As String
+        Return If(reason, String.Empty)
+    End Function
+
+    Private Sub ShowTrialResults(results As List(Of C_TrialResult))
+        MessageBox.Show(Me, String.Join(Environment.NewLine, results.Select(Function(r) r.ModuleId & ": " & If(r.Ok, cc_Ok, DescribeTrialReason(r.Reason)))))
+    End Sub
+
+    Private Sub OnAutoStartCheckedChanged(sender As Object, e As EventArgs)
+        Dim row As ModuleRow = GetSelectedModule()
+        If row IsNot Nothing Then row.AutoSignIn = autoStartCheck.Checked
+    End Sub
+
+    Private Sub OnSupportLinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs)
+    End Sub
+
+    Private Sub OnSearchClick(sender As Object, e As EventArgs)
+    End Sub
+
+    Private Sub OnBrowseClick(sender As Object, e As EventArgs)
+    End Sub
+
+    Private Sub OnApplyClick(sender As Object, e As EventArgs)
+    End Sub
+
+    Private Sub OnDisableAllClick(sender As Object, e As EventArgs)
+    End Sub
+
+    Private Sub OnExportModulesClick(sender As Object, e As EventArgs)
+    End Sub
+
+    Private Sub OnReloadClick(sender As Object, e As EventArgs)
+    End Sub
+
+    Private Sub OnEnableClick(sender As Object, e As EventArgs)
+    End Sub
+
+    Private Sub OnUpdateClick(sender As Object, e As EventArgs)
+    End Sub
+
+    Private Sub OnDisableClick(sender As Object, e As EventArgs)
+    End Sub
+
+    Private Sub OnInstallClick(sender As Object, e As EventArgs)
+    End Sub
+
+    Private Sub OnUninstallClick(sender As Object, e As EventArgs)
+    End Sub
+
+    Private Sub OnSaveProfileClick(sender As Object, e As EventArgs)
+    End Sub
+
+    Friend NotInheritable Class CatalogDescriptionUpdater
+        Public State As CatalogLoadState
+        Public Descriptions As Dictionary(Of String, String)
+
+        Public Sub New(other As CatalogDescriptionUpdater)
+            If other IsNot Nothing Then Descriptions = other.Descriptions
+        End Sub
+
+        ' Runs on the UI thread: the catalogue descriptions become the details' fallback texts.
+        Friend Sub ApplyDescriptions()
+            State.Owner._fallbackDescriptions = Descriptions
+            State.Owner.RefreshDetails()
+        End Sub
+    End Class
+
+    Partial Friend Class ModuleRow
+        Friend Property PinnedLicenseKey As String
+    End Class
+
+End Class
