@@ -6,6 +6,7 @@ Namespace Global.SolnoFen.Global
 Friend NotInheritable Class ProductInfo
     Friend Const Label As String = "SolnoFen"
     Friend Const Maker As String = "DormeDex Engineering"
+    Friend Const Company As String = Maker
     Friend Const RelayHost As String = "dormedex.example"
     Friend Shared ReadOnly RelayPath As String = RelayLocation()
     Friend Const Codename As String = "Genesis"

@@ -1,0 +1,4 @@
+Public Class C_Trial
+    Public Property Active As Boolean
+    Public Property DaysLeft As Integer
+End Class
