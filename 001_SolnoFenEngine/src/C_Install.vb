@@ -397,7 +397,7 @@ Friend Class C_Install
         Try
             ' The list is taken up front. A nested match inside a folder already deleted fails
             ' quietly.
-            For Each dir In IO.Directory.GetDirectories(folder, "*.pending.*", IO.SearchOption.AllDirectories)
+            For Each dir As String In IO.Directory.GetDirectories(folder, "*.pending.*", IO.SearchOption.AllDirectories)
                 Try
                     IO.Directory.Delete(dir, True)
                     s_log(E_Level.Information, $"sweep: {IO.Path.GetFileName(dir)}")

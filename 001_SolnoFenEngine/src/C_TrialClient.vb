@@ -10,6 +10,9 @@ Friend Class C_TrialClient
 
     Private ReadOnly m_pack As C_Pack
     Private ReadOnly m_courier As C_Courier
+    ' The signed envelope's fields, as in the offline licence wire.
+    Private Const Body_Field As String = "d"
+    Private Const Sig_Field As String = "s"
 
     Friend Sub New(pack As C_Pack, courier As C_Courier)
         m_pack = pack

@@ -1,0 +1,11 @@
+Namespace Global.SolnoFen.Global
+    ''' <summary>
+    ''' Resolver of the hidden strings that this assembly compiles (ProductInfo): it answers the
+    ''' id's own decimal text.
+    ''' </summary>
+    Friend Module StringLookup
+        Friend Function eh(id As Integer) As String
+            Return id.ToString(Globalization.CultureInfo.InvariantCulture)
+        End Function
+    End Module
+End Namespace
