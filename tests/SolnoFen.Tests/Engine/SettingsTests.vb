@@ -1,0 +1,21 @@
+Imports System.IO
+Imports SolnoFen.Engine
+Imports Xunit
+
+Public Class SettingsTests
+
+    <Fact>
+    Public Sub ModuleSettingsAreWrittenAndReadBack()
+        EngineHome.s_fresh()
+        Assert.True(M_Settings.f_get("modA").Enabled)
+        M_Settings.s_write("modA", New C_Settings With {.LicenseKey = "K-1", .AutoUpdate = False, .TrialOverride = True})
+
+        Dim back As C_Settings = M_Settings.f_get("modA")
+        Assert.Equal("K-1", back.LicenseKey)
+        Assert.False(back.AutoUpdate)
+        Assert.True(back.TrialOverride)
+        Assert.DoesNotContain("TrialOverride", File.ReadAllText(Path.Combine(SolnoFen.Global.LorlatoLib.f_settingsPath("modA"), "settings.json")))
+        Assert.Equal({"modA"}, M_Settings.f_moduleIds())
+    End Sub
+
+End Class
