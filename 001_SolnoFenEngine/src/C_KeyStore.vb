@@ -21,7 +21,7 @@ Friend Class C_KeyStore
     ' Concrete Dictionary (bukan interface IDictionary) supaya serializer
     ' bisa instantiate via default ctor; Keys diisi dict kosong di ctor,
     ' key dibanding case-insensitive.
-    <JsonPropertyName("keys")>
+    <JsonPropertyName("keys"), JsonObjectCreationHandling(JsonObjectCreationHandling.Populate)>
     Public Property Keys As Dictionary(Of String, C_KeyOptions)
 
 End Class

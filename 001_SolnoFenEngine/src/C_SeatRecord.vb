@@ -9,6 +9,6 @@ Friend Class C_SeatRecord
     ''' Both dictionaries start with case-insensitive keys, so names differing only in case share
     ''' one entry.
     ''' </summary>
-    <JsonPropertyName("modules")> Public Property Modules As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
-    <JsonPropertyName("trialOverride")> Public Property TrialOverride As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
+    <JsonPropertyName("modules"), JsonObjectCreationHandling(JsonObjectCreationHandling.Populate)> Public Property Modules As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
+    <JsonPropertyName("trialOverride"), JsonObjectCreationHandling(JsonObjectCreationHandling.Populate)> Public Property TrialOverride As New Dictionary(Of String, Boolean)(StringComparer.OrdinalIgnoreCase)
 End Class

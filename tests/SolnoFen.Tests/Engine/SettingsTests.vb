@@ -18,4 +18,12 @@ Public Class SettingsTests
         Assert.Equal({"modA"}, M_Settings.f_moduleIds())
     End Sub
 
+    <Fact>
+    Public Sub LoadedSeatAndKeyRecordsKeepCaseInsensitiveKeys()
+        Dim seat = SolnoFen.Global.LorlatoLib.f_parse(Of C_SeatRecord)("{""modules"":{""ModA"":true},""trialOverride"":{""ModA"":true}}")
+        Assert.True(seat.Modules("moda") AndAlso seat.TrialOverride("MODA"))
+        Dim keys = SolnoFen.Global.LorlatoLib.f_parse(Of C_KeyStore)("{""keys"":{""K-A"":{""autoSignIn"":true}}}")
+        Assert.True(keys.Keys("k-a").AutoSignIn)
+    End Sub
+
 End Class
