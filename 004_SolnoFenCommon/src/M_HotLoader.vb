@@ -673,7 +673,7 @@ Friend Module M_HotLoader
 
     Private Sub s_purgeShadowRoot(ByVal rootPath As String)
         Try
-            For Each dir In Directory.GetDirectories(rootPath)
+            For Each dir As String In Directory.GetDirectories(rootPath)
                 Try
                     Directory.Delete(dir, True)
                 Catch
