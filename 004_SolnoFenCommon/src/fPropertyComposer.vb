@@ -347,10 +347,10 @@ Public Class fPropertyComposer
         Select Case CType([Enum].Parse(GetType(GF.Enum_PropertySource), Me.cmbType.Text), GF.Enum_PropertySource)
 
             Case GF.Enum_PropertySource.iProperty
-                Return Me.oAllProperties.Select(Function(x) x.Iproperty_Type_List_ToProp).Distinct.ToList
+                Return Me.oAllProperties.Select(Function(x) x.PropSetName).Distinct.ToList
 
             Case GF.Enum_PropertySource.Parameter
-                Return Me.oAllProperties.Select(Function(x) x.Parameter_ParameterSet_Value).Distinct.ToList
+                Return Me.oAllProperties.Select(Function(x) x.ParameterTypeDisplayName).Distinct.ToList
 
         End Select
 
@@ -374,19 +374,19 @@ Public Class fPropertyComposer
 
             Case GF.Enum_PropertySource.iProperty
                 'Filter according to the selected item in cmbPropertySet, which is the iProperty ToProp
-                oReturn = Me.oAllProperties.Where(Function(x) x.Iproperty_Type_List_ToProp = Me.cmbPropertySet.Text).ToList
+                oReturn = Me.oAllProperties.Where(Function(x) x.PropSetName = Me.cmbPropertySet.Text).ToList
 
             Case GF.Enum_PropertySource.Parameter
 
                 'Filter the oallproperties
                 'Filter according to the selected item in cmbPropertySet, which is the parameter parametersetname
-                oReturn = Me.oAllProperties.Where(Function(x) x.Parameter_ParameterSet_Value = Me.cmbPropertySet.Text).Distinct.ToList
+                oReturn = Me.oAllProperties.Where(Function(x) x.ParameterTypeDisplayName = Me.cmbPropertySet.Text).Distinct.ToList
 
             ' BOM is filtered only by the descriptor's source, not by cmbPropertySet.
             Case GF.Enum_PropertySource.BOM
 
                 'Filter according to the property source of the descriptor
-                oReturn = Me.oAllProperties.Where(Function(x) x.Descriptor.PropertySource = oCmbListType).ToList
+                oReturn = Me.oAllProperties.Where(Function(x) x.Enum_PropertySource = oCmbListType).ToList
 
         End Select
 
@@ -421,7 +421,7 @@ Public Class fPropertyComposer
         Me.p_UpdateProperty()
 
         ' set on iproperty, 
-        Me.cmbPropertySet.Text = oGF.f_PropertySetNameAndIName(GF.Enum_PropertySource_PropertyName.iProperty_Name)(0)
+        Me.cmbPropertySet.Text = oGF.f_PropertySetNameAndIName(4)(0)
 
         'Disable Add custom property
         Me.chkAddCustom.Checked = False

@@ -9,6 +9,9 @@ Imports System.Drawing
 Friend Class C_PIC_IPictureDisp_AxHost
   Inherits AxHost
 
+  ''' <summary>CLSID of OLE's standard picture object.</summary>
+  Private Const GUIDStdPicture As String = "{0BE35204-8F91-11CE-9DE3-00AA004BB851}"
+
 #Region " Allgemein "
 
   Public Sub New()

@@ -61,10 +61,10 @@ Partial Friend Module Localizer
             Next
 
             ' DataSource replaces any earlier items. The members are set first so the first
-            ' display already uses Label.
+            ' display already uses Display.
             cmb.BeginUpdate()
             Try
-                cmb.DisplayMember = NameOf(C_LocItem.Label)
+                cmb.DisplayMember = NameOf(C_LocItem.Display)
                 cmb.ValueMember = NameOf(C_LocItem.Key)
                 cmb.DataSource = tmpItems
             Finally

@@ -7,6 +7,15 @@ Friend Module QuaneRia
     Friend g_inventorApplication As Inventor.Application
     Friend GuiFactory As InventorHelpers = New InventorHelpers
 
+    ''' <summary>
+    ''' The name the other parts call GuiFactory by: one instance under both names.
+    ''' </summary>
+    Friend ReadOnly Property oGF As InventorHelpers
+        Get
+            Return GuiFactory
+        End Get
+    End Property
+
     'add-in GUIDs
     Friend g_addInClientId As String = "{A646FED5-2CC0-41FC-BD6D-192012D73736}" 'default value
 
