@@ -23,6 +23,11 @@ Namespace Global.Inventor
             Items.Add(item)
             Return item
         End Function
+        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Object
+            Get
+                Return ItemAt(a0)
+            End Get
+        End Property
         Protected Function ItemAt(index As Object) As Object
             If TypeOf index Is String Then
                 For Each o In Items
@@ -42,6 +47,7 @@ Namespace Global.Inventor
     Public Class _Document
     End Class
     Public Class AngularGeneralDimension
+        Inherits GeneralDimension
     End Class
     Public Class Application
         Public Property ActiveAppearanceLibrary As [AssetLibrary]
@@ -123,13 +129,12 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property DocumentType As [DocumentTypeEnum]
-        Public Function PropertySets(Optional a0 As Object = Nothing) As [PropertySets]
-            Return Nothing
-        End Function
+        Public Property PropertySets As [PropertySets] = New PropertySets
         Public Property ReferencedDocumentDescriptors As [DocumentDescriptorsEnumerator] = New DocumentDescriptorsEnumerator
         Public Property ReferencedFileDescriptors As Object
     End Class
     Public Class ApprenticeServerDrawingDocument
+        Inherits ApprenticeServerDocument
         Public Property Sheets As [Sheets] = New Sheets
     End Class
     Public Class Arc2d
@@ -138,12 +143,11 @@ Namespace Global.Inventor
     Public Class Arc3d
     End Class
     Public Class AssemblyComponentDefinition
+        Inherits ComponentDefinition
         Public Property BOM As [BOM]
         Public Property Constraints As [AssemblyConstraints] = New AssemblyConstraints
-        Public Property Document As [Document]
         Public Property Features As [PartFeatures] = New PartFeatures
         Public Property OccurrencePatterns As [OccurrencePatterns] = New OccurrencePatterns
-        Public Property Occurrences As [ComponentOccurrences] = New ComponentOccurrences
         Public Property Parent As Object
     End Class
     Public Class AssemblyConstraint
@@ -151,7 +155,7 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property DriveSettings As [DriveSettings]
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property OccurrenceOne As [ComponentOccurrence]
         Public Property OccurrenceTwo As [ComponentOccurrence]
         Public Property Suppressed As Boolean
@@ -161,13 +165,8 @@ Namespace Global.Inventor
         Inherits ItemList
     End Class
     Public Class AssemblyDocument
-        Public Property AllReferencedDocuments As [DocumentsEnumerator] = New DocumentsEnumerator
+        Inherits Document
         Public Property DesignViewInfo As String
-        Public Property DisplayName As String
-        Public Property FullDocumentName As String
-        Public Function Update() As Object
-            Return Nothing
-        End Function
     End Class
     Public Class Asset
     End Class
@@ -187,19 +186,19 @@ Namespace Global.Inventor
         Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As [Attribute]
             Return Store(New Attribute)
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Attribute]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Attribute]
             Get
                 Return ItemAt(a0)
             End Get
         End Property
-        Public Property [Name] As String
+        Public Property Name As String
     End Class
     Public Class AttributeSets
         Inherits ItemList
         Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [AttributeSet]
             Return Store(New AttributeSet)
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [AttributeSet]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [AttributeSet]
             Get
                 Return ItemAt(a0)
             End Get
@@ -224,14 +223,12 @@ Namespace Global.Inventor
     End Class
     Public Class Balloon
         Public Property Attached As Boolean
-        Public Function BalloonValueSets(Optional a0 As Object = Nothing) As [BalloonValueSets]
-            Return Nothing
-        End Function
+        Public Property BalloonValueSets As [BalloonValueSets] = New BalloonValueSets
         Public Function [Delete]() As Object
             Return Nothing
         End Function
         Public Property Leader As [Leader]
-        Public Property ParentView As [View]
+        Public Property ParentView As DrawingView
         Public Property PlacementDirection As [BalloonDirectionEnum]
         Public Property Position As [Point2d]
     End Class
@@ -259,7 +256,7 @@ Namespace Global.Inventor
         Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As [BalloonTip]
             Return Store(New BalloonTip)
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [BalloonTip]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [BalloonTip]
             Get
                 Return ItemAt(a0)
             End Get
@@ -280,7 +277,7 @@ Namespace Global.Inventor
         Public Function [Delete]() As Object
             Return Nothing
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [BalloonValueSet]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [BalloonValueSet]
             Get
                 Return ItemAt(a0)
             End Get
@@ -306,7 +303,7 @@ Namespace Global.Inventor
     End Class
     Public Class BendFeature
         Public Property Definition As Object
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property Suppressed As Boolean
     End Class
     Public Class BendFeatures
@@ -353,13 +350,9 @@ Namespace Global.Inventor
     End Enum
     Public Class BOMRow
         Public Property BOMStructure As [BOMStructureEnum]
-        Public Property ChildRows As [BOMRowsEnumerator] = New BOMRowsEnumerator
-        Public Function ComponentDefinitions(Optional a0 As Object = Nothing) As [ComponentDefinitionsEnumerator]
-            Return Nothing
-        End Function
-        Public Function ComponentOccurrences(Optional a0 As Object = Nothing) As [ComponentOccurrences]
-            Return Nothing
-        End Function
+        Public Property ChildRows As Object
+        Public Property ComponentDefinitions As [ComponentDefinitionsEnumerator] = New ComponentDefinitionsEnumerator
+        Public Property ComponentOccurrences As ComponentOccurrencesEnumerator = New ComponentOccurrencesEnumerator
         Public Property ItemNumber As String
         Public Property ItemQuantity As Object
         Public Property Parent As Object
@@ -368,7 +361,7 @@ Namespace Global.Inventor
     End Class
     Public Class BOMRowsEnumerator
         Inherits ItemList
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [BOMRow]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [BOMRow]
             Get
                 Return ItemAt(a0)
             End Get
@@ -382,7 +375,7 @@ Namespace Global.Inventor
         Public Function Export(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Object
             Return Nothing
         End Function
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property Parent As Object
         Public Function Renumber(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As Object
             Return Nothing
@@ -397,7 +390,7 @@ Namespace Global.Inventor
     End Class
     Public Class BOMViews
         Inherits ItemList
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [BOMView]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [BOMView]
             Get
                 Return ItemAt(a0)
             End Get
@@ -409,14 +402,14 @@ Namespace Global.Inventor
         kStructuredBOMViewType = 3
     End Enum
     Public Class Border
-        Public Property RangeBox As [Box]
+        Public Property RangeBox As Box2d
     End Class
     Public Class BorderDefinition
         Public Function CopyTo(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [BorderDefinition]
             Return Nothing
         End Function
         Public Property IsDefault As Boolean
-        Public Property [Name] As String
+        Public Property Name As String
     End Class
     Public Class BorderDefinitions
         Inherits ItemList
@@ -433,8 +426,8 @@ Namespace Global.Inventor
         Public Property MinPoint As [Point]
     End Class
     Public Class Box2d
-        Public Property MaxPoint As [Point]
-        Public Property MinPoint As [Point]
+        Public Property MaxPoint As Point2d
+        Public Property MinPoint As Point2d
     End Class
     Public Class BrowserFolder
         Inherits ItemList
@@ -449,7 +442,7 @@ Namespace Global.Inventor
     End Class
     Public Class BrowserFoldersEnumerator
         Inherits ItemList
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [BrowserFolder]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [BrowserFolder]
             Get
                 Return ItemAt(a0)
             End Get
@@ -457,11 +450,7 @@ Namespace Global.Inventor
     End Class
     Public Class BrowserNode
         Public Property BrowserFolders As [BrowserFoldersEnumerator] = New BrowserFoldersEnumerator
-        Public ReadOnly Property BrowserNodes(Optional a0 As Object = Nothing) As [BrowserNodesEnumerator]
-            Get
-                Return Nothing
-            End Get
-        End Property
+        Public Property BrowserNodes As [BrowserNodesEnumerator] = New BrowserNodesEnumerator
         Public Property Expanded As Boolean
         Public Property NativeObject As Object
         Public Property Parent As Object
@@ -469,7 +458,7 @@ Namespace Global.Inventor
     End Class
     Public Class BrowserNodesEnumerator
         Inherits ItemList
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [BrowserNode]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [BrowserNode]
             Get
                 Return ItemAt(a0)
             End Get
@@ -490,13 +479,14 @@ Namespace Global.Inventor
     End Class
     Public Class BrowserPanes
         Inherits ItemList
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [BrowserPane]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [BrowserPane]
             Get
                 Return ItemAt(a0)
             End Get
         End Property
     End Class
     Public Class ButtonDefinition
+        Inherits ControlDefinition
         Public Event OnExecute(Context As NameValueMap)
         Public Sub RaiseOnExecute(Context As NameValueMap)
             RaiseEvent OnExecute(Context)
@@ -536,6 +526,10 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property StartPoint As Object
+        Public Shared Narrowing Operator CType(c As ObjectCollection) As Centerline
+            If c Is Nothing Then Return Nothing
+            Throw New InvalidCastException()
+        End Operator
     End Class
     Public Class Centerlines
         Inherits ItemList
@@ -552,6 +546,11 @@ Namespace Global.Inventor
         Public Function [Delete]() As Object
             Return Nothing
         End Function
+        ''' <summary>As with the CAD program's interfaces, a collection converts to a mark only when it is Nothing.</summary>
+        Public Shared Narrowing Operator CType(c As ObjectCollection) As Centermark
+            If c Is Nothing Then Return Nothing
+            Throw New InvalidCastException()
+        End Operator
     End Class
     Public Class Centermarks
         Inherits ItemList
@@ -651,7 +650,7 @@ Namespace Global.Inventor
         Public Function AddSeparator(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [CommandControl]
             Return Store(New CommandControl)
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [CommandControl]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [CommandControl]
             Get
                 Return ItemAt(a0)
             End Get
@@ -703,7 +702,7 @@ Namespace Global.Inventor
     Public Class ComponentDefinitionsEnumerator
         Inherits ItemList
         Public Property Document As [Document]
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [ComponentDefinition]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [ComponentDefinition]
             Get
                 Return ItemAt(a0)
             End Get
@@ -720,7 +719,7 @@ Namespace Global.Inventor
         End Function
         Public Property Grounded As Boolean
         Public Property IsPatternElement As Boolean
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property Parent As Object
         Public Property ReferencedDocumentDescriptor As [DocumentDescriptor]
         Public Function Replace(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Object
@@ -802,7 +801,7 @@ Namespace Global.Inventor
         Public Function AddButtonDefinition(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing, Optional a6 As Object = Nothing, Optional a7 As Object = Nothing, Optional a8 As Object = Nothing) As [ButtonDefinition]
             Return Store(New ButtonDefinition)
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [ControlDefinition]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [ControlDefinition]
             Get
                 Return ItemAt(a0)
             End Get
@@ -827,7 +826,7 @@ Namespace Global.Inventor
         Public Function GetPointAtParam(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Object
             Return Nothing
         End Function
-        Public Property RangeBox As [Box]
+        Public Property RangeBox As Box2d
     End Class
     Public Enum Curve2dTypeEnum
         kBSplineCurve2d = 1
@@ -895,7 +894,7 @@ Namespace Global.Inventor
         Public Property IncludeEntity As Boolean
     End Class
     Public Class DerivedPartUniformScaleDef
-        Public Property ActiveDesignViewRepresentation As [DesignViewRepresentation]
+        Public Property ActiveDesignViewRepresentation As String
         Public Function ExcludeAll() As Object
             Return Nothing
         End Function
@@ -906,7 +905,7 @@ Namespace Global.Inventor
     End Class
     Public Class DesignProject
         Public Property LibraryPaths As Object
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property ProjectType As [MultiUserModeEnum]
         Public Property TemplatesPath As String
         Public Property WorkspacePath As String
@@ -928,7 +927,7 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property Locked As Object
-        Public Property [Name] As String
+        Public Property Name As String
         Public Function ShowAll() As Object
             Return Nothing
         End Function
@@ -944,7 +943,7 @@ Namespace Global.Inventor
     Public Class DimensionText
         Public Property Origin As [Point2d]
         Public Property RangeBox As [Box2d]
-        Public Property [Text] As [DimensionText]
+        Public Property [Text] As String
     End Class
     Public Enum DimensionTypeEnum
         kAlignedDimensionType = 1
@@ -968,7 +967,7 @@ Namespace Global.Inventor
         Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As [DockableWindow]
             Return Store(New DockableWindow)
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [DockableWindow]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [DockableWindow]
             Get
                 Return ItemAt(a0)
             End Get
@@ -978,14 +977,13 @@ Namespace Global.Inventor
         Unset = 0
     End Enum
     Public Class Document
+        Inherits _Document
         Public Function Activate() As Object
             Return Nothing
         End Function
         Public Property AllReferencedDocuments As [DocumentsEnumerator] = New DocumentsEnumerator
         Public Property AttributeSets As [AttributeSets] = New AttributeSets
-        Public Function BrowserPanes(Optional a0 As Object = Nothing) As [BrowserPanes]
-            Return Nothing
-        End Function
+        Public Property BrowserPanes As [BrowserPanes] = New BrowserPanes
         Public Function Close(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
@@ -1002,9 +1000,7 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property NeedsMigrating As Boolean
-        Public Function PropertySets(Optional a0 As Object = Nothing) As [PropertySets]
-            Return Nothing
-        End Function
+        Public Property PropertySets As [PropertySets] = New PropertySets
         Public Function Rebuild() As Object
             Return Nothing
         End Function
@@ -1049,14 +1045,14 @@ Namespace Global.Inventor
         Inherits ItemList
     End Class
     Public Class DocumentInterest
-        Public Property [Name] As String
+        Public Property Name As String
     End Class
     Public Class DocumentInterests
         Inherits ItemList
         Public Function HasInterest(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [DocumentInterest]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [DocumentInterest]
             Get
                 Return ItemAt(a0)
             End Get
@@ -1083,7 +1079,7 @@ Namespace Global.Inventor
     End Class
     Public Class DocumentsEnumerator
         Inherits ItemList
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Document]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Document]
             Get
                 Return ItemAt(a0)
             End Get
@@ -1106,21 +1102,19 @@ Namespace Global.Inventor
         Public Property BOMRow As [BOMRow]
         Public Property Parent As Object
     End Class
-    Public Class DrawingCurve
-        Public Property CenterPoint As [Point2d]
-        Public Property CurveType As [CurveTypeEnum]
-        Public Property EdgeType As [DrawingEdgeTypeEnum]
-        Public Property EndPoint As [Point2d]
-        Public Property Evaluator2D As [Curve2dEvaluator]
-        Public Property MidPoint As [Point2d]
-        Public Property ModelGeometry As Object
-        Public Property Parent As Object
-        Public Property ProjectedCurveType As [Curve2dTypeEnum]
-        Public Function Segments(Optional a0 As Object = Nothing) As [DrawingCurveSegments]
-            Return Nothing
-        End Function
-        Public Property StartPoint As [Point2d]
-    End Class
+    Public Interface DrawingCurve
+        Property CenterPoint As [Point2d]
+        Property CurveType As [CurveTypeEnum]
+        Property EdgeType As [DrawingEdgeTypeEnum]
+        Property EndPoint As [Point2d]
+        Property Evaluator2D As [Curve2dEvaluator]
+        Property MidPoint As [Point2d]
+        Property ModelGeometry As Object
+        Property Parent As Object
+        Property ProjectedCurveType As [Curve2dTypeEnum]
+        Function Segments(Optional a0 As Object = Nothing) As [DrawingCurveSegments]
+        Property StartPoint As [Point2d]
+    End Interface
     Public Class DrawingCurveSegment
         Public Property EndPoint As [Point2d]
         Public Property Geometry As Object
@@ -1134,7 +1128,7 @@ Namespace Global.Inventor
         Inherits ItemList
         Public Property Geometry As Object
         Public Property HiddenLine As Boolean
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [DrawingCurveSegment]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [DrawingCurveSegment]
             Get
                 Return ItemAt(a0)
             End Get
@@ -1164,21 +1158,17 @@ Namespace Global.Inventor
         Public Property OrdinateDimensionSets As [OrdinateDimensionSets] = New OrdinateDimensionSets
     End Class
     Public Class DrawingDocument
+        Inherits Document
         Public Property ActiveSheet As [Sheet] = New Sheet
         Public Property BorderDefinitions As [BorderDefinitions] = New BorderDefinitions
-        Public Property BrowserPanes As [BrowserPanes] = New BrowserPanes
-        Public Property DisplayName As String
         Public Function DrawingBOMs(Optional a0 As Object = Nothing) As [DrawingBOM]
             Return Nothing
         End Function
-        Public Property FullFileName As String
         Public Property IsInventorDWG As Boolean
         Public Property Parameters As [Parameters] = New Parameters
-        Public Property ReferencedDocuments As [DocumentsEnumerator] = New DocumentsEnumerator
         Public Function SaveAsInventorDWG(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Object
             Return Nothing
         End Function
-        Public Property SelectSet As [SelectSet] = New SelectSet
         Public Property SheetFormats As [SheetFormats] = New SheetFormats
         Public Property Sheets As [Sheets] = New Sheets
         Public Property StylesManager As [DrawingStylesManager]
@@ -1220,10 +1210,19 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property GeometricConstraints As [GeometricConstraints] = New GeometricConstraints
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property SketchLines As [SketchLines] = New SketchLines
     End Class
     Public Class DrawingSketches
+        Inherits ItemList
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As DrawingSketch
+            Get
+                Return ItemAt(a0)
+            End Get
+        End Property
+        Public Function Add() As DrawingSketch
+            Return Store(New DrawingSketch)
+        End Function
     End Class
     Public Class DrawingStandardStyle
         Public Property FirstAngleProjection As Boolean
@@ -1244,9 +1243,7 @@ Namespace Global.Inventor
         Public Property DisplayForeshortenedTangentEdges As Object
         Public Property DisplayTangentEdges As Object
         Public Property DisplayThreadFeatures As Object
-        Public Function DrawingCurves(Optional a0 As Object = Nothing) As [DrawingCurvesEnumerator]
-            Return Nothing
-        End Function
+        Public Property DrawingCurves As [DrawingCurvesEnumerator] = New DrawingCurvesEnumerator
         Public Function GetAutomatedCenterlineSettings(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
@@ -1264,7 +1261,7 @@ Namespace Global.Inventor
         Public Function ModelToSheetSpace(Optional a0 As Object = Nothing) As [Point2d]
             Return Nothing
         End Function
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property Parent As [Sheet] = New Sheet
         Public Property Position As [Point2d]
         Public Property ReferencedDocumentDescriptor As [DocumentDescriptor]
@@ -1279,7 +1276,7 @@ Namespace Global.Inventor
             End Get
         End Property
         Public Property ShowLabel As Boolean
-        Public Property Sketches As [PlanarSketches] = New PlanarSketches
+        Public Property Sketches As DrawingSketches
         Public Property Top As Double
         Public Property [Type] As [ObjectTypeEnum]
         Public Property ViewStyle As [DrawingViewStyleEnum]
@@ -1299,7 +1296,7 @@ Namespace Global.Inventor
         Public Function AddSectionView(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing, Optional a6 As Object = Nothing, Optional a7 As Object = Nothing, Optional a8 As Object = Nothing, Optional a9 As Object = Nothing) As Object
             Return Nothing
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [DrawingView]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [DrawingView]
             Get
                 Return ItemAt(a0)
             End Get
@@ -1326,13 +1323,7 @@ Namespace Global.Inventor
         Public Property GeometryType As Object
     End Class
     Public Class EdgeCollection
-        Inherits ItemList
-        Public Function Add(Optional a0 As Object = Nothing) As Object
-            Return Nothing
-        End Function
-        Public Function Clear() As Object
-            Return Nothing
-        End Function
+        Inherits ObjectCollection
     End Class
     Public Class EdgeLoop
         Public Property Edges As [Edges] = New Edges
@@ -1545,7 +1536,7 @@ Namespace Global.Inventor
         Unset = 0
     End Enum
     Public Class GeneralDimension
-        Public Property ModelValue As Double
+        Inherits DrawingDimension
     End Class
     Public Class GeneralDimensions
         Inherits ItemList
@@ -1574,7 +1565,7 @@ Namespace Global.Inventor
         End Function
         Public Property FormattedText As String
         Public Property Height As Double
-        Public Property RangeBox As [Box]
+        Public Property RangeBox As Box2d
         Public Property [Text] As String
         Public Property Width As Double
     End Class
@@ -1646,7 +1637,7 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property DimensionLine As [Point2d]
-        Public Property Edge As [Edge]
+        Public Property Edge As Object
         Public Property FormattedHoleThreadNote As String
         Public Property Intent As Object
         Public Property TapDrill As Boolean
@@ -1669,6 +1660,7 @@ Namespace Global.Inventor
         kFileBrowseIOMechanism = 1
     End Enum
     Public Class Layer
+        Inherits Style
         Public Property Color As [Color]
         Public Function Copy(Optional a0 As Object = Nothing) As [Style]
             Return Nothing
@@ -1680,7 +1672,7 @@ Namespace Global.Inventor
         Public Property InUse As Object
         Public Property LineType As Object
         Public Property LineWeight As Object
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property Parent As Object
         Public Property Plot As Object
     End Class
@@ -1700,7 +1692,7 @@ Namespace Global.Inventor
     End Class
     Public Class LeaderNodesEnumerator
         Inherits ItemList
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [LeaderNode]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [LeaderNode]
             Get
                 Return ItemAt(a0)
             End Get
@@ -1712,7 +1704,7 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property Leader As [Leader]
-        Public Property RangeBox As [Box]
+        Public Property RangeBox As Box2d
     End Class
     Public Class LeaderNotes
         Inherits ItemList
@@ -1732,14 +1724,17 @@ Namespace Global.Inventor
         Public Property RootPoint As [Point2d]
     End Class
     Public Class LinearGeneralDimension
+        Inherits GeneralDimension
         Public Property ArrowheadsInside As Object
         Public Property Attached As Boolean
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
-        Public Property DimensionLine As [LineSegment2d]
-        Public Property ModelValue As Double
-        Public Property [Text] As [DimensionText]
+        Shadows Public Property DimensionLine As [LineSegment2d]
+            Get
+                Return MyBase.DimensionLine
+            End Get
+            Set(v As [LineSegment2d])
+                MyBase.DimensionLine = v
+            End Set
+        End Property
     End Class
     Public Class LineSegment
         Public Property EndPoint As [Point]
@@ -1786,11 +1781,6 @@ Namespace Global.Inventor
         Public Property Volume As Double
     End Class
     Public Class Matrix
-        Public ReadOnly Property Cell(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Double
-            Get
-                Return Nothing
-            End Get
-        End Property
         Public Function SetToIdentity() As Object
             Return Nothing
         End Function
@@ -1804,6 +1794,17 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property Translation As [Vector] = New Vector
+        Private ReadOnly cells As New Dictionary(Of String, Double)
+        Public Property Cell(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Double
+            Get
+                Dim v As Double
+                cells.TryGetValue(a0 & "," & a1, v)
+                Return v
+            End Get
+            Set(v As Double)
+                cells(a0 & "," & a1) = v
+            End Set
+        End Property
     End Class
     Public Class MeasureTools
         Public Function GetMinimumDistance(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing) As Double
@@ -1833,7 +1834,7 @@ Namespace Global.Inventor
         Public Function AddItem(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing, Optional a6 As Object = Nothing) As [MiniToolbarListItem]
             Return Store(New MiniToolbarListItem)
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [MiniToolbarListItem]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [MiniToolbarListItem]
             Get
                 Return ItemAt(a0)
             End Get
@@ -1859,11 +1860,13 @@ Namespace Global.Inventor
         Public Function AddLabel(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As [MiniToolbarControl]
             Return Store(New MiniToolbarControl)
         End Function
-        Public Property AddNewLine As [MiniToolbarControl]
+        Public Function AddNewLine() As [MiniToolbarControl]
+            Return Store(New MiniToolbarControl)
+        End Function
         Public Function AddValueEditor(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing, Optional a6 As Object = Nothing, Optional a7 As Object = Nothing) As [MiniToolbarValueEditor]
             Return Store(New MiniToolbarValueEditor)
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [MiniToolbarControl]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [MiniToolbarControl]
             Get
                 Return ItemAt(a0)
             End Get
@@ -1912,11 +1915,6 @@ Namespace Global.Inventor
     End Class
     Public Class ObjectCollection
         Inherits ItemList
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Object
-            Get
-                Return ItemAt(a0)
-            End Get
-        End Property
         Public Function Add(Optional a0 As Object = Nothing) As Object
             Return Store(a0)
         End Function
@@ -1935,7 +1933,7 @@ Namespace Global.Inventor
     End Class
     Public Class ObjectsEnumerator
         Inherits ItemList
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Object
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Object
             Get
                 Return ItemAt(a0)
             End Get
@@ -1981,7 +1979,7 @@ Namespace Global.Inventor
         Public Function [Delete]() As Object
             Return Nothing
         End Function
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property OccurrencePatternElements As Object
         Public Function Suppress(Optional a0 As Object = Nothing) As Object
             Return Nothing
@@ -2052,7 +2050,7 @@ Namespace Global.Inventor
         Public Property ExposedAsProperty As Boolean
         Public Property Expression As String
         Public Property ModelValue As Double
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property ParameterType As [ParameterTypeEnum]
         Public Property Precision As Integer
         Public Property Tolerance As [Tolerance]
@@ -2076,7 +2074,7 @@ Namespace Global.Inventor
         Public Function IsExpressionValid(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Boolean
             Return Nothing
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Parameter]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Parameter]
             Get
                 Return ItemAt(a0)
             End Get
@@ -2089,13 +2087,11 @@ Namespace Global.Inventor
         kModelParameterType = 1
     End Enum
     Public Class PartComponentDefinition
-        Public Property Document As [Document]
+        Inherits ComponentDefinition
         Public Property Features As [PartFeatures] = New PartFeatures
-        Public Property RangeBox As [Box]
         Public Function SuppressFeatures(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
-        Public Property SurfaceBodies As [SurfaceBodies] = New SurfaceBodies
         Public Function UnsuppressFeatures(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
@@ -2104,8 +2100,7 @@ Namespace Global.Inventor
         Public Property WorkPoints As [WorkPoints] = New WorkPoints
     End Class
     Public Class PartDocument
-        Public Property ComponentDefinition As [ComponentDefinition]
-        Public Property SelectSet As [SelectSet] = New SelectSet
+        Inherits Document
     End Class
     Public Class PartFeature
         Public Function [Delete](Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As Object
@@ -2113,7 +2108,7 @@ Namespace Global.Inventor
         End Function
         Public Property Faces As [Faces] = New Faces
         Public Property HealthStatus As [HealthStatusEnum]
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property Suppressed As Boolean
         Public Property [Type] As [ObjectTypeEnum]
     End Class
@@ -2135,7 +2130,7 @@ Namespace Global.Inventor
         Public Property CoilFeatures As [CoilFeatures] = New CoilFeatures
         Public Property ExtrudeFeatures As [ExtrudeFeatures] = New ExtrudeFeatures
         Public Property HoleFeatures As [HoleFeatures]
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [PartFeature]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [PartFeature]
             Get
                 Return ItemAt(a0)
             End Get
@@ -2160,12 +2155,10 @@ Namespace Global.Inventor
         End Function
         Public Property Level As [PartsListLevelEnum]
         Public Property ParentView As [View]
-        Public Function PartsListColumns(Optional a0 As Object = Nothing) As [PartsListColumns]
-            Return Nothing
-        End Function
+        Public Property PartsListColumns As [PartsListColumns] = New PartsListColumns
         Public Property PartsListRows As [PartsListRows] = New PartsListRows
         Public Property Position As [Point2d]
-        Public Property RangeBox As [Box]
+        Public Property RangeBox As Box2d
         Public Property ReferencedDocumentDescriptor As [DocumentDescriptor]
         Public Function Renumber() As Object
             Return Nothing
@@ -2196,7 +2189,7 @@ Namespace Global.Inventor
         Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As [PartsListColumn]
             Return Store(New PartsListColumn)
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [PartsListColumn]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [PartsListColumn]
             Get
                 Return ItemAt(a0)
             End Get
@@ -2215,7 +2208,7 @@ Namespace Global.Inventor
         Public Property Ballooned As Boolean
         Public Property Expandable As Boolean
         Public Property Expanded As Boolean
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Object
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Object
             Get
                 Return ItemAt(a0)
             End Get
@@ -2231,7 +2224,7 @@ Namespace Global.Inventor
     End Class
     Public Class PartsListRows
         Inherits ItemList
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [PartsListRow]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [PartsListRow]
             Get
                 Return ItemAt(a0)
             End Get
@@ -2242,7 +2235,7 @@ Namespace Global.Inventor
         Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing) As [PartsList]
             Return Store(New PartsList)
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [PartsList]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [PartsList]
             Get
                 Return ItemAt(a0)
             End Get
@@ -2273,7 +2266,7 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property GeometricConstraints As [GeometricConstraints] = New GeometricConstraints
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property Profiles As [Profiles] = New Profiles
         Public Property SketchArcs As [SketchArcs] = New SketchArcs
         Public Property SketchCircles As [SketchCircles] = New SketchCircles
@@ -2290,8 +2283,10 @@ Namespace Global.Inventor
     End Class
     Public Class PlanarSketches
         Inherits ItemList
-        Public Property Add As [DrawingSketch]
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [PlanarSketch]
+        Public Function Add() As [DrawingSketch]
+            Return Store(New DrawingSketch)
+        End Function
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [PlanarSketch]
             Get
                 Return ItemAt(a0)
             End Get
@@ -2351,19 +2346,16 @@ Namespace Global.Inventor
         kStartPointIntent = 8
     End Enum
     Public Class PresentationDocument
+        Inherits Document
         Public Property ActiveExplodedView As [PresentationExplodedView]
         Public Property ActiveScene As [PresentationScene]
-        Public Property DisplayName As String
-        Public Function Update() As Object
-            Return Nothing
-        End Function
     End Class
     Public Class PresentationExplodedView
-        Public Property [Name] As String
+        Public Property Name As String
     End Class
     Public Class PresentationScene
         Public Property DesignViewAssociative As Boolean
-        Public Property [Name] As String
+        Public Property Name As String
     End Class
     Public Enum PrivateEventTypeEnum
         kFileNameEvent = 1
@@ -2375,7 +2367,7 @@ Namespace Global.Inventor
     End Class
     Public Class ProfilePath
         Inherits ItemList
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Object
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Object
             Get
                 Return ItemAt(a0)
             End Get
@@ -2386,7 +2378,9 @@ Namespace Global.Inventor
         Public Function AddForSolid(Optional a0 As Object = Nothing) As [Profile]
             Return Store(New Profile)
         End Function
-        Public Property AddForSurface As [Profile]
+        Public Function AddForSurface() As [Profile]
+            Return Store(New Profile)
+        End Function
     End Class
     Public Class ProgressBar
         Public Function Close() As Object
@@ -2406,7 +2400,7 @@ Namespace Global.Inventor
         End Function
         Public Property DisplayName As String
         Public Property Expression As String
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property Parent As Object
         Public Property PropId As Integer
         Public Property Value As Object
@@ -2421,12 +2415,12 @@ Namespace Global.Inventor
         End Function
         Public Property DisplayName As String
         Public Property InternalName As String
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Property]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Property]
             Get
                 Return ItemAt(a0)
             End Get
         End Property
-        Public Property [Name] As String
+        Public Property Name As String
     End Class
     Public Class PropertySets
         Inherits ItemList
@@ -2436,7 +2430,7 @@ Namespace Global.Inventor
         Public Function FlushToFile() As Object
             Return Nothing
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [PropertySet]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [PropertySet]
             Get
                 Return ItemAt(a0)
             End Get
@@ -2490,9 +2484,11 @@ Namespace Global.Inventor
         Public Property DerivedPartComponents As [DerivedPartComponents] = New DerivedPartComponents
     End Class
     Public Class ReferencedFileDescriptor
+        Inherits FileDescriptor
         Public Property FullFileName As String
     End Class
     Public Class ReferenceParameter
+        Inherits Parameter
     End Class
     Public Class ReferenceParameters
         Inherits ItemList
@@ -2531,16 +2527,10 @@ Namespace Global.Inventor
         End Function
     End Class
     Public Class Ribbon
-        Public Function RibbonTabs(Optional a0 As Object = Nothing) As [RibbonTabs]
-            Return Nothing
-        End Function
+        Public Property RibbonTabs As [RibbonTabs] = New RibbonTabs
     End Class
     Public Class RibbonPanel
-        Public ReadOnly Property CommandControls(Optional a0 As Object = Nothing) As [CommandControls]
-            Get
-                Return Nothing
-            End Get
-        End Property
+        Public Property CommandControls As [CommandControls] = New CommandControls
         Public Function [Delete]() As Object
             Return Nothing
         End Function
@@ -2551,7 +2541,7 @@ Namespace Global.Inventor
         Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As [RibbonPanel]
             Return Store(New RibbonPanel)
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [RibbonPanel]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [RibbonPanel]
             Get
                 Return ItemAt(a0)
             End Get
@@ -2559,7 +2549,7 @@ Namespace Global.Inventor
     End Class
     Public Class Ribbons
         Inherits ItemList
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Ribbon]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Ribbon]
             Get
                 Return ItemAt(a0)
             End Get
@@ -2570,9 +2560,7 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property InternalName As String
-        Public Function RibbonPanels(Optional a0 As Object = Nothing) As [RibbonPanels]
-            Return Nothing
-        End Function
+        Public Property RibbonPanels As [RibbonPanels] = New RibbonPanels
         Public Property Visible As Boolean
     End Class
     Public Class RibbonTabs
@@ -2580,7 +2568,7 @@ Namespace Global.Inventor
         Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing) As [RibbonTab]
             Return Store(New RibbonTab)
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [RibbonTab]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [RibbonTab]
             Get
                 Return ItemAt(a0)
             End Get
@@ -2605,7 +2593,7 @@ Namespace Global.Inventor
         Public Function Clear() As Object
             Return Nothing
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Object
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Object
             Get
                 Return ItemAt(a0)
             End Get
@@ -2652,17 +2640,15 @@ Namespace Global.Inventor
             End Get
         End Property
         Public Property Height As Double
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property Orientation As Object
         Public Property Parent As Object
-        Public Function PartsLists(Optional a0 As Object = Nothing) As [PartsLists]
-            Return Nothing
-        End Function
+        Public Property PartsLists As [PartsLists] = New PartsLists
         Public Property Revision As String
         Public Property RevisionTables As [RevisionTables] = New RevisionTables
         Public Property Size As [DrawingSheetSizeEnum]
         Public Property SketchedSymbols As [SketchedSymbols] = New SketchedSymbols
-        Public Property Sketches As [PlanarSketches] = New PlanarSketches
+        Public Property Sketches As DrawingSketches
         Public Property SurfaceTextureSymbols As [SurfaceTextureSymbols] = New SurfaceTextureSymbols
         Public Property TitleBlock As [TitleBlock]
         Public Function Update() As Object
@@ -2677,10 +2663,10 @@ Namespace Global.Inventor
         Inherits ItemList
     End Class
     Public Class SheetMetalComponentDefinition
+        Inherits PartComponentDefinition
         Public Property ActiveSheetMetalStyle As [SheetMetalStyle]
         Public Property BendRadius As [Parameter]
         Public Property DataIO As Object
-        Public Property Features As [PartFeatures] = New PartFeatures
         Public Property FlatPattern As [FlatPattern]
         Public Property GapSize As [Parameter]
         Public Property HasFlatPattern As Boolean
@@ -2697,6 +2683,7 @@ Namespace Global.Inventor
         Public Property UnfoldMethod As [UnfoldMethod]
     End Class
     Public Class SheetMetalFeatures
+        Inherits PartFeatures
         Public Property BendFeatures As [BendFeatures] = New BendFeatures
         Public Property ContourFlangeFeatures As [ContourFlangeFeatures]
         Public Property FlangeFeatures As [FlangeFeatures] = New FlangeFeatures
@@ -2708,7 +2695,7 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property BendRadius As String
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property Thickness As String
     End Class
     Public Class SheetMetalStyles
@@ -2722,7 +2709,7 @@ Namespace Global.Inventor
         Public Function AddUsingSheetFormat(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing) As [Sheet]
             Return Store(New Sheet)
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Sheet]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Sheet]
             Get
                 Return ItemAt(a0)
             End Get
@@ -2813,7 +2800,7 @@ Namespace Global.Inventor
         Public Property Edges As [Edges] = New Edges
         Public Property Faces As [Faces] = New Faces
         Public Property IsSolid As Boolean
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property RangeBox As [Box]
         Public Property Visible As Boolean
         Public Property Volume As Double
@@ -2871,7 +2858,7 @@ Namespace Global.Inventor
     Public Class TextStyle
         Public Property FontSize As Double
         Public Property InUse As Object
-        Public Property [Name] As String
+        Public Property Name As String
     End Class
     Public Class TextStylesEnumerator
         Inherits ItemList
@@ -2884,7 +2871,7 @@ Namespace Global.Inventor
     End Class
     Public Class TitleBlock
         Public Property Location As [TitleBlockLocationEnum]
-        Public Property RangeBox As [Box]
+        Public Property RangeBox As Box2d
     End Class
     Public Class TitleBlockDefinition
         Public Function CopyTo(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [TitleBlockDefinition]
@@ -3007,10 +2994,7 @@ Namespace Global.Inventor
         Public Property [Type] As [ObjectTypeEnum]
     End Class
     Public Class TranslatorAddIn
-        Public Function Activate() As Object
-            Return Nothing
-        End Function
-        Public Property Activated As Boolean
+        Inherits ApplicationAddIn
         Public Function HasSaveCopyAsOptions(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As Boolean
             Return Nothing
         End Function
@@ -3093,6 +3077,7 @@ Namespace Global.Inventor
         Public Property UserInterfaceEvents As [UserInterfaceEvents] = New UserInterfaceEvents
     End Class
     Public Class UserParameter
+        Inherits Parameter
     End Class
     Public Class UserParameters
         Inherits ItemList
@@ -3102,7 +3087,7 @@ Namespace Global.Inventor
         Public Function AddByValue(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As [UserParameter]
             Return Store(New UserParameter)
         End Function
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [UserParameter]
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [UserParameter]
             Get
                 Return ItemAt(a0)
             End Get
@@ -3192,8 +3177,10 @@ Namespace Global.Inventor
     End Enum
     Public Class Views
         Inherits ItemList
-        Public Property Add As [View]
-        Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [View]
+        Public Function Add() As [View]
+            Return Store(New View)
+        End Function
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [View]
             Get
                 Return ItemAt(a0)
             End Get
@@ -3237,7 +3224,7 @@ Namespace Global.Inventor
         Public Property Definition As Object
         Public Property DefinitionType As Object
         Public Property IsCoordinateSystemElement As Boolean
-        Public Property [Name] As String
+        Public Property Name As String
         Public Property Visible As Boolean
     End Class
     Public Enum WorkPointDefinitionTypeEnum
