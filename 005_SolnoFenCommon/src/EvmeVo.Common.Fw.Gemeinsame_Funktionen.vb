@@ -3,9 +3,6 @@ Imports Inventor
 
 Partial Friend Class InventorHelpers
 
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
-    End Function
 
 #Region "Bend-Dimensions"
 

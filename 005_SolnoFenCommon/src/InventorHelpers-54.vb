@@ -2,6 +2,8 @@ Imports Inventor
 Imports System.IO
 Imports System.Text
 Imports System.Security.Cryptography
+Imports File = System.IO.File
+Imports Path = System.IO.Path
 
 Partial Friend Class InventorHelpers
 

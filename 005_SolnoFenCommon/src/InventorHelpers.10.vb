@@ -2,9 +2,6 @@ Imports System.Runtime.InteropServices
 Imports Inventor
 
 Partial Friend Class InventorHelpers
-    <DllImport("user32.dll", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(hIcon As IntPtr) As Boolean
-    End Function
 
     ''' <summary>
     ''' Exports one file per document in the given order. A document is skipped when it has no

@@ -2,9 +2,6 @@ Imports Inventor
 
 Partial Friend Class InventorHelpers
 
-    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=System.Runtime.InteropServices.CharSet.Auto)>
-    Private Shared Function DestroyIcon(handle As IntPtr) As Boolean
-    End Function
 
 #Region "Visibility"
     Friend Function f_ObjectVisibility_AllWorkFeatures(ByRef oBJVis As ObjectVisibility, Optional oNewValue As Object = Nothing) As Object

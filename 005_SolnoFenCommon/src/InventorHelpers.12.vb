@@ -2,8 +2,6 @@ Imports Inventor
 Imports System.Runtime.InteropServices
 Partial Friend Class InventorHelpers
 
-    <DllImport("user32.dll", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal p0 As IntPtr) As Boolean : End Function
 
 #Region "FileManager"
     Friend Function f_FileManager_GetLastActiveDesignViewRepresentation(ByVal oFullFileName As String) As String

@@ -3,9 +3,6 @@ Imports System.Runtime.CompilerServices
 
 Partial Friend Class InventorHelpers
 
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(hIcon As IntPtr) As Boolean
-    End Function
 
 
 #Region "App Events ____________________________________________________________________________________________________"

@@ -6,9 +6,6 @@ Imports stdole
 
 Partial Friend Class InventorHelpers
 
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
-    End Function
 
 #Region "CommandManager"
 

@@ -2,9 +2,6 @@ Imports Inventor
 
 Partial Friend Class InventorHelpers
 
-<Runtime.InteropServices.DllImport("user32.dll", CharSet:=Runtime.InteropServices.CharSet.Auto)>
-Private Shared Function DestroyIcon(ByVal p0 As IntPtr) As Boolean
-End Function
 
 #Region "Public (Drawing) Curves"
 

@@ -7,9 +7,6 @@ Imports System.Runtime.InteropServices
 
 Partial Friend Class InventorHelpers
 
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
-    End Function
 
     Friend Sub S_Sheet_Remove_BendNotes(ByRef oTSheet As Sheet, Optional ByVal onlySick As Boolean = False)
         For Each t_BendNote As BendNote In oTSheet.DrawingNotes.BendNotes

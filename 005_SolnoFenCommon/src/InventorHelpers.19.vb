@@ -6,9 +6,6 @@ Partial Friend Class InventorHelpers
 
 #Region "Sheets_Balloons"
 
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal handle As IntPtr) As Boolean
-    End Function
 
     ''' <summary>
     ''' Deletes the balloons of parts-list rows that are ballooned but hidden. A failure on one row

@@ -4,9 +4,6 @@ Imports SolnoFen.Shield
 Partial Friend Class InventorHelpers
 
 
-    <System.Runtime.InteropServices.DllImport("user32.dll", CharSet:=System.Runtime.InteropServices.CharSet.Auto)>
-    Private Shared Function DestroyIcon(p0 As IntPtr) As Boolean
-    End Function
 
     Friend Function f_Is_Document_Opened(Optional oCheck_Doc As Document = Nothing,
                                 Optional ByVal oTFullFileName As String = "") As Boolean

@@ -4,9 +4,6 @@ Imports System.Runtime.InteropServices
 
 Partial Friend Class InventorHelpers
 
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(hIcon As IntPtr) As Boolean
-    End Function
 
     ''' <summary>
     ''' Builds the output text from resolved segments. Plain text is copied as is and property

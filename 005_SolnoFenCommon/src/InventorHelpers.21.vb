@@ -6,9 +6,6 @@ Imports Inventor
 
 Partial Friend Class InventorHelpers
 
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
-    End Function
 
     Friend Function f_Retrieve_v2(Optional ByVal oViews As Inventor.ObjectCollection = Nothing, Optional ByVal oSilent As Boolean = False) As Boolean
         Dim oObjColl_ToRetrieve As Inventor.ObjectCollection

@@ -2,7 +2,6 @@ Imports Inventor
 
 Partial Friend Class InventorHelpers
 
-    Private Declare Auto Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
 
 #Region " Center Lines and Marks V2 Routines "
 

@@ -2,9 +2,6 @@ Imports System.Runtime.InteropServices
 
 Partial Friend Class InventorHelpers
 
-    <DllImport("user32.dll", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(p0 As IntPtr) As Boolean
-    End Function
 
     Private Function TrimCenterline(ByVal oCenterline As Inventor.Centerline, ByVal oFirstPoint As Inventor.Point2d, ByVal oSecondPoint As Inventor.Point2d) As Boolean
 

@@ -6,7 +6,6 @@ Partial Friend Class InventorHelpers
 
 #Region "Windows API"
 
-    Private Declare Auto Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
 
 #End Region
 

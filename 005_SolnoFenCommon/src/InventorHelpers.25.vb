@@ -7,9 +7,6 @@ Imports System.Runtime.InteropServices
 
 Partial Friend Class InventorHelpers
 
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
-    End Function
 
     ''' <summary>
     ''' Writes the sheet-metal flat pattern through DataIO. Returns False when the document is not

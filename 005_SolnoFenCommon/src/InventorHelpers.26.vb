@@ -4,7 +4,6 @@ Imports Inventor
 Imports SolnoFen.Shield
 
 Partial Friend Class InventorHelpers
-    Private Declare Auto Function DestroyIcon Lib "user32.dll" (ByVal hIcon As System.IntPtr) As Boolean
 
 #Region "PARTS LISTS"
     ''' <summary>
@@ -1233,7 +1232,7 @@ Partial Friend Class InventorHelpers
                     ' oOBJ is passed as Object where a DrawingView is expected, so it is converted
                     ' at run time. A parent that is not a DrawingView throws, and the Catch makes
                     ' the whole function return Nothing.
-                    objCollection = MyBase.f_List_Dictionary_TryGetValue(Of DrawingView, ObjectCollection)(dictReturn, oOBJ)
+                    objCollection = Me.f_List_Dictionary_TryGetValue(Of DrawingView, ObjectCollection)(dictReturn, oOBJ)
 
                     If Not objCollection Is Nothing Then
 

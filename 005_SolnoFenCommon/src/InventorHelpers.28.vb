@@ -3,7 +3,6 @@ Imports Inventor
 Partial Friend Class InventorHelpers
 
 
-    Private Declare Auto Function DestroyIcon Lib "user32.dll" (ByVal p0 As IntPtr) As Boolean
 
 #Region "DimensionSets"
     ''' <summary>

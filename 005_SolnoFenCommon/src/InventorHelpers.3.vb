@@ -4,9 +4,6 @@ Imports Inventor
 Imports System.Runtime.InteropServices
 
 Partial Friend Class InventorHelpers
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
-    End Function
 
     Friend Function f_App_AssetLibrary(ByVal oNameOrIndex As Object) As AssetLibrary
         Try

@@ -4,16 +4,12 @@ Partial Friend Class InventorHelpers
 
 #Region "HOLE THREAD SIMPLE"
 
-    <Runtime.InteropServices.DllImport("user32.dll", CharSet:=Runtime.InteropServices.CharSet.Auto)>
-    Private Shared Function DestroyIcon(p0 As IntPtr) As Boolean
-
-    End Function
 
 #End Region
 
 #Region "DRAWING SKETCHES"
 
-    Private Function GetSheetSketches(oSheet As Sheet) As DrawingSketches
+    Private Function f_Sheet_Sketches(oSheet As Sheet) As DrawingSketches
         Try
             Return oSheet.Sketches
         Catch
@@ -22,7 +18,7 @@ Partial Friend Class InventorHelpers
         Return Nothing
     End Function
 
-    Private Function GetViewSketches(oView As DrawingView) As DrawingSketches
+    Private Function f_Sheet_View_Sketches(oView As DrawingView) As DrawingSketches
         Try
             Return oView.Sketches
         Catch
@@ -433,7 +429,7 @@ Partial Friend Class InventorHelpers
         End Try
     End Sub
 
-    Private Function CreateBox(oMinX As Double, oMinY As Double, oMaxX As Double, oMaxY As Double) As Box2d
+    Private Function f_Box2d_CreateBox2d(oMinX As Double, oMinY As Double, oMaxX As Double, oMaxY As Double) As Box2d
         Try
             Dim oBox As Box2d = f_Application_TransientGeometry().CreateBox2d()
             oBox.MinPoint = f_Points_CreatePoint2D(oMinX, oMinY)
@@ -469,7 +465,7 @@ Partial Friend Class InventorHelpers
     ''' Returns one entry per angle. The keys are the angles, so a repeated angle keeps only one
     ''' entry.
     ''' </summary>
-    Private Function BuildHoleNoteEntries(oSheet As Sheet, oIntent As Object, oAngles As Double(), oOffset As Double) As Dictionary(Of Double, HoleNoteEntry)
+    Private Function EvaluateNoteCells(oSheet As Sheet, oIntent As Object, oAngles As Double(), oOffset As Double) As Dictionary(Of Double, HoleNoteEntry)
         If oAngles Is Nothing OrElse oAngles.Length = 0 Then Return Nothing
 
         Dim oOrigin As Point2d = FindIntentPoint(oSheet, oIntent)

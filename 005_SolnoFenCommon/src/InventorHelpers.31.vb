@@ -8,12 +8,6 @@ Imports SolnoFen.Shield
 Partial Friend Class InventorHelpers
 
 #Region "~> HoleandThreadNotes"
-    ''' <summary>
-    ''' Elimina un icono por su handle.
-    ''' </summary>
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(p0 As IntPtr) As Boolean
-    End Function
 
     ''' <summary>
     ''' Crea un GeometryIntent gestionando casos entrantes

@@ -3,12 +3,6 @@ Imports System.Runtime.InteropServices
 Imports Inventor
 Partial Friend Class InventorHelpers
 
-    ''' <summary>
-    ''' This is Win32 DestroyIcon; each icon handle must be released only once.
-    ''' </summary>
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
-    End Function
 
 #Region "Check Sheet objects for overlaps or hits"
 

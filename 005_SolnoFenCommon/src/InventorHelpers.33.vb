@@ -2,7 +2,6 @@ Imports Inventor
 
 Partial Friend Class InventorHelpers
 
-	  Private Declare Auto Function DestroyIcon Lib "user32.dll" (ByVal Handle As System.IntPtr) As Boolean
 
 	  'Length of the range box of a face along an axis
 	  Private Function GetProjectedSpan(ByVal oFace As Object, ByVal oAxis As Inventor.Line) As Double

@@ -6,9 +6,6 @@ Imports System.Runtime.InteropServices
 
 Partial Friend Class InventorHelpers
 
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(hIcon As IntPtr) As Boolean
-    End Function
 
 #Region "BOM"
 

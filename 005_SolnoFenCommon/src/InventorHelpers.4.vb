@@ -3,7 +3,6 @@ Imports Inventor
 
 Partial Friend Class InventorHelpers
 
-    Private Declare Auto Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
 
 #Region "AssemblyCheck"
 

@@ -7,7 +7,6 @@ Partial Class InventorHelpers
 #Region "Process"
 
 
-    Private Declare Auto Function DestroyIcon Lib "user32.dll" (ByVal p0 As IntPtr) As Boolean
     Friend Function f_Process_Get_Process(oProcessName As String) As Process()
         Try
 

@@ -614,9 +614,6 @@ Partial Friend Class InventorHelpers
 #Region "AI Json"
 
 
-    <DllImport("user32.dll", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal p0 As IntPtr) As Boolean
-    End Function
 
 
     Friend Function f_AI_Json_Node_ReadField(filePath As String, fieldName As String) As String

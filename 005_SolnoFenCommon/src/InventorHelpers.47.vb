@@ -146,6 +146,11 @@ Friend Partial Class InventorHelpers
         ''' be serializable.
         ''' </summary>
         Public Property kUnderlyingProperty As Object
+
+        ''' <summary>Does the block stand for the {…} token.</summary>
+        Public Function ModelBrowserNodeMatchCompare(token As String) As Boolean
+            Return String.Equals(token.Trim("{"c, "}"c), kDisplayText, StringComparison.OrdinalIgnoreCase)
+        End Function
     End Class
 
     <Serializable()>

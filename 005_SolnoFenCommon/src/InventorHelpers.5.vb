@@ -2,9 +2,6 @@ Imports System.Runtime.InteropServices
 Imports Inventor
 
 Partial Friend Class InventorHelpers
-  <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-  Private Shared Function DestroyIcon(hIcon As IntPtr) As Boolean
-  End Function
   ''' <summary>
   ''' Walks the loop one face at a time from the start face, each step moving to a tangent face not
   ''' yet collected. Returns Nothing if the walk stalls or the passes run out before the start face

@@ -6,7 +6,6 @@ Imports Inventor
 
 Partial Friend Class InventorHelpers
 
-    Private Declare Auto Function DestroyIcon Lib "user32.dll" Alias "DestroyIcon" (ByVal hIcon As IntPtr) As Boolean
     Private Function HasCircularEdge(ByVal oTFace As Object) As Boolean
         Try
             Dim mEdgeGeometry As Object
@@ -76,14 +75,12 @@ together:
     End Function
     Friend Function f_SelectedObjectIsNormalToOneOfOriginAxies(ByVal oTSurfaceGeometry As Object) As Object
         Try
-            With Math
                 ' Exact comparison, so a normal such as (0, 0, 0.9999999) is not accepted.
                 ' Geometry without a readable normal throws, and the function then returns
                 ' Nothing.
-                If .Abs(oTSurfaceGeometry.normal.X) = 1 _
-                    Or .Abs(oTSurfaceGeometry.normal.Y) = 1 _
-                    Or .Abs(oTSurfaceGeometry.normal.Z) = 1 Then Return oTSurfaceGeometry.normal
-            End With
+                If Math.Abs(oTSurfaceGeometry.normal.X) = 1 _
+                    Or Math.Abs(oTSurfaceGeometry.normal.Y) = 1 _
+                    Or Math.Abs(oTSurfaceGeometry.normal.Z) = 1 Then Return oTSurfaceGeometry.normal
         Catch
             Err.Clear()
         End Try

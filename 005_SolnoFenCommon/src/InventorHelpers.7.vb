@@ -2,7 +2,6 @@ Imports System.IO
 Imports Inventor
 
 Partial Friend Class InventorHelpers
-    Private Declare Auto Function DestroyIcon Lib "user32.dll" (ByVal p0 As IntPtr) As Boolean
 
 
 #Region "-------------------For dissolve Routine"

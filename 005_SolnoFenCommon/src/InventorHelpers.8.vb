@@ -2,12 +2,6 @@ Partial Friend Class InventorHelpers
 
 #Region "Safe array"
 
-    ''' <summary>
-    ''' Win32 call that releases an icon handle. A handle must be destroyed only once.
-    ''' </summary>
-    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=System.Runtime.InteropServices.CharSet.Auto)>
-    Private Shared Function DestroyIcon(icon As IntPtr) As Boolean
-    End Function
 
 #End Region
 

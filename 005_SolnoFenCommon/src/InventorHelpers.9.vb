@@ -3,9 +3,6 @@ Imports Inventor
 
 Partial Friend Class InventorHelpers
 
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(hIcon As IntPtr) As Boolean
-    End Function
 
     ''' <summary>
     ''' The collection is late-bound, and an invalid index or a failed call gives Nothing.

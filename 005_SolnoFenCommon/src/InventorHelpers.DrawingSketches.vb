@@ -2,9 +2,6 @@ Imports Inventor
 Imports System.Runtime.InteropServices
 Partial Friend Class InventorHelpers
 
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
-    End Function
 
 #Region "<DrawingSketch>"
 

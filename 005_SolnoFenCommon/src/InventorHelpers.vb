@@ -88,8 +88,6 @@ Partial Friend Class InventorHelpers
 
     Friend oTFormat() As String = {"dd.MM.yyyy HH:mm:ss", "MM/dd/yyyy HH:mm:ss"}
 
-    ' //Windows API to delete icons
-    Private Declare Auto Function DestroyIcon Lib "user32.dll" (ByVal p0 As IntPtr) As Boolean
 
     ''****************************************************************************************************************************
     Private Function GetApplication() As Inventor.Application

@@ -3,12 +3,6 @@ Imports System.Windows.Forms
 
 Partial Friend Class InventorHelpers
 #Region "CodeFilter"
-    ''' <summary>
-    ''' Frees a native icon handle. An Icon built on that handle must not be drawn after this call.
-    ''' </summary>
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
-    End Function
 #Region "Generic List"
 #Region "List Operations"
     ''' <summary>

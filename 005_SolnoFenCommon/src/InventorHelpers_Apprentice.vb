@@ -76,9 +76,6 @@ Partial Friend Class InventorHelpers
 #End Region
 
 #Region "Apprentice"
-    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=System.Runtime.InteropServices.CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal p0 As IntPtr) As Boolean
-    End Function
 
     Friend Function f_Apprentice() As ApprenticeServerComponent
         Try

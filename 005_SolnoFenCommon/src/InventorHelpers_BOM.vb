@@ -3,12 +3,6 @@ Imports System.Runtime.InteropServices
 
 Partial Friend Class InventorHelpers
 
-    ''' <summary>
-    ''' Frees a Win32 icon handle; a handle must be destroyed exactly once.
-    ''' </summary>
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(hIcon As IntPtr) As Boolean
-    End Function
 
 #Region "Reader"
 

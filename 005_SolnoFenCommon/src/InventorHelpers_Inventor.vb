@@ -3,12 +3,6 @@ Imports Inventor
 
 Partial Friend Class InventorHelpers
 
-    ''' <summary>
-    ''' Releases an icon handle through user32.
-    ''' </summary>
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
-    End Function
 
 #Region "SketchAcces"
 

@@ -330,7 +330,7 @@ Partial Friend Class InventorHelpers
 
             ' Only faces of this surface type are kept from an edge's neighbours, so planar faces
             ' meeting the hole edge are ignored.
-            Dim orEdgeFaces As Inventor.SurfaceTypeEnum = f_SurfaceTypeEnum_RoundedFaces()
+            Dim orEdgeFaces As Inventor.SurfaceTypeEnum() = f_SurfaceTypeEnum_RoundedFaces()
             For Each XHole As Inventor.HoleThreadNote In oColl
                 Dim oAttachObj As Object = f_Sheet_DrawingNotes_HoleThreadNote_AttachedEntity(XHole)
                 Dim oDrCurv As Inventor.DrawingCurve = Nothing

@@ -3,9 +3,6 @@ Imports System.Runtime.InteropServices
 
 Partial Friend Class InventorHelpers
 
-    <DllImport("user32.dll", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
-    End Function
 
 #Region "Attributes"
     Friend Function f_Object_AttributeSets(ByVal oBj As Object) As Inventor.AttributeSets

@@ -268,6 +268,9 @@ Namespace Global.Inventor
         Public Property ReferencedFiles As Object
         Public Property ReferencedRow As [DrawingBOMRow]
         Public Property Value As Object
+        Public Function Delete() As Object
+            Return Nothing
+        End Function
     End Class
     Public Class BalloonValueSets
         Inherits ItemList

@@ -1,0 +1,297 @@
+Imports System.Globalization
+Imports Inventor
+
+''' <summary>Names, options and values that the helper pieces read.</summary>
+Friend Module aVar
+    Friend aStr32 As String = "Select a part face"
+    Friend aStr33 As String = "Select a work plane"
+    Friend aStr34 As String = "Front"
+    Friend aStr35 As String = "The selection is not normal to an origin axis."
+End Module
+
+Friend Module BmConst
+    Friend Const InventorProcessString As String = "Inventor"
+    Friend Const EmojiMultuple As String = "⚠ "
+End Module
+
+''' <summary>Property set and property names of content centre parts; passed to PropertySets by name.</summary>
+Friend Module Enum_Content_Center_Parts_IProperties
+    Friend Const Parent_Property_Set_Name As String = "Content Library Component Properties"
+    Friend Const Cascade_Delete_Is_Disabled As String = "CascadeDeleteIsDisabled"
+End Module
+
+Partial Friend Class InventorHelpers
+    Friend Const C_fl_Extension_Doc_DWG As String = ".dwg"
+    Friend Const C_fl_Extension_Doc_IAM As String = ".iam"
+    Friend Const C_fl_Extension_Doc_IDW As String = ".idw"
+    Friend Const C_fl_Extension_Doc_IPT As String = ".ipt"
+    Friend Const c_Inventor_Drawing_Ext As String = ".idw"
+    Friend Const cExtension_4_DXF As String = ".dxf"
+    Friend Const cExtension_4_DRAWING_PDF As String = ".pdf"
+    Friend Const c_Copy_File As String = "Copy file: "
+    Friend Const c_SPACE_Warning As String = " Warning: "
+    ' Option names of the open and add options (NameValueMap keys).
+    Friend Const C_oTO_AssExpressModeBehavior As String = "ExpressModeBehavior"
+    Friend Const C_oTO_DeferUpdates As String = "DeferUpdates"
+    Friend Const C_oTO_DesignViewRepresentation As String = "DesignViewRepresentation"
+    Friend Const C_oTO_DwgImportNonInventorDWG As String = "ImportNonInventorDWG"
+    Friend Const C_oTO_FileVersionOption As String = "FileVersionOption"
+    Friend Const C_oTO_ModelState As String = "ModelState"
+    Friend Const C_oTO_Password As String = "Password"
+    Friend Const C_oTO_PositionalRepresentation As String = "PositionalRepresentation"
+    Friend Const C_oTO_SkipAllUnresolvedFiles As String = "SkipAllUnresolvedFiles"
+    ' Add-in ids of the translators and the property set of the document summary.
+    Friend Const cTranslatorClassId_PDF As String = "Translator PDF"
+    Friend Const c_AddinID_ParaSolidTranslator As String = "Translator Parasolid"
+    Friend Const cPROPSET_DocumentSummaryInformation_V1 As String = "Inventor Document Summary Information"
+    Friend Const es_AppSettingsSectionName As String = "appSettings"
+    Friend Const es_Dir_Parent As String = "SolnoFen"
+    Friend Const es_Dir_Sub As String = "Modules"
+    Friend Const es_Dir_Storage As String = "Storage"
+    Friend Const es_Dir_Ext As String = "Settings"
+    Friend Const m_VLT_WorkFolder_Top As String = "$"
+
+    Friend ReadOnly Property f_CI_UniqueId As String
+        Get
+            Return g_addInClientId
+        End Get
+    End Property
+
+    Friend ReadOnly Property S_Get_Vault_AddIn_Name As String
+        Get
+            Return "Vault"
+        End Get
+    End Property
+
+    Friend Sub S_Msgbox(oMsg As String, oStyle As MsgBoxStyle, oTitle As String)
+        MsgBox(oMsg, oStyle, oTitle)
+    End Sub
+
+    Friend Function f_ASK_User(oMsg As String, oStyle As MsgBoxStyle, oTitle As String) As MsgBoxResult
+        Return MsgBox(oMsg, oStyle, oTitle)
+    End Function
+
+    Friend Sub f_Msgbox_WithSilentCheck(oMsg As String, oSilent As Boolean)
+        If Not oSilent Then S_Msgbox(oMsg, MsgBoxStyle.Information, _messageTitle)
+    End Sub
+
+    Friend Function BMsg(id As Integer) As String
+        Return StringLookup.eh(id)
+    End Function
+
+    Friend Function f_CallingAssemblyDisplayName() As String
+        Return Reflection.Assembly.GetCallingAssembly().GetName().Name
+    End Function
+
+    Friend Function f_Path_Combine(ParamArray oParts() As String) As String
+        Return IO.Path.Combine(oParts)
+    End Function
+
+    Friend Function f_Path_GetAbsolutePath(oRelative As String, oBase As String) As String
+        Return IO.Path.GetFullPath(IO.Path.Combine(oBase, oRelative))
+    End Function
+
+    ''' <summary>The folder beside the document, else the given default.</summary>
+    Friend Function f_Path_FromDocumentOrDefault_SetDefaultPath(oFolderName As String, oDefaultPath As String, oTDoc As AssemblyDocument) As String
+        If oTDoc Is Nothing OrElse String.IsNullOrEmpty(oTDoc.FullFileName) Then Return oDefaultPath
+        Return IO.Path.Combine(IO.Path.GetDirectoryName(oTDoc.FullFileName), oFolderName)
+    End Function
+
+    ''' <summary>A folder named after the document inside the base folder; created when missing.</summary>
+    Friend Function GetExportFolder(oTDoc As Document, oBasePath As String) As String
+        Dim oFolder As String = IO.Path.Combine(oBasePath, IO.Path.GetFileNameWithoutExtension(oTDoc.FullFileName))
+        IO.Directory.CreateDirectory(oFolder)
+        Return oFolder
+    End Function
+
+    Friend Function f_Get_Files_from_folder(oPath As String, oRecurse As Boolean, oExtensions As String()) As List(Of String)
+        Dim oFiles As New List(Of String)
+        If Not IO.Directory.Exists(oPath) Then Return oFiles
+        For Each oFile In IO.Directory.GetFiles(oPath, "*", If(oRecurse, IO.SearchOption.AllDirectories, IO.SearchOption.TopDirectoryOnly))
+            If oExtensions Is Nothing OrElse oExtensions.Any(Function(e) oFile.EndsWith(e, StringComparison.OrdinalIgnoreCase)) Then oFiles.Add(oFile)
+        Next
+        Return oFiles
+    End Function
+
+    Friend Function f_Is_File_read_only(oFile As String) As Boolean
+        Return IO.File.Exists(oFile) AndAlso (IO.File.GetAttributes(oFile) And IO.FileAttributes.ReadOnly) <> 0
+    End Function
+
+    Friend Sub S_File_Delete(oFile As String)
+        If IO.File.Exists(oFile) Then IO.File.Delete(oFile)
+    End Sub
+
+    ''' <summary>The name itself when free, else the first free "name (n).ext".</summary>
+    Friend Function f_File_IterateToGetFileName(oFile As String) As String
+        Dim oName As String = oFile
+        Dim i As Integer = 1
+        While IO.File.Exists(oName)
+            oName = IO.Path.Combine(IO.Path.GetDirectoryName(oFile), IO.Path.GetFileNameWithoutExtension(oFile) & " (" & i & ")" & IO.Path.GetExtension(oFile))
+            i += 1
+        End While
+        Return oName
+    End Function
+
+    ''' <summary>The names of a multiple selection of the file dialog, which joins them with "|".</summary>
+    Friend Function f_File_NamesFromNames(oNames As String) As String()
+        Return oNames.Split("|"c)
+    End Function
+
+    ''' <summary>The target file: the source's name with the new extension, in the given folder or beside the source.</summary>
+    Friend Sub f_File_Copy_NewFileChecks(oSource As String, oExtension As String, oPath As String, ByRef oTarget As String)
+        If String.IsNullOrEmpty(oPath) Then oPath = IO.Path.GetDirectoryName(oSource)
+        oTarget = IO.Path.Combine(oPath, IO.Path.GetFileNameWithoutExtension(oSource) & oExtension)
+    End Sub
+
+    Friend Function f_Form_OpenedForms_GetLoadedForm(oFormName As String) As Form
+        Return System.Windows.Forms.Application.OpenForms(oFormName)
+    End Function
+
+    Friend Function f_Convert_string_to_double(oText As String) As Double
+        Dim d As Double
+        If Double.TryParse(oText, NumberStyles.Float, CultureInfo.InvariantCulture, d) OrElse Double.TryParse(oText, d) Then Return d
+        Return 0
+    End Function
+
+    Friend Function f_Convertable_to_Boolean(oText As String, ByRef oValue As Boolean) As Boolean
+        Return Boolean.TryParse(oText, oValue)
+    End Function
+
+    Friend Function f_Math_GetProcent(oCurrent As Integer, oTotal As Integer, oDigits As Integer) As Double
+        If oTotal = 0 Then Return 0
+        Return Math.Round(oCurrent * 100.0 / oTotal, oDigits)
+    End Function
+
+    Friend Function f_List_FirstOrDefault(Of T)(oList As List(Of T)) As T
+        If oList Is Nothing OrElse oList.Count = 0 Then Return Nothing
+        Return oList(0)
+    End Function
+
+    Friend Function f_SurfaceTypeEnum_RoundedFaces() As SurfaceTypeEnum()
+        Return {SurfaceTypeEnum.kCylinderSurface, SurfaceTypeEnum.kConeSurface, SurfaceTypeEnum.kTorusSurface}
+    End Function
+
+    Friend Function f_Faces_CheckMatchSurfaceType(oFace As Object, oTypes As SurfaceTypeEnum()) As Boolean
+        Return oTypes.Contains(CType(oFace.SurfaceType, SurfaceTypeEnum))
+    End Function
+
+    Friend Function f_AI_Feat_GetPartFeatures(oTDoc As Document) As PartFeatures
+        Dim oDef As Object = oTDoc.ComponentDefinition
+        Return oDef.Features
+    End Function
+
+    ''' <summary>The drawing curves of the view that stand for the given faces.</summary>
+    Friend Function f_DrawCurves_Slot_Curves_ofFaceColl(oView As DrawingView, oFaces As ObjectCollection) As ObjectCollection
+        Dim oCurves As ObjectCollection = f_OBJColl_Create_New_OBJColl()
+        For Each oFace In oFaces
+            For Each oCurve In oView.DrawingCurves(oFace)
+                oCurves.Add(oCurve)
+            Next
+        Next
+        Return oCurves
+    End Function
+
+    Friend Function PickWithCancel(oFilter As SelectionFilterEnum, oText As String) As Object
+        Return GetCommandManager().Pick(oFilter, oText)
+    End Function
+
+    Private Function SelectNoteCurve(oCurves As List(Of Object)) As Object
+        Return f_List_FirstOrDefault(FilterVisibleCurves(oCurves))
+    End Function
+
+    Private Function FindLayer(oStyles As DrawingStylesManager, oName As String) As Object
+        Dim oManager As Object = oStyles
+        For Each oLayer In oManager.Layers
+            If oLayer.Name = oName Then Return oLayer
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>A copy of the line's layer under the new name.</summary>
+    Private Function CreateLayerForObject(oLine As SketchLine, oName As String, oSuffix As String) As Layer
+        Return oLine.Layer.Copy(oName & oSuffix)
+    End Function
+
+    Friend Sub S_Progress_Bar(ByRef oProgressBar As Inventor.ProgressBar, oClose As Boolean, iCount As Integer, sMessage As String, bShow As Boolean)
+        If oClose Then F_ProgressBar_Close(oProgressBar) Else If bShow Then F_ProgressBar_Message(oProgressBar, sMessage)
+    End Sub
+
+    ''' <summary>The outer intents for a bend dimension (not yet written: all intents are kept).</summary>
+    Friend Function f_Sheet_Dims_AddBendDim_PartOf_Of_Outside_Intents(oIntents As List(Of GeometryIntent), oCorner As Enum_Corner, oVertical As Boolean, oOutside As Boolean) As List(Of GeometryIntent)
+        Return oIntents
+    End Function
+
+    ''' <summary>Centre lines of the slots (not yet written).</summary>
+    Private Sub BuildCurveSegments(oView As DrawingView, oSlots As Object, oSlotLines As List(Of Object), oFaceLines As List(Of Tuple(Of List(Of Object), String, List(Of Object))))
+    End Sub
+
+    ''' <summary>Centre lines of the rounded faces grouped by axis (not yet written).</summary>
+    Private Sub ProcessLineGroups(oView As DrawingView, oGroups As Dictionary(Of Object, List(Of Object)), oSlotLines As List(Of Object), oFaceLines As List(Of Tuple(Of List(Of Object), String, List(Of Object))))
+    End Sub
+
+    Partial Private NotInheritable Class BoundsState
+        ''' <summary>The union of the items' range boxes and their extent along the line.</summary>
+        Private Sub ComputeBounds(line As Inventor.Line)
+            Bounds = GuiFactory.UnionRangeBox(Items)
+            MinValue = Double.MaxValue
+            MaxValue = Double.MinValue
+            For Each oItem In Items
+                Dim dMin As Double = GuiFactory.GetMinProjection(oItem, line)
+                MinValue = Math.Min(MinValue, dMin)
+                MaxValue = Math.Max(MaxValue, dMin + GuiFactory.GetProjectedSpan(oItem, line))
+            Next
+        End Sub
+
+        Public Sub Merge(other As BoundsState, line As Inventor.Line)
+            Items.AddRange(other.Items)
+            ComputeBounds(line)
+        End Sub
+    End Class
+
+    ''' <summary>The faces of one axis group, sorted by their distance along the group's reference line.</summary>
+    Private NotInheritable Class GroupContext
+        Public ReadOnly Previous As GroupContext
+        Public Owner As InventorHelpers
+        Public ReferenceLine As Inventor.Line
+        Public DistanceSelector As Func(Of Object, Double)
+
+        Public Sub New(previous As GroupContext)
+            Me.Previous = previous
+        End Sub
+
+        Public Function ComputeDistance(oFace As Object) As Double
+            Return Owner.GetMinProjection(oFace, ReferenceLine)
+        End Function
+    End Class
+
+    ''' <summary>Tells whether a face is the reference face.</summary>
+    Private NotInheritable Class FaceMatchContext
+        Public ReadOnly Previous As FaceMatchContext
+        Public Host As InventorHelpers
+        Public Reference As Object
+
+        Public Sub New(previous As FaceMatchContext)
+            Me.Previous = previous
+        End Sub
+
+        Public Function IsSameFace(oFace As Object) As Boolean
+            Return Object.Equals(oFace, Reference)
+        End Function
+    End Class
+End Class
+
+''' <summary>Saves the open documents that have changes.</summary>
+Friend Class AutoSaveWorker
+    Private ReadOnly _rules As Dictionary(Of String, Object)
+
+    Public Sub New(rules As Dictionary(Of String, Object))
+        _rules = rules
+    End Sub
+
+    Public Function Run() As Boolean
+        For Each oDoc As Document In g_inventorApplication.Documents
+            If oDoc.Dirty Then oDoc.Save()
+        Next
+        Return True
+    End Function
+End Class
