@@ -1,8 +1,8 @@
 ''' <summary>
-''' Resolver of M_HotLoader's hidden strings: it answers the id's own decimal text.
+''' The name under which M_HotLoader calls StringLookup.
 ''' </summary>
 Friend Module ae
     Friend Function ed(id As Integer) As String
-        Return id.ToString(Globalization.CultureInfo.InvariantCulture)
+        Return StringLookup.eh(id)
     End Function
 End Module
