@@ -115,6 +115,10 @@ Namespace Global.Inventor
         Public Property Application As Application
     End Class
     Public Class ApplicationEvents
+        Public Event OnQuit(BeforeOrAfter As EventTimingEnum, Context As NameValueMap, ByRef HandlingCode As HandlingCodeEnum)
+        Public Sub RaiseOnQuit(BeforeOrAfter As EventTimingEnum, Context As NameValueMap, ByRef HandlingCode As HandlingCodeEnum)
+            RaiseEvent OnQuit(BeforeOrAfter, Context, HandlingCode)
+        End Sub
     End Class
     Public Class ApprenticeServerComponent
         Public Overridable Function Close() As Object
@@ -268,6 +272,9 @@ Namespace Global.Inventor
         Public Property ReferencedFiles As Object
         Public Property ReferencedRow As [DrawingBOMRow]
         Public Property Value As Object
+        Public Function Delete() As Object
+            Return Nothing
+        End Function
     End Class
     Public Class BalloonValueSets
         Inherits ItemList
@@ -1812,6 +1819,14 @@ Namespace Global.Inventor
         End Function
     End Class
     Public Class MiniToolbar
+        Public Event OnApply()
+        Public Event OnCancel()
+        Public Sub RaiseOnApply()
+            RaiseEvent OnApply()
+        End Sub
+        Public Sub RaiseOnCancel()
+            RaiseEvent OnCancel()
+        End Sub
         Public Property Controls As [MiniToolbarControls] = New MiniToolbarControls
         Public Function [Delete]() As Object
             Return Nothing
@@ -1831,6 +1846,10 @@ Namespace Global.Inventor
     End Class
     Public Class MiniToolbarComboBox
         Inherits ItemList
+        Public Event OnSelect()
+        Public Sub RaiseOnSelect()
+            RaiseEvent OnSelect()
+        End Sub
         Public Function AddItem(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing, Optional a6 As Object = Nothing) As [MiniToolbarListItem]
             Return Store(New MiniToolbarListItem)
         End Function
