@@ -82,8 +82,8 @@ Namespace [Global]
                     Return E_TrustResult.NoManifest
                 End If
 
-                manifestBytes = File.ReadAllBytes(tokenPath)
-                tokenText = Encoding.UTF8.GetString(File.ReadAllBytes(manifestPath)).Trim()
+                manifestBytes = File.ReadAllBytes(manifestPath)
+                tokenText = Encoding.UTF8.GetString(File.ReadAllBytes(tokenPath)).Trim()
 
                 If Not f_verifySignature(manifestBytes, tokenText) Then
                     detail = "Manifest-Signatur ungültig"

@@ -351,7 +351,7 @@ Namespace Host
                 versionFolder = Path.Combine(versionRootFolder, versionFolder)
 
                 ' In-folder check
-                versionedDllPath = Path.Combine(versionFolder, "")
+                versionedDllPath = Path.Combine(versionFolder, "SolnoFen.dll")
                 If Not File.Exists(versionedDllPath) Then Return Nothing
 
                 ' vT_Trust: Prüfung der Versions-DLL vor dem Laden.
