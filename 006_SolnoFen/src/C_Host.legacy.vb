@@ -12,188 +12,6 @@ Namespace Host
 Partial Public Class C_Host
 
     '──────────────────────────────────────────────
-    '  Private fields
-    '──────────────────────────────────────────────
-
-    Private Shared ReadOnly _legacyClientIds As Dictionary(Of String, String())
-
-    ''' <summary>
-    ''' Walks the loaded Inventor add-ins, matches each ClientId against the
-    ''' legacy ClientIds declared by every loaded module's
-    ''' <see cref="I_LegacyMigrator"/>, and offers to migrate the matches.
-    ''' Writes the migration sentinel when there is nothing to compare or
-    ''' nothing was found, so the sweep does not run again.
-    ''' </summary>
-    Friend Sub RunLegacyMigrationSweep()
-        Try
-            '── Sentinel gate ──
-            If f_migrationSentinelExists() Then Return
-
-            ' Returns without the sentinel, so a later call can still run the sweep once the app
-            ' and modules are set.
-            If _inventorApp Is Nothing OrElse Modules Is Nothing Then Return
-
-            '── Walk loaded modules for declared LegacyClientIds; build ClientId → module name map ──
-            Dim l_clientIdToModule As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-            Dim l_addinFile As List(Of String)
-            Dim l_bundleRoot As String
-            ' Only modules that are loaded and have an instance can supply LegacyClientIds.
-            For Each l_entry As ModuleInfo In Modules.Where(Function(am As ModuleInfo) am.IsLoaded() AndAlso am.GetModule() IsNot Nothing)
-                Try
-                    Dim l_migrator As I_LegacyMigrator = TryCast(l_entry.GetModule(), I_LegacyMigrator)
-                    If l_migrator Is Nothing Then Continue For
-                    Dim l_ids As IList(Of String) = l_migrator.LegacyClientIds
-                    If l_ids Is Nothing Then Continue For
-                    For Each l_rawId As String In l_ids
-                        Dim l_canonical As String = NormalizeHexId(l_rawId)
-                        If Not Logger.f_isDefault(l_canonical) Then
-                            ' IDs are compared case-insensitively after NormalizeHexId. If two
-                            ' modules declare the same ID, the module visited last owns it.
-                            l_clientIdToModule(l_canonical) = l_entry.GetName()
-                        End If
-                    Next
-                Catch
-                    '  keep whatever we collected
-                End Try
-            Next
-
-            ' Writing the sentinel here means the sweep is not retried even if a module declares
-            ' LegacyClientIds later.
-            If l_clientIdToModule.Count = 0 Then
-                m_f_writeMigrationSentinel("no module declared LegacyClientIds — nothing to compare")
-                Return
-            End If
-
-            '── Our own bundle folder, so we can exclude our own add-ins ──
-            l_bundleRoot = GetBundleRoot()
-            ' Unlike an empty ID map, an empty bundle root returns without writing the sentinel,
-            ' so the sweep runs again next time.
-            If Logger.f_isDefault(l_bundleRoot) Then Return
-
-            Dim l_legacyHits As List(Of LegacyAddinInfo) = New List(Of LegacyAddinInfo)()
-
-            '── Walk all loaded add-ins ──
-            For Each l_addIn As Inventor.ApplicationAddIn In _inventorApp.ApplicationAddIns
-                Try
-                    Dim l_addInClientId As String = NormalizeHexId(l_addIn.ClientId)
-                    If Logger.f_isDefault(l_addInClientId) Then Continue For
-
-                    '  Exact ClientId match against the union of declared LegacyClientIds.
-                    Dim l_matchedModuleName As String = Nothing
-                    If Not l_clientIdToModule.TryGetValue(l_addInClientId, l_matchedModuleName) Then Continue For
-
-                    '  Match found. Skip add-ins loaded from our own bundle.
-                    Dim l_location As String = String.Empty
-                    ' Location and DisplayName are read in their own Try, so one failing property
-                    ' skips or blanks only that value, not the whole add-in.
-                    Try : l_location = l_addIn.Location : Catch : End Try
-                    If Logger.f_isDefault(l_location) Then Continue For
-                    ' Prefix match on the folder path. Any add-in whose Location starts with the
-                    ' bundle root is treated as one of our own.
-                    If l_location.StartsWith(l_bundleRoot, StringComparison.OrdinalIgnoreCase) Then Continue For
-
-                    ' The raw ClientId is passed here, not the normalized form used for matching.
-                    l_addinFile = FindAddinFiles(l_location, l_addIn.ClientId)
-                    ' A matching DLL with no .addin file cannot be disabled by renaming, so it is
-                    ' left loaded and only logged.
-                    If l_addinFile Is Nothing OrElse l_addinFile.Count = 0 Then
-                        Logger.s_writeLog(E_Level.Error, $"C_Host.legacy[{l_matchedModuleName}]: legacy DLL at {l_location} but no .addin file matched — skipping")
-                        Continue For
-                    End If
-
-                    '── Append row to the collector ──
-                    Dim l_displayName As String = String.Empty
-                    Try : l_displayName = l_addIn.DisplayName : Catch : End Try
-
-                    l_legacyHits.Add(New LegacyAddinInfo With {
-                        .m_moduleNameId = l_matchedModuleName,
-                        .m_clientId = l_addIn.ClientId,
-                        .m_dllPath = l_location,
-                        .m_addinFiles = l_addinFile,   ' one ClientId fans out to ALL matching .addin files
-                        .m_displayName = l_displayName
-                    })
-                Catch l_probeEx As Exception
-                    ' A failure on one add-in is logged and the walk continues with the next.
-                    Logger.s_writeLog(E_Level.Error, $"C_Host.legacy: probe — {l_probeEx.Message}")
-                End Try
-            Next
-
-            '── Empty result: write the sentinel quietly ──
-            If l_legacyHits.Count = 0 Then
-                m_f_writeMigrationSentinel("no legacy predecessors detected")
-                Logger.s_writeLog(E_Level.Information, "C_Host.legacy: no legacy add-ins found — sentinel written, sweep won't re-run")
-                Return
-            End If
-
-            '── PROMPT — only when hits were found ──
-            RunOnUiThread(Sub() PromptAndApplyMigration(l_legacyHits))
-        Catch l_ex As Exception
-            Logger.s_writeLog(E_Level.Critical, $"C_Host.s_runLegacyMigrationSweep: {l_ex.Message}")
-        End Try
-    End Sub
-
-    ''' <summary>
-    ''' Drains the modules claimed as pending by the legacy session and raises
-    ''' <b>one</b> batched migration prompt covering every module that is backed
-    ''' by a legacy add-in — either through its own <c>I_LegacyMigrator</c> or
-    ''' through the known legacy ClientIds kept by the host.
-    ''' </summary>
-    Friend Sub DrainPendingLegacyAndPrompt()
-        Try
-            '── Drain pending module IDs ──
-            Dim l_pending As List(Of String) = M_LegacySession.f_drainPending()
-            ' The pending list is taken before the sentinel check, so when the sentinel already
-            ' exists these IDs are only logged, not prompted.
-            If l_pending Is Nothing OrElse l_pending.Count = 0 Then Return
-
-            '── Sentinel gate ──
-            If f_migrationSentinelExists() Then
-                Logger.s_writeLog(E_Level.Information,
-                    $"C_Host.legacy: {l_pending.Count} module(s) pending but migration sentinel already written — not re-prompting")
-                Return
-            End If
-
-            If _inventorApp Is Nothing Then Return
-
-            '── Batch every pending module backed by a legacy add-in into a SINGLE prompt ──
-            Dim l_batch As New List(Of LegacyAddinInfo)()
-            For Each l_nameId As String In l_pending
-                Try
-                    Dim l_batchHits As List(Of LegacyAddinInfo) = Nothing
-                    ' A loaded module's own I_LegacyMigrator takes precedence. The host's
-                    ' _legacyClientIds list is used only when no module by that name is found.
-                    Dim l_module As I_Module = FindModuleByName(l_nameId)
-                    If l_module IsNot Nothing Then
-                        ' Module path — its I_LegacyMigrator supplies the ClientIds.
-                        l_batchHits = CollectLegacyHits(l_module)
-                    Else
-                        Dim l_clientIds() As String = Nothing
-                        If _legacyClientIds.TryGetValue(l_nameId, l_clientIds) Then
-                            ' Known-ClientIds path — filter by the host's list.
-                            l_batchHits = CollectLegacyAddins(l_nameId, l_clientIds)
-                        End If
-                    End If
-                    ' Each pending module is collected in its own Try, so one failure does not
-                    ' drop the others from the batch.
-                    If l_batchHits IsNot Nothing Then l_batch.AddRange(l_batchHits)
-                Catch
-                End Try
-            Next
-
-            ' An empty batch returns without writing the sentinel.
-            If l_batch.Count = 0 Then Return
-
-            Logger.s_writeLog(E_Level.Information,
-                $"C_Host.legacy: showing batched migration prompt for {l_batch.Count} legacy add-in(s) after download phase")
-            ' Called directly on the caller's thread, unlike the sweep, which goes through
-            ' RunOnUiThread.
-            PromptAndApplyMigration(l_batch)
-        Catch l_ex As Exception
-            Logger.s_writeLog(E_Level.Critical, $"C_Host.s_drainPendingLegacyAndPrompt: {l_ex.Message}")
-        End Try
-    End Sub
-
-    '──────────────────────────────────────────────
     '  Legacy add-in enable-switch prompt.
     '
     '  A "yes" renames the legacy .addin files and marks the module accepted;
@@ -201,11 +19,11 @@ Partial Public Class C_Host
     '  With no live legacy add-in left, a stale deferral is cleared.
     '──────────────────────────────────────────────
 
-    Friend Sub PromptEnableSwitch(
+    Friend Sub PromptLegacyAddIn(
         ByVal as_moduleNameId As String,
         ByVal aby_module As I_Module)
         Try
-            Dim l_legacyHits As List(Of LegacyAddinInfo) = CollectLegacyHits(aby_module)
+            Dim l_legacyHits As List(Of ButtonDescriptor) = CollectLegacyAddIns(aby_module)
             Dim l_settings As C_Settings
             ' With no live legacy add-in left, only a stale DeferredByLegacy flag is cleared.
             ' Enabled is left as stored, and the refresh callback is not run on this path.
@@ -223,7 +41,7 @@ Partial Public Class C_Host
 
             Dim l_callback As Action
             Dim l_list As String = String.Join(vbCrLf, l_legacyHits.Select(
-                Function(ah As LegacyAddinInfo) $"  • {If(Logger.f_isDefault(ah.m_displayName), ah.m_moduleNameId, ah.m_displayName)}"))
+                Function(ah As ButtonDescriptor) $"  • {If(Logger.f_isDefault(ah.DisplayName), ah.ModuleName, ah.DisplayName)}"))
             Dim l_message As String = $"SolnoFen {as_moduleNameId} is held back because the legacy " &
                 "standalone version is still loaded:" & vbCrLf & vbCrLf & l_list & vbCrLf & vbCrLf &
                 "Switch to the SolnoFen version? The legacy .addin file(s) will be renamed (.addin → .addin.disabled) so they stop loading. You'll need to restart Inventor to see the SolnoFen module."
@@ -277,7 +95,7 @@ Partial Public Class C_Host
                 ' The callback is copied under the lock and invoked outside it, so a concurrent
                 ' change cannot swap it between the null check and the call.
                 SyncLock _syncLock
-                    l_callback = _refreshCallback
+                    l_callback = _pendingAction
                 End SyncLock
                 ' This runs after either answer to the prompt, so the toolbar reflects the new
                 ' Enabled state.
@@ -295,13 +113,13 @@ Partial Public Class C_Host
     ''' declared <c>I_LegacyMigrator.LegacyClientIds</c> and return them as rows —
     ''' no prompt, no migration. Add-ins loaded from our own bundle are skipped.
     ''' </summary>
-    Friend Function CollectLegacyHits(
-        ByVal aby_module As I_Module) As List(Of LegacyAddinInfo)
+    Friend Function CollectLegacyAddIns(
+        ByVal aby_module As I_Module) As List(Of ButtonDescriptor)
 
-        Dim l_legacyHits As New List(Of LegacyAddinInfo)
+        Dim l_legacyHits As New List(Of ButtonDescriptor)
         Try
             If aby_module Is Nothing OrElse
-                    _inventorApp Is Nothing Then Return l_legacyHits
+                    _inventorApplication Is Nothing Then Return l_legacyHits
 
             Dim l_migrator As I_LegacyMigrator = TryCast(aby_module, I_LegacyMigrator)
             If l_migrator Is Nothing Then Return l_legacyHits
@@ -312,19 +130,19 @@ Partial Public Class C_Host
             ' The HashSet removes duplicate IDs. Only non-empty normalized IDs are kept.
             Dim l_clientIds As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
             For Each l_rawVersion As String In l_versions
-                Dim l_canon As String = NormalizeHexId(l_rawVersion)
+                Dim l_canon As String = NormalizeHexDigits(l_rawVersion)
                 If Not Logger.f_isDefault(l_canon) Then l_clientIds.Add(l_canon)
             Next
             If l_clientIds.Count = 0 Then Return l_legacyHits
 
-            Dim l_bundleRoot As String = GetBundleRoot()
+            Dim l_bundleRoot As String = GetAddInRootFolder()
             ' Rows here carry ModuleId, while the sweep uses GetName(). Later lookups by
             ' m_moduleNameId see whichever name was stored.
             Dim l_moduleNameId As String = aby_module.ModuleId
 
-            For Each l_addIn As Inventor.ApplicationAddIn In _inventorApp.ApplicationAddIns
+            For Each l_addIn As Inventor.ApplicationAddIn In _inventorApplication.ApplicationAddIns
                 Try
-                    Dim l_addInClientId As String = NormalizeHexId(l_addIn.ClientId)
+                    Dim l_addInClientId As String = NormalizeHexDigits(l_addIn.ClientId)
                     If Logger.f_isDefault(l_addInClientId) Then Continue For
                     If Not l_clientIds.Contains(l_addInClientId) Then Continue For
 
@@ -336,19 +154,19 @@ Partial Public Class C_Host
                     If Not Logger.f_isDefault(l_bundleRoot) AndAlso
                             l_location.StartsWith(l_bundleRoot, StringComparison.OrdinalIgnoreCase) Then Continue For
 
-                    Dim l_addinFiles As List(Of String) = FindAddinFiles(l_location, l_addIn.ClientId)
+                    Dim l_addinFiles As List(Of String) = FindFilesContainingHash(l_location, l_addIn.ClientId)
                     ' Unlike the sweep, an add-in with no .addin file is skipped without logging.
                     If l_addinFiles Is Nothing OrElse l_addinFiles.Count = 0 Then Continue For
 
                     Dim l_displayName As String = String.Empty
                     Try : l_displayName = l_addIn.DisplayName : Catch : End Try
 
-                    l_legacyHits.Add(New LegacyAddinInfo With {
-                        .m_moduleNameId = l_moduleNameId,
-                        .m_clientId = l_addIn.ClientId,
-                        .m_dllPath = l_location,
-                        .m_addinFiles = l_addinFiles,
-                        .m_displayName = l_displayName
+                    l_legacyHits.Add(New ButtonDescriptor With {
+                        .ModuleName = l_moduleNameId,
+                        .ClientId = l_addIn.ClientId,
+                        .Location = l_location,
+                        .MatchingFiles = l_addinFiles,
+                        .DisplayName = l_displayName
                     })
                 Catch
                 End Try
@@ -367,26 +185,26 @@ Partial Public Class C_Host
     ''' Returns the number of files renamed.
     ''' </summary>
     Friend Function DisableLegacyHits(
-            ByVal ao_hits As List(Of LegacyAddinInfo),
+            ByVal ao_hits As List(Of ButtonDescriptor),
             ByVal aby_module As I_Module) As Integer
         Dim l_renamed As Integer = 0
         Try
             If ao_hits Is Nothing Then Return 0
 
-            For Each l_hit As LegacyAddinInfo In ao_hits
+            For Each l_hit As ButtonDescriptor In ao_hits
                 Try
                     ' MigrateLegacyState is called once per hit. If it throws, the error is logged
                     ' and the rename still proceeds.
                     Dim l_migrator As I_LegacyMigrator = TryCast(aby_module, I_LegacyMigrator)
                     If l_migrator IsNot Nothing Then
                         Try
-                            l_migrator.MigrateLegacyState(l_hit.m_dllPath)
+                            l_migrator.MigrateLegacyState(l_hit.Location)
                         Catch l_migEx As Exception
-                            Logger.s_writeLog(E_Level.Error, $"C_Host.legacy[{l_hit.m_moduleNameId}]: MigrateLegacyState — {l_migEx.Message}")
+                            Logger.s_writeLog(E_Level.Error, $"C_Host.legacy[{l_hit.ModuleName}]: MigrateLegacyState — {l_migEx.Message}")
                         End Try
                     End If
 
-                    For Each l_addinFile As String In l_hit.m_addinFiles
+                    For Each l_addinFile As String In l_hit.MatchingFiles
                         Try
                             ' File.Move on .NET Framework throws when the target exists, so an
                             ' older .disabled copy is deleted first. If that delete fails, the
@@ -400,9 +218,9 @@ Partial Public Class C_Host
                             End If
                             File.Move(l_addinFile, l_disabledPath)
                             l_renamed += 1
-                            Logger.s_writeLog(E_Level.Information, $"C_Host.legacy[{l_hit.m_moduleNameId}]: renamed {l_addinFile} → .addin.disabled")
+                            Logger.s_writeLog(E_Level.Information, $"C_Host.legacy[{l_hit.ModuleName}]: renamed {l_addinFile} → .addin.disabled")
                         Catch l_renameEx As Exception
-                            Logger.s_writeLog(E_Level.Error, $"C_Host.legacy[{l_hit.m_moduleNameId}]: rename failed for {l_addinFile} — {l_renameEx.Message}")
+                            Logger.s_writeLog(E_Level.Error, $"C_Host.legacy[{l_hit.ModuleName}]: rename failed for {l_addinFile} — {l_renameEx.Message}")
                         End Try
                     Next
                 Catch
@@ -421,12 +239,12 @@ Partial Public Class C_Host
     ''' loaded), the .addin files are renamed, and a summary is shown. The
     ''' migration sentinel is written either way.
     ''' </summary>
-    Private Sub PromptAndApplyMigration(ByVal ao_hits As List(Of LegacyAddinInfo))
+    Private Sub LoadButtons(ByVal ao_hits As List(Of ButtonDescriptor))
         Try
             If ao_hits Is Nothing OrElse ao_hits.Count = 0 Then Return
 
             Dim l_list As String = String.Join(vbCrLf, ao_hits.Select(
-                Function(ah As LegacyAddinInfo) $"  • {If(Logger.f_isDefault(ah.m_displayName), ah.m_moduleNameId, ah.m_displayName)}"))
+                Function(ah As ButtonDescriptor) $"  • {If(Logger.f_isDefault(ah.DisplayName), ah.ModuleName, ah.DisplayName)}"))
             Dim l_message As String = $"SolnoFen has detected {ao_hits.Count} legacy DormeDex add-in(s) " &
                 "on this machine that have been replaced by SolnoFen modules:" & vbCrLf & vbCrLf & l_list & vbCrLf & vbCrLf &
                 "Migrating disables the legacy .addin files (renamed to .addin.disabled) so the SolnoFen versions take over on the next Inventor restart. Your old add-in folders and their settings are left untouched — you can revert by renaming the .addin.disabled file back." &
@@ -440,40 +258,40 @@ Partial Public Class C_Host
                                    MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) <> DialogResult.Yes Then
                     ' Declining also writes the sentinel, so the user is not asked again on later
                     ' sweeps.
-                    m_f_writeMigrationSentinel($"user declined migration of {ao_hits.Count} legacy add-in(s)")
+                    WriteStateFile($"user declined migration of {ao_hits.Count} legacy add-in(s)")
                     Logger.s_writeLog(E_Level.Information, $"C_Host.legacy: user declined migration ({ao_hits.Count} hit(s)) — sentinel written")
                     Return
                 End If
 
                 Dim l_migrated As Integer = 0
                 Dim l_failures As New List(Of String)()
-                For Each l_hit As LegacyAddinInfo In ao_hits
+                For Each l_hit As ButtonDescriptor In ao_hits
                     Try
                         ' A module that is found gets its legacy state right away. Otherwise the
                         ' DLL path is stored in its settings for its first load.
-                        Dim l_migrator As I_LegacyMigrator = TryCast(FindModuleByName(l_hit.m_moduleNameId), I_LegacyMigrator)
+                        Dim l_migrator As I_LegacyMigrator = TryCast(FindModule(l_hit.ModuleName), I_LegacyMigrator)
                         If l_migrator IsNot Nothing Then
-                            Logger.s_writeLog(E_Level.Information, $"C_Host.legacy[{l_hit.m_moduleNameId}]: invoking I_LegacyMigrator.MigrateLegacyState({l_hit.m_dllPath})")
-                            l_migrator.MigrateLegacyState(l_hit.m_dllPath)
+                            Logger.s_writeLog(E_Level.Information, $"C_Host.legacy[{l_hit.ModuleName}]: invoking I_LegacyMigrator.MigrateLegacyState({l_hit.Location})")
+                            l_migrator.MigrateLegacyState(l_hit.Location)
                         Else
                             '  Module not loaded yet — record the legacy source for its first load.
                             Try
-                                Dim l_settings As C_Settings = M_Settings.f_get(l_hit.m_moduleNameId)
+                                Dim l_settings As C_Settings = M_Settings.f_get(l_hit.ModuleName)
                                 ' Settings are created when none exist, so the pending source
                                 ' survives until the module loads.
                                 If l_settings Is Nothing Then
                                     l_settings = New C_Settings()
                                 End If
-                                l_settings.PendingLegacyConfigSource = l_hit.m_dllPath
-                                M_Settings.s_write(l_hit.m_moduleNameId, l_settings)
+                                l_settings.PendingLegacyConfigSource = l_hit.Location
+                                M_Settings.s_write(l_hit.ModuleName, l_settings)
                             Catch l_recordEx As Exception
-                                Logger.s_writeLog(E_Level.Error, $"C_Host.legacy[{l_hit.m_moduleNameId}]: record pre-load legacy source — {l_recordEx.Message}")
+                                Logger.s_writeLog(E_Level.Error, $"C_Host.legacy[{l_hit.ModuleName}]: record pre-load legacy source — {l_recordEx.Message}")
                             End Try
                         End If
                     Catch l_migEx As Exception
                         ' A migration failure is logged but does not stop the .addin rename for
                         ' this hit.
-                        Logger.s_writeLog(E_Level.Error, $"C_Host.legacy[{l_hit.m_moduleNameId}]: MigrateLegacyState threw — {l_migEx.Message}")
+                        Logger.s_writeLog(E_Level.Error, $"C_Host.legacy[{l_hit.ModuleName}]: MigrateLegacyState threw — {l_migEx.Message}")
                     End Try
 
                     ' A hit counts as migrated once any one of its files is renamed. A hit with
@@ -481,7 +299,7 @@ Partial Public Class C_Host
                     ' l_failures.
                     Dim l_renamedAny As Boolean = False
                     Dim l_hitErrors As New List(Of String)()
-                    For Each l_addinFile As String In l_hit.m_addinFiles
+                    For Each l_addinFile As String In l_hit.MatchingFiles
                         Try
                             ' Same rule as in DisableLegacyHits: a leftover .disabled copy is
                             ' removed first, because File.Move will not overwrite it.
@@ -494,17 +312,17 @@ Partial Public Class C_Host
                             End If
                             File.Move(l_addinFile, l_disabledPath)
                             l_renamedAny = True
-                            Logger.s_writeLog(E_Level.Information, $"C_Host.legacy[{l_hit.m_moduleNameId}]: renamed {l_addinFile} → .addin.disabled")
+                            Logger.s_writeLog(E_Level.Information, $"C_Host.legacy[{l_hit.ModuleName}]: renamed {l_addinFile} → .addin.disabled")
                         Catch l_renameEx As Exception
                             l_hitErrors.Add($"{l_addinFile} ({l_renameEx.Message})")
-                            Logger.s_writeLog(E_Level.Error, $"C_Host.legacy[{l_hit.m_moduleNameId}]: rename failed for {l_addinFile} — {l_renameEx.Message}")
+                            Logger.s_writeLog(E_Level.Error, $"C_Host.legacy[{l_hit.ModuleName}]: rename failed for {l_addinFile} — {l_renameEx.Message}")
                         End Try
                     Next
                     If l_renamedAny Then
                         l_migrated += 1
                     End If
                     If l_hitErrors.Count > 0 Then
-                        l_failures.Add($"{If(Logger.f_isDefault(l_hit.m_displayName), l_hit.m_moduleNameId, l_hit.m_displayName)}: " &
+                        l_failures.Add($"{If(Logger.f_isDefault(l_hit.DisplayName), l_hit.ModuleName, l_hit.DisplayName)}: " &
                                        String.Join("; ", l_hitErrors))
                     End If
                 Next
@@ -512,7 +330,7 @@ Partial Public Class C_Host
                 ' The sentinel is written even when every rename failed (for example "migrated
                 ' 0/2"), so the sweep never offers these add-ins again. A retry means renaming the
                 ' files by hand.
-                m_f_writeMigrationSentinel($"migrated {l_migrated}/{ao_hits.Count} legacy add-in(s)")
+                WriteStateFile($"migrated {l_migrated}/{ao_hits.Count} legacy add-in(s)")
 
                 Dim l_summary As String
                 If l_failures.Count = 0 Then

@@ -11,163 +11,21 @@ Partial Public Class C_Host
 
 #Region "Members"
 
-    Private _inventorApp As Inventor.Application
-    Private Channel As String
-
     'Core objects
-    Private Device As C_Device
-    Private Pack As C_Pack
     Private Courier As C_Courier
-    Private CacheStore As C_Store
-    Private _vault As C_Vault
-    Private Guard As C_Guard
-    Private _relayResponse As C_RelayResponse
-    Private _vaultRecord As C_VaultRecord
-    Private _autoLink As Boolean
-    Private IsStopping As Boolean
-
-    Private ServiceBroker As ModuleBroker
-    Private ModuleLoader As ModuleLoader
-
-    'Loaded modules
-    Private Modules As List(Of ModuleInfo)
 
     'Pulse — periodic heartbeat manager
     Private Heartbeat As HeartbeatScheduler
 
-    Private ServerMomentReady As Integer
-    Private _refreshCallback As Action
-    Private ReadOnly _syncLock As Object
-    Private ReadOnly AccessJsonCache As Dictionary(Of String, String)
-    Private ReadOnly LaunchedModules As Dictionary(Of String, Boolean)
-    Private ReadOnly Leadership As LeaderElection
-    Private LeaderTimer As System.Threading.Timer
     Private Shared ReadOnly RetryInterval As TimeSpan
-
-#End Region
-
-#Region "Boot sequenced"
-
-    ''' <summary>Background boot sequence: startup housekeeping, guard check,
-    '''   access state, and leader/follower pulse setup.</summary>
-    Private Sub Boot()
-        ' Any exception escaping the steps below is only logged. The rest of boot is skipped,
-        ' including leader election, pulse and SaveBootState.
-        Try
-            Logger.Write(E_Level.Info, "C_Host: boot sequence started (background)")
-
-            'One-time startup housekeeping — runs off the UI thread
-            Try
-                ' Each housekeeping step has its own Try, so one failure neither skips the others
-                ' nor aborts boot.
-                RemoveLegacyVaultFiles()
-            Catch ex As Exception
-                Logger.Write(E_Level.Warning, $"C_Host.s_cleanLegacyVaultFiles: {ex.Message}")
-            End Try
-            Try
-                C_Install.s_sweepPending()
-            Catch ex As Exception
-                Logger.Write(E_Level.Warning, $"C_Host.s_sweepPending: {ex.Message}")
-            End Try
-            Try
-                MaintainShims()
-            Catch ex As Exception
-                Logger.Write(E_Level.Warning, $"C_Host.s_maintainShims: {ex.Message}")
-            End Try
-
-            RunStartup()
-
-            'Bail if load was aborted during startup
-            If IsStopping Then Return
-
-            'Guard integrity check
-            Dim asBoot As Date? = Nothing
-            ' CompareExchange with 0 replacing 0 never changes the flag; it is only an atomic,
-            ' fenced read. ServerMoment is trusted only once another thread has set the flag to 1;
-            ' otherwise the guard gets Nothing.
-            If _relayResponse IsNot Nothing AndAlso Threading.Interlocked.CompareExchange(ServerMomentReady, 0, 0) = 1 Then
-                asBoot = _relayResponse.ServerMoment
-            End If
-            ' The guard result is only logged. Issues never stop boot or change the access applied
-            ' below.
-            Dim guardResult As C_GuardResult = Guard.f_evaluate(_vaultRecord, asBoot)
-            If Not guardResult.Clean Then
-                Logger.Write(E_Level.Debug, $"C_Host: guard flagged {guardResult.Issues.Count} issue(s)")
-            End If
-
-            'Without a usable response, force every module Inactive so the
-            'locked icons render.
-            If _relayResponse Is Nothing OrElse HasUnusableResponse() Then
-                Logger.Write(E_Level.Info, "C_Host: boot has no usable response — forcing Inactive so locked icons render")
-                ApplyBootAccess(True)
-            Else
-                ApplyBootAccess(False)
-            End If
-
-            'The leader owns the Pulse timer; a follower arms a takeover timer.
-            Dim mLeader As Boolean = Leadership.TryLead()
-            ' Only the host that wins TryLead runs the heartbeat and updates. Every other running
-            ' copy arms a takeover timer instead.
-            If mLeader Then
-                StartPulse()
-            Else
-                Logger.Write(E_Level.Info, "C_Host: follower — heartbeat/auto-update owned by another live host")
-                ArmLeaderTakeover()
-            End If
-
-            ' Boot state is saved by the leader and by followers alike.
-            SaveBootState()
-
-            Logger.Write(E_Level.Info, "C_Host: boot sequence complete (updates scheduled)")
-
-            'Leader-only: run the update work in the background.
-            If mLeader Then
-                ' The order is consent prompt first, then deferred boot work, then the update
-                ' check. CheckUpdates(Nothing) means modules with auto-update off are skipped.
-                ' Failures end the task quietly after logging, and the boot thread never waits for
-                ' it.
-                Threading.Tasks.Task.Run(New Action(
-                    Sub()
-                        Try
-                            MaybeOfferUpdateConsent()
-                            RunDeferredBootWork()
-                            CheckUpdates(Nothing)
-                        Catch ex As Exception
-                            Logger.Write(E_Level.Error, $"C_Host: boot update task failed — {ex.Message}")
-                        End Try
-                    End Sub))
-            End If
-
-        Catch ex As Exception
-            Logger.Write(E_Level.Error, $"C_Host.s_bootAsync: {ex.Message}")
-        End Try
-    End Sub
 
 #End Region
 
 #Region "Pulse"
 
-    ''' <summary>The follower's fallback timer. Ticks every 60s and tries to
-    '''   take over leadership.</summary>
-    Private Sub ArmLeaderTakeover()
-        Try
-            ' Arming twice is a no-op, so at most one takeover timer exists.
-            If LeaderTimer IsNot Nothing Then Return
-            ' The first tick comes 60 s after arming, then every 60 s, on a thread-pool thread. A
-            ' tick can overlap the previous one if TakeOverLeadership takes longer than the
-            ' period.
-            LeaderTimer = New Threading.Timer(
-                Sub(state As Object)
-                    TakeOverLeadership()
-                End Sub, Nothing, 60000, 60000)
-        Catch ex As Exception
-            Logger.Write(E_Level.Warning, $"C_Host.s_armLeaderTakeover: {ex.Message}")
-        End Try
-    End Sub
-
     ''' <summary>Create the heartbeat scheduler and start the recurring heartbeat.
     '''   Interval: <c>Pulse_Minutes</c> from Nexus (2 hours default).</summary>
-    Private Sub StartPulse()
+    Private Sub StartSession()
         Try
             ' When either skip below applies, Heartbeat stays Nothing even though this host leads.
             If Not _autoLink Then
@@ -191,7 +49,7 @@ Partial Public Class C_Host
 
             ' The scheduler receives the token, interval and callbacks as they are at this moment.
             ' With Pulse_Minutes = 0 it gets 120, i.e. one heartbeat every two hours.
-            Heartbeat = New HeartbeatScheduler(Courier, Pack, Device, _vault, Guard, ServiceBroker, Modules, _vaultRecord, _relayResponse.RelayToken, mMin, mHot, mCold)
+            Heartbeat = New HeartbeatScheduler(Courier, _pack, _device, _vault, _guard, _broker, _modules, _vaultRecord, _relayResponse.RelayToken, mMin, mHot, mCold)
             Heartbeat.Start()
         Catch ex As Exception
             Logger.Write(E_Level.Error, $"C_Host.s_startPulse: {ex.Message}")
@@ -207,205 +65,205 @@ Partial Public Class C_Host
     Private Sub LoadModules()
         Try
             'Create Broker
-            ServiceBroker = New ModuleBroker()
+            _broker = New AccessBroker()
 
             'Scope = the Host's own Assembly
             Try
                 ' Every service is published with the host assembly as its scope.
                 Dim vlHost As Assembly = Me.GetType().Assembly
-                ServiceBroker.Publish("Inventor.Application", _inventorApp, vlHost)
+                _broker.Publish("INVENTOR_APP", _inventorApplication, vlHost)
 
                 'CheckUpdates action — runs on a background thread to avoid
                 'freezing the Inventor UI.
-                Dim mCheckUpdates As Action = Sub() Threading.Tasks.Task.Run(Sub() RunUpdateCheck(Nothing))
+                Dim mCheckUpdates As Action = Sub() Threading.Tasks.Task.Run(Sub() UpdateModules(Nothing))
                 ' If any Publish in this block throws, the remaining services are not published,
                 ' but module loading still continues below.
-                ServiceBroker.Publish("Action:CheckUpdates", mCheckUpdates, vlHost)
+                _broker.Publish("Action:CheckUpdates", mCheckUpdates, vlHost)
 
                 'CheckUpdatesEx — same, for a list of keys.
                 Dim mCheckUpdatesEx As Action(Of IList(Of String)) =
                     Sub(keys)
-                        Threading.Tasks.Task.Run(Sub() RunUpdateCheck(keys))
+                        Threading.Tasks.Task.Run(Sub() UpdateModules(keys))
                     End Sub
-                ServiceBroker.Publish("Action:CheckUpdatesEx", mCheckUpdatesEx, vlHost)
+                _broker.Publish("Action:CheckUpdatesEx", mCheckUpdatesEx, vlHost)
 
                 'RefreshAccess — runs in the background; callers fire-and-forget.
                 Dim mRefreshAccess As Action =
                     Sub()
                         ' Fire-and-forget: the caller gets no completion signal and never sees
                         ' exceptions from RefreshAccessNow.
-                        Threading.Tasks.Task.Run(Sub() RefreshAccessNow())
+                        Threading.Tasks.Task.Run(Sub() RefreshModules())
                     End Sub
-                ServiceBroker.Publish("Action:RefreshAccess", mRefreshAccess, vlHost)
+                _broker.Publish("Action:RefreshAccess", mRefreshAccess, vlHost)
 
                 'RefreshAccessSync — same work, on the caller's thread.
                 Dim mRefreshAccessSync As Action =
                     Sub()
                         ' This blocks the caller until the refresh completes. Called from the UI
                         ' thread, it blocks the Inventor UI.
-                        RefreshAccessNow()
+                        RefreshModules()
                     End Sub
-                ServiceBroker.Publish("Action:RefreshAccessSync", mRefreshAccessSync, vlHost)
+                _broker.Publish("Action:RefreshAccessSync", mRefreshAccessSync, vlHost)
 
                 'Access snapshot — Key = ModuleId, Value = last known C_Access.
                 Dim mAccessStore As Func(Of Dictionary(Of String, C_Access)) =
-                    Function() GetAccessSnapshot()
-                ServiceBroker.Publish("Access:Snapshot", mAccessStore, vlHost)
+                    Function() BuildAllAccess()
+                _broker.Publish("Access:Snapshot", mAccessStore, vlHost)
 
                 Dim mLastBundleSiblings As Func(Of String, List(Of String)) =
-                    Function(moduleId As String) GetLastBundleSiblings(moduleId)
-                ServiceBroker.Publish("Action:LastBundleSiblings", mLastBundleSiblings, vlHost)
+                    Function(moduleId As String) GetKeyAlsoUnlocks(moduleId)
+                _broker.Publish("Action:LastBundleSiblings", mLastBundleSiblings, vlHost)
 
                 Dim mAdoptBundleKey As Func(Of String, Integer) =
-                    Function(oldModuleID As String) AdoptBundleKey(oldModuleID)
-                ServiceBroker.Publish("Action:AdoptBundleKey", mAdoptBundleKey, vlHost)
+                    Function(oldModuleID As String) ApplyLicenseToModules(oldModuleID)
+                _broker.Publish("Action:AdoptBundleKey", mAdoptBundleKey, vlHost)
 
                 Dim mRemoveLicenseKey As Func(Of String, Integer) =
-                    Function(oldModuleID As String) RemoveLicenseKey(oldModuleID)
-                ServiceBroker.Publish("Action:RemoveLicenseKey", mRemoveLicenseKey, vlHost)
+                    Function(oldModuleID As String) RevokeLicenseKey(oldModuleID)
+                _broker.Publish("Action:RemoveLicenseKey", mRemoveLicenseKey, vlHost)
 
                 'Engine read-only accessors
                 Dim mConnSnapshot As Func(Of C_ConnectivityState) =
                     Function() C_Connectivity.f_read()
-                ServiceBroker.Publish("Connectivity:Snapshot", mConnSnapshot, vlHost)
+                _broker.Publish("Connectivity:Snapshot", mConnSnapshot, vlHost)
 
                 Dim mIsOnline As Func(Of Boolean) =
                     Function() C_NetStatus.f_isOnlineNow(700)
-                ServiceBroker.Publish("Net:IsOnline", mIsOnline, vlHost)
+                _broker.Publish("Net:IsOnline", mIsOnline, vlHost)
 
                 Dim mProbe As Action =
                     Sub() C_NetStatus.s_probeAsync(2000)
-                ServiceBroker.Publish("Net:Probe", mProbe, vlHost)
+                _broker.Publish("Net:Probe", mProbe, vlHost)
 
                 Dim mSubscribe As Action(Of Action) =
                     Sub(callback As Action)
                         ' Only one subscriber is held; each subscribe replaces the previous
                         ' callback.
                         SyncLock _syncLock
-                            _refreshCallback = callback
+                            _pendingAction = callback
                         End SyncLock
                     End Sub
-                ServiceBroker.Publish("AccessRefresh:Subscribe", mSubscribe, vlHost)
+                _broker.Publish("AccessRefresh:Subscribe", mSubscribe, vlHost)
 
                 Dim mEnsureFreshAccess As Action =
                     Sub() EnsureFreshAccess()
-                ServiceBroker.Publish("Action:EnsureFreshAccess", mEnsureFreshAccess, vlHost)
+                _broker.Publish("Action:EnsureFreshAccess", mEnsureFreshAccess, vlHost)
 
                 Dim mOpenDesk As Action =
                     Sub() OpenDesk()
-                ServiceBroker.Publish("Action:OpenDesk", mOpenDesk, vlHost)
+                _broker.Publish("Action:OpenDesk", mOpenDesk, vlHost)
 
                 Dim mDeskAvailable As Func(Of Boolean) =
                     Function() IsDeskAvailable()
-                ServiceBroker.Publish("Net:DeskAvailable", mDeskAvailable, vlHost)
+                _broker.Publish("Net:DeskAvailable", mDeskAvailable, vlHost)
 
                 Dim mTryReactivate As Action =
                     Sub() Threading.Tasks.Task.Run(Sub() TryReactivate())
-                ServiceBroker.Publish("Action:TryReactivate", mTryReactivate, vlHost)
+                _broker.Publish("Action:TryReactivate", mTryReactivate, vlHost)
 
                 Dim mStartTrial As Func(Of String, String, C_TrialResult) =
                     Function(moduleId As String, email As String) StartTrial(moduleId, email)
-                ServiceBroker.Publish("Action:StartTrial", mStartTrial, vlHost)
+                _broker.Publish("Action:StartTrial", mStartTrial, vlHost)
 
                 Dim mGetCatalog As Func(Of List(Of C_CatalogItem)) =
                     Function() GetCatalog()
-                ServiceBroker.Publish("Action:GetCatalog", mGetCatalog, vlHost)
+                _broker.Publish("bridge_ia_dispo_git", mGetCatalog, vlHost)
 
                 Dim mInstallCatalogItem As Func(Of C_CatalogItem, String) =
                     Function(item As C_CatalogItem) InstallCatalogItem(item)
-                ServiceBroker.Publish("Action:InstallCatalogItem", mInstallCatalogItem, vlHost)
+                _broker.Publish("install_GitHub_module", mInstallCatalogItem, vlHost)
 
                 Dim mBestFitDowngrade As Func(Of String, String) =
                     Function(moduleId As String) BestFitDowngrade(moduleId)
-                ServiceBroker.Publish("Action:BestFitDowngrade", mBestFitDowngrade, vlHost)
+                _broker.Publish("Action:BestFitDowngrade", mBestFitDowngrade, vlHost)
 
                 Dim mInstallPinVersion As Func(Of String, String) =
                     Function(spec As String) InstallPinVersion(spec)
-                ServiceBroker.Publish("Action:InstallPinVersion", mInstallPinVersion, vlHost)
+                _broker.Publish("Action:InstallPinVersion", mInstallPinVersion, vlHost)
 
                 Dim mInstallFromFile As Func(Of String, String) =
                     Function(filePath As String) InstallFromFile(filePath)
-                ServiceBroker.Publish("Action:InstallFromFile", mInstallFromFile, vlHost)
+                _broker.Publish("Action:InstallFromFile", mInstallFromFile, vlHost)
 
                 Dim mNudgeIfOffline As Action =
-                    Sub() NotifyIfMachineOffline()
-                ServiceBroker.Publish("Action:NudgeIfOffline", mNudgeIfOffline, vlHost)
+                    Sub() WarnIfOffline()
+                _broker.Publish("Action:NudgeIfOffline", mNudgeIfOffline, vlHost)
 
                 Dim mNudgeIfExpiring As Action =
-                    Sub() CheckPlanExpiry()
-                ServiceBroker.Publish("Action:NudgeIfExpiring", mNudgeIfExpiring, vlHost)
+                    Sub() CheckExpiryWarning()
+                _broker.Publish("Action:NudgeIfExpiring", mNudgeIfExpiring, vlHost)
 
                 Dim mInfoSnapshot As Func(Of Dictionary(Of String, C_ModuleInfo)) =
-                    Function() GetModuleInfoSnapshot()
-                ServiceBroker.Publish("Modules:InfoSnapshot", mInfoSnapshot, vlHost)
+                    Function() GetModuleInfos()
+                _broker.Publish("Modules:InfoSnapshot", mInfoSnapshot, vlHost)
 
                 Dim mLoadState As Func(Of Dictionary(Of String, String)) =
-                    Function() GetModuleLoadState()
-                ServiceBroker.Publish("Modules:LoadState", mLoadState, vlHost)
+                    Function() GetModuleStatuses()
+                _broker.Publish("Modules:LoadState", mLoadState, vlHost)
 
                 Dim mSetModuleEnabled As Action(Of String, Boolean) =
                     Sub(moduleId As String, enabled As Boolean)
                         ' Disabling only toggles the setting. Enabling also starts a background
                         ' launch pass.
-                        ToggleModuleEnabled(moduleId, enabled, True, True)
+                        ApplyModuleToggle(moduleId, enabled, True, True)
                         If enabled Then
                             Threading.Tasks.Task.Run(Sub() LaunchEnabledModules())
                         End If
                     End Sub
-                ServiceBroker.Publish("Action:SetModuleEnabled", mSetModuleEnabled, vlHost)
+                _broker.Publish("Action:SetModuleEnabled", mSetModuleEnabled, vlHost)
 
                 Dim mInvokeOnUi As Action(Of Action) =
-                    Sub(work As Action) InvokeOnUi(work)
-                ServiceBroker.Publish("Action:InvokeOnUI", mInvokeOnUi, vlHost)
+                    Sub(work As Action) RunOnUiThread(work)
+                _broker.Publish("Action:InvokeOnUI", mInvokeOnUi, vlHost)
 
                 Dim mTrySignIn As Func(Of String, E_SignInResult) =
                     Function(user As String) TrySignInBlocking(user)
-                ServiceBroker.Publish("Action:TrySignInBlocking", mTrySignIn, vlHost)
+                _broker.Publish("Action:TrySignInBlocking", mTrySignIn, vlHost)
 
                 PublishUiServices(vlHost)
-                PublishModuleServices(vlHost)
+                PublishHandlers(vlHost)
             Catch ex As Exception
                 Logger.Write(E_Level.Warning, $"C_Host: could not publish broker services: {ex.Message}")
             End Try
 
             ' The loader receives _relayResponse as it is now. The cache warm further down runs
             ' after this call, so at this point it may still be Nothing.
-            ModuleLoader = New ModuleLoader(ServiceBroker, Channel, _relayResponse, Nothing)
+            Catalog = New AddInContext(_broker, Channel, _relayResponse, Nothing)
 
             'Skip modules whose legacy add-in is still loaded
-            ModuleLoader.SetFilter(
+            Catalog.SetFilter(
                 Function(name As String) As Boolean
                     ' True means skip: any module whose name resolves to a non-blank legacy
                     ' ClientId is kept from loading.
-                    Return Not Logger.IsBlank(FindLoadedLegacyClientId(name))
+                    Return Not Logger.IsBlank(FindLegacyClientId(name))
                 End Function)
 
             'Keep the Inventor UI pumping while modules load
-            ModuleLoader.SetProgress(Sub() QuaneRia.oGF.S_App_UserInterfaceManager_DoEvents())
+            Catalog.SetProgress(Sub() QuaneRia.oGF.S_App_UserInterfaceManager_DoEvents())
 
             ' DoEvents in the progress callback lets Inventor UI events run re-entrantly while
             ' modules load. Modules is replaced here, so code touching the old list before this
             ' line sees a different instance.
-            Modules = ModuleLoader.LoadModules()
+            _modules = Catalog.LoadModules()
 
-            Dim vlDeviceModule As ModuleInfo = CreateDeviceModule()
+            Dim vlDeviceModule As ModuleEntry = CreateDeviceModule()
             ' The device module goes to index 0, so it launches before every loaded module and is
             ' visited first by update checks.
             If vlDeviceModule IsNot Nothing Then
-                Modules.Insert(0, vlDeviceModule)
+                _modules.Insert(0, vlDeviceModule)
             End If
 
             'Modules deferred before load because a legacy predecessor is
             'still loaded go into the batched migration prompt.
-            For Each vlPreMod As ModuleInfo In Modules.Where(Function(m) Not m.IsLoaded() AndAlso String.Equals(m.GetStatus(), "deferred — legacy predecessor still loaded", StringComparison.Ordinal))
+            For Each vlPreMod As ModuleEntry In _modules.Where(Function(m) Not m.IsValid() AndAlso String.Equals(m.GetSelectionReason(), "deferred — legacy predecessor still loaded", StringComparison.Ordinal))
                 ' This status text must match the loader's wording exactly, because the comparison
                 ' is ordinal. If the wording changes, deferred modules silently stop reaching the
                 ' migration prompt.
                 Try
-                    Logger.Write(E_Level.Info, $"C_Host[{vlPreMod.GetName()}]: pre-load-deferred by legacy — queuing batched migration prompt")
-                    QueueLegacyMigration(vlPreMod.GetName())
+                    Logger.Write(E_Level.Info, $"C_Host[{vlPreMod.GetModuleId()}]: pre-load-deferred by legacy — queuing batched migration prompt")
+                    ScheduleDeferredLoad(vlPreMod.GetModuleId())
                 Catch exPreDefer As Exception
-                    Logger.Write(E_Level.Warning, $"C_Host[{vlPreMod.GetName()}]: queue pre-load legacy defer — {exPreDefer.Message}")
+                    Logger.Write(E_Level.Warning, $"C_Host[{vlPreMod.GetModuleId()}]: queue pre-load legacy defer — {exPreDefer.Message}")
                 End Try
             Next
 
@@ -414,7 +272,7 @@ Partial Public Class C_Host
             'paint real icons before the first sync.
             If _relayResponse Is Nothing Then
                 Try
-                    Dim resRecall As C_RelayResponse = CacheStore.f_recall()
+                    Dim resRecall As C_RelayResponse = _store.f_recall()
                     If resRecall IsNot Nothing Then
                         _relayResponse = resRecall
                         _autoLink = resRecall.AutoLink
@@ -430,16 +288,16 @@ Partial Public Class C_Host
                 End Try
             End If
 
-            For Each vlDeferModule As ModuleInfo In Modules.Where(Function(m) m.IsLoaded())
+            For Each vlDeferModule As ModuleEntry In _modules.Where(Function(m) m.IsValid())
                 Try
                     ' A module blocked by a legacy add-in gets neither broker access nor Launch,
                     ' and is not marked in LaunchedModules. It stays unlaunched until a later
                     ' start finds the legacy add-in gone.
-                    If HasConflictingLegacyAddin(vlDeferModule.GetModule()) Then
-                        Logger.Write(E_Level.Info, $"C_Host[{vlDeferModule.GetName()}]: legacy add-in with matching ClientId is loaded — " &
+                    If HasLegacyAddIns(vlDeferModule.GetModule()) Then
+                        Logger.Write(E_Level.Info, $"C_Host[{vlDeferModule.GetModuleId()}]: legacy add-in with matching ClientId is loaded — " &
                             "deferring Launch. The migration sweep will offer to disable it; after Inventor restart the Lorlato module will load normally.")
                         Try
-                            Dim vlDefSettings As C_Settings = M_Settings.f_get(vlDeferModule.GetName())
+                            Dim vlDefSettings As C_Settings = M_Settings.f_get(vlDeferModule.GetModuleId())
                             If vlDefSettings IsNot Nothing Then
                                 ' The settings are written only when something would change: it is
                                 ' still enabled, or not yet marked deferred. Repeated boots with
@@ -447,41 +305,41 @@ Partial Public Class C_Host
                                 If vlDefSettings.Enabled OrElse Not vlDefSettings.DeferredByLegacy Then
                                     vlDefSettings.Enabled = False
                                     vlDefSettings.DeferredByLegacy = True
-                                    M_Settings.s_write(vlDeferModule.GetName(), vlDefSettings)
+                                    M_Settings.s_write(vlDeferModule.GetModuleId(), vlDefSettings)
                                 End If
                             End If
                         Catch exPersist As Exception
-                            Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetName()}]: marking deferred — {exPersist.Message}")
+                            Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetModuleId()}]: marking deferred — {exPersist.Message}")
                         End Try
                         'Queue the module for the batched migration prompt.
-                        QueueLegacyMigration(vlDeferModule.GetName())
+                        ScheduleDeferredLoad(vlDeferModule.GetModuleId())
                         Continue For
                     Else
                         Try
-                            Dim vlClearSettings As C_Settings = M_Settings.f_get(vlDeferModule.GetName())
+                            Dim vlClearSettings As C_Settings = M_Settings.f_get(vlDeferModule.GetModuleId())
                             ' Only a module that was deferred earlier is re-enabled here. A module
                             ' the user disabled without a legacy deferral keeps Enabled = False.
                             If vlClearSettings IsNot Nothing AndAlso vlClearSettings.DeferredByLegacy Then
                                 vlClearSettings.DeferredByLegacy = False
                                 If Not vlClearSettings.Enabled Then vlClearSettings.Enabled = True
-                                M_Settings.s_write(vlDeferModule.GetName(), vlClearSettings)
-                                Logger.Write(E_Level.Info, $"C_Host[{vlDeferModule.GetName()}]: legacy gone — cleared DeferredByLegacy + restored Enabled")
+                                M_Settings.s_write(vlDeferModule.GetModuleId(), vlClearSettings)
+                                Logger.Write(E_Level.Info, $"C_Host[{vlDeferModule.GetModuleId()}]: legacy gone — cleared DeferredByLegacy + restored Enabled")
                             End If
                         Catch exClear As Exception
-                            Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetName()}]: clearing deferred — {exClear.Message}")
+                            Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetModuleId()}]: clearing deferred — {exClear.Message}")
                         End Try
                         Try
                             ' Settings are re-read rather than reusing vlClearSettings, so this
                             ' block sees the write made just above.
-                            Dim vlPendingSettings As C_Settings = M_Settings.f_get(vlDeferModule.GetName())
+                            Dim vlPendingSettings As C_Settings = M_Settings.f_get(vlDeferModule.GetModuleId())
                             If vlPendingSettings IsNot Nothing AndAlso Not Logger.IsBlank(vlPendingSettings.PendingLegacyConfigSource) Then
                                 Dim vlLegacyMig As I_LegacyMigrator = TryCast(vlDeferModule.GetModule(), I_LegacyMigrator)
                                 If vlLegacyMig IsNot Nothing Then
                                     Try
-                                        Logger.Write(E_Level.Info, $"C_Host[{vlDeferModule.GetName()}]: deferred MigrateLegacyState({vlPendingSettings.PendingLegacyConfigSource})")
+                                        Logger.Write(E_Level.Info, $"C_Host[{vlDeferModule.GetModuleId()}]: deferred MigrateLegacyState({vlPendingSettings.PendingLegacyConfigSource})")
                                         vlLegacyMig.MigrateLegacyState(vlPendingSettings.PendingLegacyConfigSource)
                                     Catch exMig As Exception
-                                        Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetName()}]: deferred MigrateLegacyState — {exMig.Message}")
+                                        Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetModuleId()}]: deferred MigrateLegacyState — {exMig.Message}")
                                     End Try
                                 End If
                                 ' The pending source is cleared after one attempt, even if
@@ -489,23 +347,23 @@ Partial Public Class C_Host
                                 ' I_LegacyMigrator. Migration therefore runs at most once per
                                 ' recorded source.
                                 vlPendingSettings.PendingLegacyConfigSource = String.Empty
-                                M_Settings.s_write(vlDeferModule.GetName(), vlPendingSettings)
+                                M_Settings.s_write(vlDeferModule.GetModuleId(), vlPendingSettings)
                             End If
                         Catch exPendingChk As Exception
-                            Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetName()}]: deferred-migration check — {exPendingChk.Message}")
+                            Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetModuleId()}]: deferred-migration check — {exPendingChk.Message}")
                         End Try
                     End If
                     'Compute module-specific C_Access
-                    Dim vlAccess As C_Access = ComputeAccess(vlDeferModule.GetName(), _relayResponse)
+                    Dim vlAccess As C_Access = BuildModuleAccess(vlDeferModule.GetModuleId(), _relayResponse)
 
                     'Publish the module's access on the Broker
-                    ServiceBroker.PublishAccess(vlDeferModule.GetName(), vlAccess)
+                    _broker.SetAccess(vlDeferModule.GetModuleId(), vlAccess)
 
                     'Launch — without a response the module gets a placeholder access
                     Dim vlLaunchAccess As C_Access = If(_relayResponse IsNot Nothing,
                                                         vlAccess,
                                                         New C_Access() With {
-                                                            .ModuleId = vlDeferModule.GetName(),
+                                                            .ModuleId = vlDeferModule.GetModuleId(),
                                                             .State = E_Access.NothingRecalled})
                     ' The broker may hold computed access while the module is launched with the
                     ' NothingRecalled placeholder; the launch log reports both states. The launch
@@ -514,7 +372,7 @@ Partial Public Class C_Host
                     vlDeferModule.GetModule().Launch(vlLaunchAccess)
                     ' This is set only after Launch returns. A module whose Launch throws is never
                     ' recorded as launched.
-                    LaunchedModules(vlDeferModule.GetName()) = True
+                    LaunchedModules(vlDeferModule.GetModuleId()) = True
 
                     'Remember what we handed this module at boot
                     If _relayResponse IsNot Nothing Then
@@ -524,17 +382,17 @@ Partial Public Class C_Host
                             ' entry. Passing Nothing for the options means default
                             ' System.Text.Json settings.
                             Dim vpJsonSer As String = System.Text.Json.JsonSerializer.Serialize(Of C_Access)(vlLaunchAccess, CType(Nothing, System.Text.Json.JsonSerializerOptions))
-                            SyncLock AccessJsonCache
-                                AccessJsonCache(vlDeferModule.GetName()) = vpJsonSer
+                            SyncLock SerializedAccess
+                                SerializedAccess(vlDeferModule.GetModuleId()) = vpJsonSer
                             End SyncLock
                         Catch
                         End Try
                     End If
 
-                    Logger.Write(E_Level.Info, $"C_Host[{vlDeferModule.GetName()}]: launched (icon={vlLaunchAccess.State}, broker={vlAccess.State})")
+                    Logger.Write(E_Level.Info, $"C_Host[{vlDeferModule.GetModuleId()}]: launched (icon={vlLaunchAccess.State}, broker={vlAccess.State})")
 
                 Catch ex As Exception
-                    Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetName()}] launch failed: {ex.Message}")
+                    Logger.Write(E_Level.Warning, $"C_Host[{vlDeferModule.GetModuleId()}] launch failed: {ex.Message}")
                 End Try
             Next
 
@@ -551,14 +409,14 @@ Partial Public Class C_Host
     '''   <c>LatestRev</c> offered by Nexus. When a newer version is offered,
     '''   fetches and installs it; the update applies on the next Inventor
     '''   restart.</summary>
-    Private Sub CheckUpdates(ByVal keys As IList(Of String))
+    Private Sub UpdateModules(ByVal keys As IList(Of String))
         Try
             ' With no response, no module map or no loaded modules, the check returns without
             ' logging.
             If _relayResponse Is Nothing OrElse _relayResponse.Modules Is Nothing Then Return
-            If Modules Is Nothing Then Return
+            If _modules Is Nothing Then Return
 
-            Dim vlInstaller As New C_Install(Pack)
+            Dim vlInstaller As New C_Install(_pack)
 
             'Per-call collection of freshly-installed (moduleId, newVersion)
             'pairs, handled in one block after the module loop.
@@ -566,24 +424,24 @@ Partial Public Class C_Host
 
             ' Only modules with a loaded instance are checked. The device module is included when
             ' it is loaded.
-            For Each vlMod As ModuleInfo In Modules.Where(Function(m) m.IsLoaded() AndAlso m.GetModule() IsNot Nothing)
+            For Each vlMod As ModuleEntry In _modules.Where(Function(m) m.IsValid() AndAlso m.GetModule() IsNot Nothing)
                 Try
                     'Look up the Nexus module info for this key
                     Dim vlNexusMod As C_ModRelay = Nothing
                     ' A module Nexus does not list, or lists without a newer LatestRev, is skipped
                     ' silently.
-                    If Not _relayResponse.Modules.TryGetValue(vlMod.GetName(), vlNexusMod) Then Continue For
+                    If Not _relayResponse.Modules.TryGetValue(vlMod.GetModuleId(), vlNexusMod) Then Continue For
                     If vlNexusMod Is Nothing OrElse Not vlNexusMod.HasUpdate Then Continue For
                     If Logger.IsBlank(vlNexusMod.LatestRev) Then Continue For
 
                     'Skip updates for modules with auto-update off, unless requested.
-                    If Not IsAutoUpdateEnabled(vlMod.GetName()) Then
+                    If Not IsAutoUpdateEnabled(vlMod.GetModuleId()) Then
                         ' Keys only override auto-update being off; they do not narrow the loop.
                         ' Modules with auto-update on are updated whether listed or not. Key
                         ' matching is case-sensitive. With keys Nothing, modules with auto-update
                         ' off are always skipped.
-                        If keys Is Nothing OrElse Not keys.Any(Function(x) x.Equals(vlMod.GetName())) Then
-                            Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetName()}]: auto-update off — skipping")
+                        If keys Is Nothing OrElse Not keys.Any(Function(x) x.Equals(vlMod.GetModuleId())) Then
+                            Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetModuleId()}]: auto-update off — skipping")
                             Continue For
                         End If
                     End If
@@ -600,57 +458,57 @@ Partial Public Class C_Host
                     Try
                         ' Staged versions live under modules root\name\channel. LatestRev "3.2"
                         ' matches any folder starting with "v3.2_".
-                        Dim vlModFolder As String = Path.Combine(Logger.GetModulesRoot(), vlMod.GetName(), Channel)
+                        Dim vlModFolder As String = IO.Path.Combine(Logger.GetModulesRoot(), vlMod.GetModuleId(), Channel)
                         If Directory.Exists(vlModFolder) Then
                             ' If the staged check throws, it is logged and the download goes ahead
                             ' anyway.
                             Dim vlStagedVersion As String = Directory.EnumerateDirectories(vlModFolder, $"v{vlNexusMod.LatestRev}_*").FirstOrDefault()
                             If vlStagedVersion IsNot Nothing Then
-                                Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetName()}]: v{vlNexusMod.LatestRev} already staged ({Path.GetFileName(vlStagedVersion)}) — skip download")
+                                Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetModuleId()}]: v{vlNexusMod.LatestRev} already staged ({IO.Path.GetFileName(vlStagedVersion)}) — skip download")
                                 Continue For
                             End If
                         End If
                     Catch exStaged As Exception
-                        Logger.Write(E_Level.Warning, $"C_Host[{vlMod.GetName()}] staged-version check: {exStaged.Message}")
+                        Logger.Write(E_Level.Warning, $"C_Host[{vlMod.GetModuleId()}] staged-version check: {exStaged.Message}")
                     End Try
 
-                    Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetName()}]: update available {vlCurrentRev} → {vlNexusMod.LatestRev}")
+                    Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetModuleId()}]: update available {vlCurrentRev} → {vlNexusMod.LatestRev}")
 
-                    Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetName()}]: fetching {vlNexusMod.LatestRev} ({Channel})…")
+                    Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetModuleId()}]: fetching {vlNexusMod.LatestRev} ({Channel})…")
 
                     Dim vlFetchResult As C_FetchResponse = FetchPackage(
-                        vlMod.GetName(),
+                        vlMod.GetModuleId(),
                         Channel,
                         vlNexusMod.LatestRev)
 
                     ' A failed fetch affects only this module; the loop moves on to the next one.
                     If vlFetchResult Is Nothing OrElse Not vlFetchResult.Ok Then
                         Dim vlErrMsg As String = If(vlFetchResult IsNot Nothing, vlFetchResult.Reason, "no response")
-                        Logger.Write(E_Level.Warning, $"C_Host[{vlMod.GetName()}]: fetch failed — {vlErrMsg}")
+                        Logger.Write(E_Level.Warning, $"C_Host[{vlMod.GetModuleId()}]: fetch failed — {vlErrMsg}")
                         Continue For
                     End If
 
                     ' Sha256 may be Nothing. Math.Min keeps Substring from throwing on hashes
                     ' shorter than 12 characters.
                     Dim vlShaText As String = If(vlFetchResult.Sha256, "?")
-                    Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetName()}]: fetch ok — sha256={vlShaText.Substring(0, Math.Min(12, vlShaText.Length))}…")
+                    Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetModuleId()}]: fetch ok — sha256={vlShaText.Substring(0, Math.Min(12, vlShaText.Length))}…")
 
                     'Support date from the module's plan, when there is one.
                     Dim mModDate As Date? = Nothing
                     Try
-                        Dim mAccess As C_Access = ComputeAccess(vlMod.GetName(), _relayResponse)
+                        Dim mAccess As C_Access = BuildModuleAccess(vlMod.GetModuleId(), _relayResponse)
                         If mAccess IsNot Nothing AndAlso mAccess.Plan IsNot Nothing Then
                             mModDate = mAccess.Plan.Support
                         End If
                     Catch
                     End Try
 
-                    Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetName()}]: installing {vlNexusMod.LatestRev}…")
+                    Logger.Write(E_Level.Info, $"C_Host[{vlMod.GetModuleId()}]: installing {vlNexusMod.LatestRev}…")
                     ' Install and finalize use the version the fetch reports, while logs and the
                     ' notification list use LatestRev. The support date may be Nothing when the
                     ' plan could not be computed.
                     Dim vlUpdateResult As C_InstallResult = vlInstaller.f_update(
-                        vlMod.GetName(),
+                        vlMod.GetModuleId(),
                         Channel,
                         vlFetchResult.Version,
                         vlFetchResult.Url,
@@ -660,17 +518,17 @@ Partial Public Class C_Host
 
                     If vlUpdateResult.Success Then
                         Logger.Write(E_Level.Info,
-                            $"C_Host[{vlMod.GetName()}]: {vlNexusMod.LatestRev} ready — applies on next restart")
+                            $"C_Host[{vlMod.GetModuleId()}]: {vlNexusMod.LatestRev} ready — applies on next restart")
                         vlInstalled.Add(New KeyValuePair(Of String, String)(
-                            vlMod.GetName(), vlNexusMod.LatestRev))
-                        FinalizeInstall(vlInstaller, vlMod.GetName(), vlFetchResult.Version, mModDate)
+                            vlMod.GetModuleId(), vlNexusMod.LatestRev))
+                        FinalizeInstall(vlInstaller, vlMod.GetModuleId(), vlFetchResult.Version, mModDate)
                     Else
                         Logger.Write(E_Level.Warning,
-                            $"C_Host[{vlMod.GetName()}]: install failed — {vlUpdateResult.Reason}")
+                            $"C_Host[{vlMod.GetModuleId()}]: install failed — {vlUpdateResult.Reason}")
                     End If
 
                 Catch ex As Exception
-                    Logger.Write(E_Level.Error, $"C_Host[{vlMod.GetName()}] update: {ex.Message}")
+                    Logger.Write(E_Level.Error, $"C_Host[{vlMod.GetModuleId()}] update: {ex.Message}")
                 End Try
             Next
 

@@ -1,15 +1,5 @@
 Imports System.Runtime.InteropServices
 
-Namespace [Global]
-''' <summary>
-''' VerifyFile returns the raw WinVerifyTrust status, not one of these values.
-''' </summary>
-Public Enum E_TrustResult
-    Verified = 0
-    NoManifest = 1
-    Failed = 2
-End Enum
-End Namespace
 
 Friend NotInheritable Class TrustVerifier
 

@@ -58,7 +58,7 @@ Namespace Host
                     End SyncLock
                     For Each name As String In names
                         Try
-                            ReloadModule(name)
+                            VerifyAndLoadModule(name)
                         Catch ex As Exception
                             Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473257054), name, ex.Message))
                         End Try
@@ -111,7 +111,7 @@ Namespace Host
                         For Each entry As ModuleEntry In _modules
                             ' A module already in _modules or in a live hot session is refused,
                             ' which stops it being loaded twice.
-                            If entry IsNot Nothing AndAlso String.Equals(entry.Name, moduleName, StringComparison.OrdinalIgnoreCase) Then
+                            If entry IsNot Nothing AndAlso String.Equals(entry.GetModuleId(), moduleName, StringComparison.OrdinalIgnoreCase) Then
                                 Return StringTable.GetString(-1473256563)
                             End If
                         Next
@@ -175,7 +175,7 @@ Namespace Host
                     If _modules IsNot Nothing Then
                         target = Nothing
                         For Each entry As ModuleEntry In _modules
-                            If entry IsNot Nothing AndAlso String.Equals(entry.Name, moduleName, StringComparison.OrdinalIgnoreCase) Then
+                            If entry IsNot Nothing AndAlso String.Equals(entry.GetModuleId(), moduleName, StringComparison.OrdinalIgnoreCase) Then
                                 target = entry
                                 Exit For
                             End If
@@ -184,7 +184,7 @@ Namespace Host
                             Try
                                 ' A failure in Retire is only logged. The entry is still removed
                                 ' from _modules and counted as unloaded.
-                                target.Instance?.Retire()
+                                target.GetModule()?.Retire()
                             Catch ex As Exception
                                 Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473256356), moduleName, ex.Message))
                             End Try
@@ -391,9 +391,9 @@ Namespace Host
                 Dim addInRoot As String
                 ' Only enabled modules that have an instance implementing I_LegacyMigrator
                 ' contribute client ids.
-                For Each entry As ModuleEntry In _modules.Where(Function(e) e.IsEnabled AndAlso e.Instance IsNot Nothing)
+                For Each entry As ModuleEntry In _modules.Where(Function(e) e.IsValid() AndAlso e.GetModule() IsNot Nothing)
                     Try
-                        Dim migrator As I_LegacyMigrator = TryCast(entry.Instance, I_LegacyMigrator)
+                        Dim migrator As I_LegacyMigrator = TryCast(entry.GetModule(), I_LegacyMigrator)
                         If migrator Is Nothing Then
                             Continue For
                         End If
@@ -406,7 +406,7 @@ Namespace Host
                             If Not Logger.IsEmpty(normalized) Then
                                 ' Ids are normalized before they are used as keys. When two
                                 ' modules claim the same id, the one enumerated later wins.
-                                clientMap(normalized) = entry.Name
+                                clientMap(normalized) = entry.GetModuleId()
                             End If
                         Next
                     Catch
@@ -528,7 +528,7 @@ Namespace Host
                     Return
                 End If
                 Logger.Log(E_Level.Info, String.Format(StringTable.GetString(-1473254634), buttons.Count))
-                FilterCandidateAssemblies(buttons)
+                LoadButtons(buttons)
             Catch ex As Exception
                 Logger.Log(E_Level.Error, String.Format(StringTable.GetString(-1473254158), ex.Message))
             End Try

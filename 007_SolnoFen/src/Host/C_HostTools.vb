@@ -11,6 +11,11 @@ Partial Public Class C_Host
         Private _description As String
         Private _tags As List(Of String)
         Private _iconPath As String
+        Friend ModuleName As String
+        Friend ClientId As String
+        Friend Location As String
+        Friend DisplayName As String
+        Friend MatchingFiles As List(Of String)
     End Class
 
     ''' <summary>

@@ -32,7 +32,7 @@ Namespace Host
 
                 ' Build a note for the user.
                 Dim listing = String.Join(StringTable.cy(-1473254238), addIns.Select(
-                    Function(item) String.Format(StringTable.cy(-1473274414), If(Logger.tx(item.sb()), item.ry(), item.sb()))))
+                    Function(item) String.Format(StringTable.cy(-1473274414), If(Logger.tx(item.DisplayName), item.ModuleName, item.DisplayName))))
                 ' The hidden owner form keeps the dialog from opening without a parent window. It
                 ' may be Nothing, and then MessageBox shows an unowned dialog.
                 Dim message = String.Format(StringTable.cy(-1473254229), clientId) & StringTable.cy(-1473254297) & listing & StringTable.cy(-1473254379)
@@ -46,8 +46,8 @@ Namespace Host
                         ' Remember the source of the first entry for the stored settings.
                         Dim source As String = String.Empty
                         For Each addIn In addIns
-                            If Logger.tx(source) Then source = addIn.sa()
-                            For Each legacyFile In addIn.wq()
+                            If Logger.tx(source) Then source = addIn.Location
+                            For Each legacyFile In addIn.MatchingFiles
                                 Try
                                     Dim backup As String = legacyFile & StringTable.cy(-1473310628)
                                     ' Deleting an old backup is best effort. If it fails,
@@ -60,9 +60,9 @@ Namespace Host
                                     ' Counts renamed files, not add-ins, so one add-in can add
                                     ' several.
                                     count += 1
-                                    Logger.di(E_Level.Info, String.Format(StringTable.cy(-1473310612), addIn.ry(), legacyFile))
+                                    Logger.di(E_Level.Info, String.Format(StringTable.cy(-1473310612), addIn.ModuleName, legacyFile))
                                 Catch ex As Exception
-                                    Logger.di(E_Level.Warning, String.Format(StringTable.cy(-1473310251), addIn.ry(), legacyFile, ex.Message))
+                                    Logger.di(E_Level.Warning, String.Format(StringTable.cy(-1473310251), addIn.ModuleName, legacyFile, ex.Message))
                                 End Try
                             Next
                         Next
@@ -171,9 +171,9 @@ Namespace Host
                 For Each entry In _modules
                     ' Entries that are Nothing, fail up(), or have no uq() are skipped. Names
                     ' compare case-insensitively and the first match wins.
-                    If entry IsNot Nothing AndAlso entry.up() AndAlso entry.uq() IsNot Nothing AndAlso
-                   String.Equals(entry.hg(), moduleName, StringComparison.OrdinalIgnoreCase) Then
-                        Return entry.uq()
+                    If entry IsNot Nothing AndAlso entry.IsValid() AndAlso entry.GetModule() IsNot Nothing AndAlso
+                   String.Equals(entry.GetModuleId(), moduleName, StringComparison.OrdinalIgnoreCase) Then
+                        Return entry.GetModule()
                     End If
                 Next
             Catch

@@ -1,0 +1,21 @@
+Imports System.Globalization
+
+''' <summary>
+''' The host's hidden-string resolver. The table itself is not part of the sources, so each id
+''' resolves to its own decimal text.
+''' </summary>
+Friend Module StringTable
+
+    Friend Function cy(id As Integer) As String
+        Return id.ToString(CultureInfo.InvariantCulture)
+    End Function
+
+    Friend Function [Get](id As Integer) As String
+        Return cy(id)
+    End Function
+
+    Friend Function GetString(id As Integer) As String
+        Return cy(id)
+    End Function
+
+End Module
