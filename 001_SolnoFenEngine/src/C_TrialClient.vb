@@ -33,7 +33,7 @@ Friend Class C_TrialClient
             End If
 
             Dim body As New Dictionary(Of String, String) From {
-                {"licenseKey", "/t/s"},
+                {"licenseKey", M_Settings.f_get(moduleId).LicenseKey},
                 {"deviceId", deviceId},
                 {"moduleId", moduleId},
                 {"ts", LorlatoLib.f_iso(LorlatoLib.f_now())} ' ISO string of the current time.

@@ -40,10 +40,11 @@ Public Class C_RelayStandIn
         t.Start()
     End Sub
 
-    ''' <summary>The public half of the key pair that signs every manifest and envelope.</summary>
+    ''' <summary>The modulus (base64url, exponent AQAB) of the key pair that signs every manifest and
+    ''' envelope: the value of the engine's trusted-key setting SOLNOFEN_TRUST_KEY.</summary>
     Public ReadOnly Property PublicKey As String
         Get
-            Return m_rsa.ToXmlString(False)
+            Return Convert.ToBase64String(m_rsa.ExportParameters(False).Modulus).TrimEnd("="c).Replace("+"c, "-"c).Replace("/"c, "_"c)
         End Get
     End Property
 
@@ -150,7 +151,9 @@ Public Class C_RelayStandIn
             doc = New With {.ServerMoment = DateTime.UtcNow, .Grace_Days = 6, .Modules = mods,
                             .Notices = New List(Of String), .RevokedCerts = New List(Of String)}
         End If
-        Dim d = Convert.ToBase64String(f_seal(Encoding.UTF8.GetBytes(JsonSerializer.Serialize(doc)), body("deviceId")))
+        Dim deviceId As String = Nothing
+        body?.TryGetValue("deviceId", deviceId)
+        Dim d = Convert.ToBase64String(f_seal(Encoding.UTF8.GetBytes(JsonSerializer.Serialize(doc)), If(deviceId, "")))
         Return New Dictionary(Of String, String) From {{"d", d}, {"s", f_sign(Encoding.UTF8.GetBytes(d))}}
     End Function
 
@@ -158,9 +161,17 @@ Public Class C_RelayStandIn
         Return Convert.ToBase64String(m_rsa.SignData(data, HashAlgorithmName.SHA256, RSASignaturePadding.Pkcs1))
     End Function
 
-    ' Seals a document to one device, as the engine's C_Pack.f_open opens it.
+    ' Seals a document to one device: [salt 32][IV 16][AES-CBC-PKCS7, key HMAC-SHA256(salt, device id)].
     Private Function f_seal(data As Byte(), deviceId As String) As Byte()
-        Throw New NotImplementedException()
+        Using rng = RandomNumberGenerator.Create(), h As New HMACSHA256(), a = Aes.Create()
+            Dim salt(31) As Byte
+            rng.GetBytes(salt)
+            h.Key = salt
+            a.Key = h.ComputeHash(Encoding.UTF8.GetBytes(deviceId))
+            Using enc = a.CreateEncryptor()
+                Return salt.Concat(a.IV).Concat(enc.TransformFinalBlock(data, 0, data.Length)).ToArray()
+            End Using
+        End Using
     End Function
 
     Private Shared Sub mReply(ctx As HttpListenerContext, data As Byte())

@@ -1,0 +1,103 @@
+Imports System.IO
+Imports System.IO.Compression
+Imports System.Net
+Imports System.Net.Sockets
+Imports SolnoFen.Engine
+Imports SolnoFen.Global
+Imports Xunit
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The engine's network jobs against the relay stand-in, on a free loopback port, with a temporary
+''' data folder and a folder of two module packages.
+''' </summary>
+Public Class RelayTests
+    Implements IDisposable
+
+    Private ReadOnly m_root As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+    Private ReadOnly m_relay As Relay.C_RelayStandIn
+    Private ReadOnly m_pack As New C_Pack()
+    Private ReadOnly m_device As New C_Device()
+
+    Public Sub New()
+        Dim packages As String = Path.Combine(m_root, "packages")
+        Directory.CreateDirectory(packages)
+        mPackage(Path.Combine(packages, "ModA-1.2.0.zip"), "ModA", "1.2.0")
+        mPackage(Path.Combine(packages, "ModB-2.0.1.zip"), "ModB", "2.0.1")
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(m_root, "config"))
+        m_relay = New Relay.C_RelayStandIn(mFreePort(), packages)
+        Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, m_relay.BaseUrl)
+        Environment.SetEnvironmentVariable(C_Pack.Trust_Setting, m_relay.PublicKey)
+    End Sub
+
+    Private Shared Sub mPackage(zipPath As String, moduleId As String, version As String)
+        Using zip = ZipFile.Open(zipPath, ZipArchiveMode.Create)
+            Using w As New StreamWriter(zip.CreateEntry("_manifest.id").Open())
+                w.Write($"{{""ModuleId"":""{moduleId}"",""Runtime"":""net48"",""Version"":""{version}""}}")
+            End Using
+            Using w As New StreamWriter(zip.CreateEntry(moduleId & ".txt").Open())
+                w.Write(moduleId)
+            End Using
+        End Using
+    End Sub
+
+    Private Shared Function mFreePort() As Integer
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Return port
+    End Function
+
+    <Fact>
+    Public Sub SignInIsRefused()
+        Dim store As New C_Store(m_pack, m_device)
+        Assert.Equal(E_SignInResult.Refused, New C_Courier(m_pack).f_signIn(m_device, store, "KEY-1234"))
+        Assert.Equal("locked", store.f_recall().Modules("ModA").State)
+    End Sub
+
+    <Fact>
+    Public Sub TrialIsRefusedWithTheRelaysReason()
+        Dim result = M_TrialFlow.f_start(m_device.f_id(), "ModA", "", m_pack, New C_Courier(m_pack), "test")
+        Assert.False(result.Ok)
+        Assert.Equal("trial_refused", result.Reason)
+    End Sub
+
+    <Fact>
+    Public Sub CatalogueListsBothPackagesWithTheirVersions()
+        Dim items = New C_CatalogClient(New C_Courier(m_pack)).f_list()
+        Assert.Equal({"ModA 1.2.0", "ModB 2.0.1"}, items.Select(Function(i) $"{i.ModuleId} {i.LatestRev}").OrderBy(Function(s) s))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateIsDownloadedAndInstalled()
+        Dim fetch = New C_CatalogClient(New C_Courier(m_pack)).f_fetch("ModB", "net48", "")
+        Dim result = New C_Install(m_pack).f_update("ModB", "net48", fetch.Version, fetch.Url, fetch.Sha256)
+        Assert.True(result.Success, result.Reason)
+        Assert.Equal("ModB", File.ReadAllText(Path.Combine(result.DestDir, "ModB.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub DownloadWithAnotherHashIsRefused()
+        Dim fetch = New C_CatalogClient(New C_Courier(m_pack)).f_fetch("ModA", "net48", "1.2.0")
+        Dim result = New C_Install(m_pack).f_update("ModA", "net48", fetch.Version, fetch.Url, New String("0"c, 64))
+        Assert.Equal("SHA-256 mismatch.", result.Reason)
+    End Sub
+
+    <Fact>
+    Public Sub UnreachableRelayTakesTheOfflinePath()
+        m_relay.Dispose()
+        Assert.False(C_NetStatus.f_isOnlineNow(700))
+        Assert.Equal(E_SignInResult.Offline, New C_Courier(m_pack).f_signIn(m_device, New C_Store(m_pack, m_device), "KEY-1234"))
+        Assert.Equal(1, C_Connectivity.f_read().ConsecutiveOffline)
+        Assert.Empty(New C_CatalogClient(New C_Courier(m_pack)).f_list())
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_relay.Dispose()
+        Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, Nothing)
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
+        Directory.Delete(m_root, True)
+    End Sub
+End Class
