@@ -32,6 +32,17 @@ Friend Class C_CatalogClient
         Return If(fetch, New C_FetchResponse With {.Ok = False, .Reason = "Could not reach the relay."})
     End Function
 
+    ''' <summary>
+    ''' Downloads and installs the chosen version of a catalogue item (its latest when none is chosen):
+    ''' blank when installed, else why not.
+    ''' </summary>
+    Friend Function f_install(item As C_CatalogItem, install As C_Install) As String
+        Dim fetch As C_FetchResponse = f_fetch(item.ModuleId, item.Runtime, If(item.SelectedVersion, item.LatestRev))
+        If Not fetch.Ok Then Return fetch.Reason
+        Dim result As C_InstallResult = install.f_update(item.ModuleId, item.Runtime, fetch.Version, fetch.Url, fetch.Sha256)
+        Return If(result.Success, String.Empty, result.Reason)
+    End Function
+
 End Class
 
 ''' <summary>

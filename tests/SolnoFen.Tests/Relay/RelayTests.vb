@@ -72,10 +72,10 @@ Public Class RelayTests
 
     <Fact>
     Public Sub UpdateIsDownloadedAndInstalled()
-        Dim fetch = New C_CatalogClient(New C_Courier(m_pack)).f_fetch("ModB", "net48", "")
-        Dim result = New C_Install(m_pack).f_update("ModB", "net48", fetch.Version, fetch.Url, fetch.Sha256)
-        Assert.True(result.Success, result.Reason)
-        Assert.Equal("ModB", File.ReadAllText(Path.Combine(result.DestDir, "ModB.txt")))
+        Dim client As New C_CatalogClient(New C_Courier(m_pack))
+        Assert.Equal("", client.f_install(client.f_list().First(Function(i) i.ModuleId = "ModB"), New C_Install(m_pack)))
+        Assert.Equal("2.0.1", C_Install.f_installedHighest("ModB", "net48"))
+        Assert.Single(Directory.GetFiles(Path.Combine(m_root, "config"), "ModB.txt", SearchOption.AllDirectories))
     End Sub
 
     <Fact>
