@@ -6,8 +6,6 @@ Imports SolnoFen.Engine
 Imports SolnoFen.Global
 Imports Xunit
 
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>
 ''' The engine's network jobs against the relay stand-in, on a free loopback port, with a temporary
 ''' data folder and a folder of two module packages.
@@ -25,7 +23,7 @@ Public Class RelayTests
         Directory.CreateDirectory(packages)
         mPackage(Path.Combine(packages, "ModA-1.2.0.zip"), "ModA", "1.2.0")
         mPackage(Path.Combine(packages, "ModB-2.0.1.zip"), "ModB", "2.0.1")
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(m_root, "config"))
+        EngineHome.s_fresh()
         m_relay = New Relay.C_RelayStandIn(mFreePort(), packages)
         Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, m_relay.BaseUrl)
         Environment.SetEnvironmentVariable(C_Pack.Trust_Setting, m_relay.PublicKey)
@@ -75,7 +73,7 @@ Public Class RelayTests
         Dim client As New C_CatalogClient(New C_Courier(m_pack))
         Assert.Equal("", client.f_install(client.f_list().First(Function(i) i.ModuleId = "ModB"), New C_Install(m_pack)))
         Assert.Equal("2.0.1", C_Install.f_installedHighest("ModB", "net48"))
-        Assert.Single(Directory.GetFiles(Path.Combine(m_root, "config"), "ModB.txt", SearchOption.AllDirectories))
+        Assert.Single(Directory.GetFiles(Environment.GetEnvironmentVariable("XDG_CONFIG_HOME"), "ModB.txt", SearchOption.AllDirectories))
     End Sub
 
     <Fact>
@@ -97,7 +95,6 @@ Public Class RelayTests
     Public Sub Dispose() Implements IDisposable.Dispose
         m_relay.Dispose()
         Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, Nothing)
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
         Directory.Delete(m_root, True)
     End Sub
 End Class
