@@ -7,47 +7,44 @@ Friend Class AppSettings
     Public Property M_LastUsedLanguage As String = String.Empty
 End Class
 
-' The module's language: the global language file (M_GlobalLanguage) applied to the Localizer.
+' The module's language: the global language (M_GlobalLanguage) applied to this module's texts.
 Friend Module AppSettings2
 
-    Private ReadOnly _onLanguageChanged As Action(Of String) = Sub(culture) ApplySavedCulture()
+    Private ReadOnly m_Language As New C_ModuleLanguage(GetType(AppSettings2).Assembly.GetName().Name, GetType(AppSettings2).Assembly)
 
     Friend Function GetSavedCulture() As String
         Return M_GlobalLanguage.f_get()
     End Function
 
     Friend Function GetDefaultCulture() As String
-        Return M_GlobalLanguage.f_getLastUsed()
+        Return m_Language.f_resolveActiveLanguage()
     End Function
 
     Friend Sub SaveCulture(culture As String)
         M_GlobalLanguage.s_set(culture)
-        M_GlobalLanguage.s_setLastUsed(culture)
         ApplySavedCulture()
     End Sub
 
     Friend Sub ApplySavedCulture()
-        Dim asm As Reflection.Assembly = GetType(AppSettings2).Assembly
-        Localizer.s_init(asm.GetName().Name, asm, GetSavedCulture())
+        m_Language.s_applyActiveLanguage()
     End Sub
 
     Friend Sub Reload()
         ApplySavedCulture()
     End Sub
 
-    ' Start-up: follow language changes made by other modules.
+    ' Start-up: follow the language changes made in other modules, then apply the saved one.
     Friend Sub ux()
-        M_GlobalLanguage.s_subscribe(_onLanguageChanged)
+        m_Language.s_subscribeGlobal()
     End Sub
 
-    ' Start-up: apply the saved language.
     Friend Sub uv()
         ApplySavedCulture()
     End Sub
 
     ' Shut-down.
     Friend Sub uw()
-        M_GlobalLanguage.s_unsubscribe(_onLanguageChanged)
+        m_Language.s_unsubscribeGlobal()
     End Sub
 
 End Module

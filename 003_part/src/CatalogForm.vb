@@ -522,7 +522,7 @@ Partial Friend NotInheritable Class CatalogForm
     Dim installed_Ids As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
     Try
-      Dim modules_Root As String = Path.Combine(FileAndHashHelpers.GetAppDataRoot(), "Modules")
+      Dim modules_Root As String = LorlatoLib.f_modulesRoot()
 
       ' Any failure gives an empty set, so every module is then shown as not installed.
       If Not QuaneRia.oGF.f_Directory_exists(modules_Root) Then Return installed_Ids
@@ -544,7 +544,7 @@ Partial Friend NotInheritable Class CatalogForm
 
       ' A Nothing runtime combines to the module folder itself, so version folders are then
       ' searched one level higher.
-      Dim runtime_Directory As String = Path.Combine(FileAndHashHelpers.GetAppDataRoot(), "Modules", module_Id, If(module_Runtime, String.Empty))
+      Dim runtime_Directory As String = Path.Combine(LorlatoLib.f_modulesRoot(), module_Id, If(module_Runtime, String.Empty))
 
       If Not QuaneRia.oGF.f_Directory_exists(runtime_Directory) Then Return String.Empty
 

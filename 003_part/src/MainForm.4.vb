@@ -42,10 +42,10 @@ Partial Friend NotInheritable Class MainForm
             Dim oImgResolver As Func(Of String, Object) = TryCast(oImgResolverObj, Func(Of String, Object))
 
             '---------------------------------------------------------------------------------------------------
-            '** AUTHORITATIVE ENUMERATION: list every module folder directly from the disk S-Modules folder,
+            '** AUTHORITATIVE ENUMERATION: list every module folder directly from the host's modules folder,
             '** not from the settings registry. A folder can exist without a settings entry, so the folder
             '** is ground truth; every module folder becomes exactly one row.
-            Dim sModulesPath As String = Path.Combine(FileAndHashHelpers.GetAppDataRoot(), "S-Modules")
+            Dim sModulesPath As String = LorlatoLib.f_modulesRoot()
             Dim oSW1 As Stopwatch = Stopwatch.StartNew()
             Dim nSettingsOrGetAll As Long = 0L
             Dim nVersionsOrIcon As Long = 0L

@@ -41,7 +41,7 @@ Partial Friend NotInheritable Class MainForm
 				End If
 			Next
 
-			Dim folderModule As String = System.IO.Path.Combine(FileAndHashHelpers.GetAppDataRoot(), "Modules", Project)
+			Dim folderModule As String = System.IO.Path.Combine(LorlatoLib.f_modulesRoot(), Project)
 			If Not QuaneRia.oGF.f_Directory_exists(folderModule) Then
 				Return Nothing
 			End If
@@ -117,7 +117,7 @@ Partial Friend NotInheritable Class MainForm
 				End If
 			Next
 
-			Dim folderModule As String = System.IO.Path.Combine(FileAndHashHelpers.GetAppDataRoot(), "Modules", Project)
+			Dim folderModule As String = System.IO.Path.Combine(LorlatoLib.f_modulesRoot(), Project)
 			If Not QuaneRia.oGF.f_Directory_exists(folderModule) Then
 				Return Nothing
 			End If

@@ -74,7 +74,7 @@ Partial Friend NotInheritable Class MainForm
             ' level.
             Try
                 Dim sw = System.Diagnostics.Stopwatch.StartNew()
-                Dim version_text = ResolveInstalledVersion(System.IO.Path.Combine(FileAndHashHelpers.GetAppDataRoot(), StringTable.Lookup(1110161166), module_row.ModuleId), module_row.ModuleId, module_row.Version)
+                Dim version_text = ResolveInstalledVersion(System.IO.Path.Combine(SolnoFen.Global.LorlatoLib.f_modulesRoot(), module_row.ModuleId), module_row.ModuleId, module_row.Version)
                 countLabel.Text = If(FileAndHashHelpers.IsBlank(version_text), StringTable.Lookup(1110148190), version_text)
                 Dim elapsed_ms = sw.ElapsedMilliseconds
                 If elapsed_ms > 100 Then

@@ -406,7 +406,7 @@ Partial Friend NotInheritable Class MainForm
     Private Shared Sub CacheIconFolders()
         Dim folderName As String
         Dim img As Image
-        Dim rootPath As String = Path.Combine(FileAndHashHelpers.GetAppDataRoot(), StringTable.Lookup(1110161166))
+        Dim rootPath As String = LorlatoLib.f_modulesRoot()
         If QuaneRia.oGF.f_Directory_exists(rootPath) Then
             ' Errors inside one folder are logged and the loop moves on. An error from
             ' GetDirectories itself ends the scan and reaches the caller.

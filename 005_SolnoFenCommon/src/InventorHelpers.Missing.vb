@@ -87,6 +87,10 @@ Partial Friend Class InventorHelpers
         Return IO.Path.Combine(oParts)
     End Function
 
+    Friend Function f_Path_GetTempPath() As String
+        Return IO.Path.GetTempPath()
+    End Function
+
     Friend Function f_Path_GetAbsolutePath(oRelative As String, oBase As String) As String
         Return IO.Path.GetFullPath(IO.Path.Combine(oBase, oRelative))
     End Function

@@ -16,6 +16,10 @@ Friend Module QuaneRia
         End Get
     End Property
 
+    ' The bridge (core cockpit) module's id, and the access text shown before a module's access is known.
+    Friend Const cc_LorlatoModuleId As String = "bm.lorlato.mod.bridge"
+    Friend Const cc_NotAuthorized As String = "Not authorized"
+
     'add-in GUIDs
     Friend g_addInClientId As String = "{A646FED5-2CC0-41FC-BD6D-192012D73736}" 'default value
 
