@@ -1,4 +1,3 @@
-Imports System.Text
 Imports System.Windows.Forms
 Imports SolnoFen.Engine
 Imports SolnoFen.Global
@@ -104,33 +103,15 @@ Namespace Host
             End If
         End Sub
 
-        ''' <summary>
-        ''' Asks the relay for this seat's licence state. Only a signed answer sealed to this
-        ''' device is taken; it becomes the host's response and is cached.
-        ''' </summary>
+        ''' <summary>Asks the relay for this seat's licence state; a verified answer becomes the host's response.</summary>
         Private Function SyncWithRelay(deviceId As String, attempt As Integer) As Boolean
-            Try
-                Dim raw As Byte() = Courier.f_send("sync", New Dictionary(Of String, String) From {{"deviceId", deviceId}, {"attempt", CStr(attempt)}})
-                C_Connectivity.f_recordCheck(raw IsNot Nothing)
-                If raw Is Nothing Then Return False
-                Dim env = LorlatoLib.f_parse(Of Dictionary(Of String, String))(Encoding.UTF8.GetString(raw))
-                If env Is Nothing OrElse Not env.ContainsKey("d") OrElse Not env.ContainsKey("s") OrElse
-                   Not _pack.f_authentic(Encoding.UTF8.GetBytes(env("d")), env("s")) Then
-                    Logger.Log(E_Level.Warning, "[C_Host] Relay answer not authentic.")
-                    Return False
-                End If
-                Dim response = LorlatoLib.f_parse(Of C_RelayResponse)(_pack.f_open(Convert.FromBase64String(env("d")), deviceId))
-                If response Is Nothing Then Return False
-                _relayResponse = response
-                _autoLink = response.AutoLink
-                _store.f_save(response)
-                _vaultRecord = _vault.f_retrieve()
-                Threading.Interlocked.Exchange(_activationState, 1)
-                Return True
-            Catch ex As Exception
-                Logger.Log(E_Level.Warning, $"[C_Host] Relay sync failed: {ex.Message}")
-                Return False
-            End Try
+            Dim response As C_RelayResponse = Courier.f_sync(_device, _store)
+            If response Is Nothing Then Return False
+            _relayResponse = response
+            _autoLink = response.AutoLink
+            _vaultRecord = _vault.f_retrieve()
+            Threading.Interlocked.Exchange(_activationState, 1)
+            Return True
         End Function
 
         ''' <summary>The response is past its cache hours.</summary>
@@ -240,35 +221,23 @@ Namespace Host
             Return M_Settings.f_get(moduleId).AutoUpdate
         End Function
 
-        ''' <summary>Where the relay offers a module's package of the runtime and version, with its SHA-256.</summary>
         Private Function FetchPackage(moduleId As String, runtime As String, version As String) As C_FetchResponse
-            Dim raw = Courier.f_send("fetch", New Dictionary(Of String, String) From {{"deviceId", _device.f_id()}, {"moduleId", moduleId}, {"runtime", runtime}, {"version", version}})
-            Return If(raw Is Nothing, Nothing, LorlatoLib.f_parse(Of C_FetchResponse)(Encoding.UTF8.GetString(raw)))
+            Return New C_CatalogClient(Courier).f_fetch(moduleId, runtime, version)
         End Function
 
-        ''' <summary>The module catalogue the relay serves.</summary>
         Private Function GetCatalog() As List(Of C_CatalogItem)
-            Dim raw = Courier.f_send("catalog", New Dictionary(Of String, String) From {{"deviceId", _device.f_id()}})
-            Return If(raw Is Nothing, New List(Of C_CatalogItem), LorlatoLib.f_parse(Of List(Of C_CatalogItem))(Encoding.UTF8.GetString(raw)))
-        End Function
-
-        ''' <summary>Fetches and installs one version of a module; empty on success, else the reason.</summary>
-        Private Function InstallVersion(moduleId As String, version As String) As String
-            Dim fetched = FetchPackage(moduleId, Channel, version)
-            If fetched Is Nothing OrElse Not fetched.Ok Then Return If(fetched?.Reason, "relay unreachable")
-            Dim result = New C_Install(_pack).f_update(moduleId, Channel, fetched.Version, fetched.Url, fetched.Sha256)
-            Return If(result.Success, String.Empty, result.Reason)
+            Return New C_CatalogClient(Courier).f_list()
         End Function
 
         Private Function InstallCatalogItem(item As C_CatalogItem) As String
-            Return InstallVersion(item.ModuleId, If(item.SelectedVersion, item.LatestRev))
+            Return New C_CatalogClient(Courier).f_install(item, New C_Install(_pack))
         End Function
 
         ''' <summary>Installs the revision the licence covers (the relay's latest for the module).</summary>
         Private Function BestFitDowngrade(moduleId As String) As String
             Dim relay As C_ModRelay = Nothing
             If _relayResponse?.Modules Is Nothing OrElse Not _relayResponse.Modules.TryGetValue(moduleId, relay) Then Return "module not licensed"
-            Return InstallVersion(moduleId, relay.LatestRev)
+            Return InstallCatalogItem(New C_CatalogItem With {.ModuleId = moduleId, .Runtime = Channel, .SelectedVersion = relay.LatestRev})
         End Function
 
         ''' <summary>"moduleId@version": pins the module to that version and installs it.</summary>
@@ -278,7 +247,7 @@ Namespace Host
             Dim settings = M_Settings.f_get(parts(0))
             settings.PinnedVersion = parts(1)
             M_Settings.s_write(parts(0), settings)
-            Return InstallVersion(parts(0), parts(1))
+            Return InstallCatalogItem(New C_CatalogItem With {.ModuleId = parts(0), .Runtime = Channel, .SelectedVersion = parts(1)})
         End Function
 
         Private Function InstallFromFile(filePath As String) As String
@@ -329,7 +298,7 @@ Namespace Host
             Logger.Log(E_Level.Info, $"[C_Host] Catalogue: {GetCatalog().Count} module(s).")
         End Sub
 
-        ' The bridge's desk, sign-in, device module and UI services: the bridge issue lines these up.
+        ' The bridge's desk, device module and UI services: the bridge issue lines these up.
         Private Sub PublishUiServices(hostAssembly As Reflection.Assembly)
         End Sub
 
@@ -344,8 +313,10 @@ Namespace Host
             Return False
         End Function
 
-        Private Function TrySignInBlocking(user As String) As E_SignInResult
-            Return E_SignInResult.Refused
+        Private Function TrySignInBlocking(licenseKey As String) As E_SignInResult
+            Dim result = Courier.f_signIn(_device, _store, licenseKey)
+            If result = E_SignInResult.Ok Then RefreshModules()
+            Return result
         End Function
 
         Private Class ProductDeactivator
