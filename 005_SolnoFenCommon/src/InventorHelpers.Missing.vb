@@ -216,17 +216,61 @@ Partial Friend Class InventorHelpers
         If oClose Then F_ProgressBar_Close(oProgressBar) Else If bShow Then F_ProgressBar_Message(oProgressBar, sMessage)
     End Sub
 
-    ''' <summary>The outer intents for a bend dimension (not yet written: all intents are kept).</summary>
+    ''' <summary>
+    ''' The two outer intents that bound a bend dimension set: a vertical set runs from the corner's
+    ''' top or bottom side to the opposite side, a horizontal set from its left or right side. With
+    ''' oOutside, of the points on one side the one nearest the side the set is placed on is taken.
+    ''' </summary>
     Friend Function f_Sheet_Dims_AddBendDim_PartOf_Of_Outside_Intents(oIntents As List(Of GeometryIntent), oCorner As Enum_Corner, oVertical As Boolean, oOutside As Boolean) As List(Of GeometryIntent)
-        Return oIntents
+        Dim aSides() As Enum_Side = f_Enums_Corners_GetSidesFromCorner(oCorner)
+        Dim oStartSide As Enum_Side = If(oVertical, aSides(1), aSides(0))
+        Dim oPlaceSide As Enum_Side = If(oVertical, aSides(0), aSides(1))
+        Dim oResult As New List(Of GeometryIntent)
+        For Each oSide In {oStartSide, f_Enum_Side_Opposite(oStartSide)}
+            Dim oOnSide As List(Of GeometryIntent) = f_Sheet_GeometryIntent_GetAllPointsOnSide(oIntents, oSide)
+            If f_List_CheckListIsNothingOrEmpty(oOnSide) Then Return Nothing
+            If oOutside Then oOnSide = f_Sheet_GeometryIntent_GetAllPointsOnSide(oOnSide, oPlaceSide)
+            oResult.Add(f_List_FirstOrDefault(oOnSide))
+        Next
+        Return oResult
     End Function
 
-    ''' <summary>Centre lines of the slots (not yet written).</summary>
-    Private Sub BuildCurveSegments(oView As DrawingView, oSlots As Object, oSlotLines As List(Of Object), oFaceLines As List(Of Tuple(Of List(Of Object), String, List(Of Object))))
+    Private Function f_Enum_Side_Opposite(oSide As Enum_Side) As Enum_Side
+        Select Case oSide
+            Case Enum_Side.Left : Return Enum_Side.Right
+            Case Enum_Side.Right : Return Enum_Side.Left
+            Case Enum_Side.Top : Return Enum_Side.Bottom
+            Case Else : Return Enum_Side.Top
+        End Select
+    End Function
+
+    ''' <summary>The arcs of each slot in the view, whose centres get the centre marks.</summary>
+    Private Sub BuildCurveSegments(oView As DrawingView, oSlots As List(Of Tuple(Of ObjectCollection, Object)), oSlotCurves As List(Of Object), oFaceSpecs As List(Of Tuple(Of List(Of Object), String, List(Of Object))))
+        For Each oSlot In oSlots
+            Try
+                For Each oCurve In f_DrawCurves_Slot_Curves_ofFaceColl(oView, oSlot.Item1)
+                    If oCurve.ProjectedCurveType = Curve2dTypeEnum.kCircularArcCurve2d Then oSlotCurves.Add(oCurve)
+                Next
+            Catch : End Try
+        Next
     End Sub
 
-    ''' <summary>Centre lines of the rounded faces grouped by axis (not yet written).</summary>
-    Private Sub ProcessLineGroups(oView As DrawingView, oGroups As Dictionary(Of Object, List(Of Object)), oSlotLines As List(Of Object), oFaceLines As List(Of Tuple(Of List(Of Object), String, List(Of Object))))
+    ''' <summary>One centre line spec for each group of rounded faces on one axis, over the group's span in the view.</summary>
+    Private Sub ProcessLineGroups(oView As DrawingView, oGroups As Dictionary(Of Object, List(Of Object)), oSlotCurves As List(Of Object), oFaceSpecs As List(Of Tuple(Of List(Of Object), String, List(Of Object))))
+        Dim oSheet As Sheet = f_Sheet_View_Parent(oView)
+        For Each oGroup In oGroups
+            Try
+                Dim oAxis = TryCast(oGroup.Key, Inventor.LineSegment)
+                If oAxis Is Nothing Then Continue For
+                Dim oSpan As New f_v2_IslandSpan With {.axis3D = oAxis, .group = oGroup.Value,
+                    .StartPoint2d = f_Sheet_View_ModelToSheetSpace(oView, oAxis.StartPoint),
+                    .EndPoint2d = f_Sheet_View_ModelToSheetSpace(oView, oAxis.EndPoint)}
+                If oSpan.StartPoint2d Is Nothing OrElse oSpan.EndPoint2d Is Nothing OrElse oSpan.StartPoint2d.DistanceTo(oSpan.EndPoint2d) < 0.005 Then Continue For
+                oSpan.axis2d = CreateLineFromPoints(oSpan.StartPoint2d, oSpan.EndPoint2d)
+                Dim oSpec = BuildSpanIntent(oSheet, oView, oSpan)
+                If oSpec IsNot Nothing Then oFaceSpecs.Add(oSpec)
+            Catch : End Try
+        Next
     End Sub
 
     Partial Private NotInheritable Class BoundsState

@@ -10,7 +10,7 @@ Imports System.Collections
 Imports System.Collections.Generic
 
 Namespace Global.Inventor
-    ''' <summary>What every collection shares: it keeps what is added and hands it out by 1-based index or by name.</summary>
+    ''' <summary>What every collection shares: it keeps what is added and hands it out by 1-based index or by name (Name or InternalName).</summary>
     Public Class ItemList
         Implements IEnumerable
         Public ReadOnly Items As New List(Of Object)
@@ -31,10 +31,12 @@ Namespace Global.Inventor
         Protected Function ItemAt(index As Object) As Object
             If TypeOf index Is String Then
                 For Each o In Items
-                    Try
-                        If CStr(CallByName(o, "Name", CallType.Get)) = CStr(index) Then Return o
-                    Catch ex As MissingMemberException
-                    End Try
+                    For Each key In {"Name", "InternalName"}
+                        Try
+                            If CStr(CallByName(o, key, CallType.Get)) = CStr(index) Then Return o
+                        Catch ex As MissingMemberException
+                        End Try
+                    Next
                 Next
                 Throw New ArgumentException(CStr(index))
             End If
@@ -115,6 +117,22 @@ Namespace Global.Inventor
         Public Property Application As Application
     End Class
     Public Class ApplicationEvents
+        Public Event OnOpenDocument(DocumentObject As _Document, FullDocumentName As String, BeforeOrAfter As EventTimingEnum, Context As NameValueMap, ByRef HandlingCode As HandlingCodeEnum)
+        Public Event OnCloseDocument(DocumentObject As _Document, FullDocumentName As String, BeforeOrAfter As EventTimingEnum, Context As NameValueMap, ByRef HandlingCode As HandlingCodeEnum)
+        Public Event OnSaveDocument(DocumentObject As _Document, BeforeOrAfter As EventTimingEnum, Context As NameValueMap, ByRef HandlingCode As HandlingCodeEnum)
+        Public Event OnActivateDocument(DocumentObject As _Document, BeforeOrAfter As EventTimingEnum, Context As NameValueMap, ByRef HandlingCode As HandlingCodeEnum)
+        Public Sub RaiseOnOpenDocument(DocumentObject As _Document, FullDocumentName As String, BeforeOrAfter As EventTimingEnum, Context As NameValueMap, ByRef HandlingCode As HandlingCodeEnum)
+            RaiseEvent OnOpenDocument(DocumentObject, FullDocumentName, BeforeOrAfter, Context, HandlingCode)
+        End Sub
+        Public Sub RaiseOnCloseDocument(DocumentObject As _Document, FullDocumentName As String, BeforeOrAfter As EventTimingEnum, Context As NameValueMap, ByRef HandlingCode As HandlingCodeEnum)
+            RaiseEvent OnCloseDocument(DocumentObject, FullDocumentName, BeforeOrAfter, Context, HandlingCode)
+        End Sub
+        Public Sub RaiseOnSaveDocument(DocumentObject As _Document, BeforeOrAfter As EventTimingEnum, Context As NameValueMap, ByRef HandlingCode As HandlingCodeEnum)
+            RaiseEvent OnSaveDocument(DocumentObject, BeforeOrAfter, Context, HandlingCode)
+        End Sub
+        Public Sub RaiseOnActivateDocument(DocumentObject As _Document, BeforeOrAfter As EventTimingEnum, Context As NameValueMap, ByRef HandlingCode As HandlingCodeEnum)
+            RaiseEvent OnActivateDocument(DocumentObject, BeforeOrAfter, Context, HandlingCode)
+        End Sub
     End Class
     Public Class ApprenticeServerComponent
         Public Overridable Function Close() As Object
@@ -490,6 +508,7 @@ Namespace Global.Inventor
     End Class
     Public Class ButtonDefinition
         Inherits ControlDefinition
+        Public Property DisplayName As String
         Public Event OnExecute(Context As NameValueMap)
         Public Sub RaiseOnExecute(Context As NameValueMap)
             RaiseEvent OnExecute(Context)
@@ -801,14 +820,15 @@ Namespace Global.Inventor
     End Class
     Public Class ControlDefinitions
         Inherits ItemList
-        Public Function AddButtonDefinition(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing, Optional a6 As Object = Nothing, Optional a7 As Object = Nothing, Optional a8 As Object = Nothing) As [ButtonDefinition]
-            Return Store(New ButtonDefinition)
-        End Function
         Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [ControlDefinition]
             Get
                 Return ItemAt(a0)
             End Get
         End Property
+        ''' <summary>Arguments in the order the code passes them: display name, internal name, command type, client id, description, tool tip, standard icon, large icon, button display.</summary>
+        Public Function AddButtonDefinition(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing, Optional a6 As Object = Nothing, Optional a7 As Object = Nothing, Optional a8 As Object = Nothing) As ButtonDefinition
+            Return Store(New ButtonDefinition With {.DisplayName = a0, .InternalName = a1, .ClientId = a3, .StandardIcon = a6, .LargeIcon = a7})
+        End Function
     End Class
     Public Class Curve2dEvaluator
         Public Function GetEndPoints(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Object
@@ -1014,9 +1034,6 @@ Namespace Global.Inventor
         Public Property ReferencedDocuments As [DocumentsEnumerator] = New DocumentsEnumerator
         Public Property RequiresUpdate As Boolean
         Public Property ReservedForWrite As Boolean
-        Public Function Save() As Object
-            Return Nothing
-        End Function
         Public Function Save2(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Object
             Return Nothing
         End Function
@@ -1036,6 +1053,10 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property Views As [Views] = New Views
+        Public Function Save() As Object
+            Dirty = False
+            Return Nothing
+        End Function
     End Class
     Public Class DocumentDescriptor
         Public Property FullDocumentName As String
@@ -1063,9 +1084,6 @@ Namespace Global.Inventor
     End Class
     Public Class Documents
         Inherits ItemList
-        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As [Document]
-            Return Store(New Document)
-        End Function
         Public Function CloseAll(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
@@ -1079,6 +1097,19 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property VisibleDocuments As [DocumentsEnumerator] = New DocumentsEnumerator
+        ''' <summary>Creates a document of the given DocumentTypeEnum (a0); a1 is the template's file name.</summary>
+        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As Document
+            Dim doc As Document
+            Select Case a0
+                Case DocumentTypeEnum.kDrawingDocumentObject : doc = New DrawingDocument
+                Case DocumentTypeEnum.kPartDocumentObject : doc = New PartDocument
+                Case DocumentTypeEnum.kAssemblyDocumentObject : doc = New AssemblyDocument
+                Case DocumentTypeEnum.kPresentationDocumentObject : doc = New PresentationDocument
+                Case Else : doc = New Document
+            End Select
+            doc.DocumentType = a0
+            Return Store(doc)
+        End Function
     End Class
     Public Class DocumentsEnumerator
         Inherits ItemList
