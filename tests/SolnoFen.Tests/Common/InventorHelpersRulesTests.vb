@@ -1,0 +1,88 @@
+Imports Inventor
+Imports SolnoFen.Common
+Imports Xunit
+
+''' <summary>Rules of the helper library that need no drawing: sorting and filtering lists.</summary>
+Public Class InventorHelpersListRulesTests
+    Private ReadOnly helpers As New InventorHelpers
+
+    <Fact>
+    Public Sub OrderBy_sorts_by_the_key_either_way_and_gives_an_empty_list_for_none()
+        Dim names As New List(Of String) From {"bb", "a", "ccc"}
+        Assert.Equal({"a", "bb", "ccc"}, helpers.f_List_OrderBy(names, Function(s) s.Length))
+        Assert.Equal({"ccc", "bb", "a"}, helpers.f_List_OrderBy(names, Function(s) s.Length, True))
+        Assert.Empty(helpers.f_List_OrderBy(Of String, Integer)(Nothing, Function(s) s.Length))
+    End Sub
+
+    <Fact>
+    Public Sub Sort_Universal_takes_the_first_rule_as_main_order_and_the_next_to_break_ties()
+        Dim items As New List(Of String) From {"b2", "a1", "b1", "a2"}
+        Dim rules As New List(Of InventorHelpers.SortRule(Of String)) From {
+            New InventorHelpers.SortRule(Of String)(Function(s) s(0), True),
+            New InventorHelpers.SortRule(Of String)(Function(s) s(1))}
+        Assert.Equal({"a2", "a1", "b2", "b1"}, helpers.f_List_Sort_Universal(items, rules))
+        Assert.Same(items, helpers.f_List_Sort_Universal(items, New List(Of InventorHelpers.SortRule(Of String))))
+    End Sub
+
+    <Fact>
+    Public Sub Add_skips_a_duplicate_only_when_asked_and_Intersect_keeps_each_common_item_once()
+        Dim list As New List(Of Integer) From {1, 2}
+        Assert.False(helpers.f_List_Add(list, 2))
+        Assert.True(helpers.f_List_Add(list, 2, False))
+        Assert.Equal({1, 2, 2}, list)
+        Assert.Equal({2, 3}, helpers.f_List_Intersect({1, 2, 2, 3}, {2, 3, 4}))
+        Assert.Empty(helpers.f_List_Intersect(Of Integer)(Nothing, {1}))
+    End Sub
+End Class
+
+''' <summary>Rules for texts, paths and file names.</summary>
+Public Class InventorHelpersPathRulesTests
+    Private ReadOnly helpers As New InventorHelpers
+
+    <Fact>
+    Public Sub Compare_ignores_case_unless_asked_and_never_matches_a_blank()
+        Assert.True(helpers.f_String_Compare_2Value("Front", "front"))
+        Assert.False(helpers.f_String_Compare_2Value("Front", "front", True))
+        Assert.False(helpers.f_String_Compare_2Value("", ""))
+        Assert.False(helpers.f_String_Compare_2Value(Nothing, "a"))
+    End Sub
+
+    <Fact>
+    Public Sub Previous_path_drops_the_last_part_after_a_backslash()
+        Assert.Equal("C:\a", helpers.f_String_Get_Previous_Path("C:\a\b"))
+        Assert.Equal("C:\a", helpers.f_String_Get_Previous_Path("C:\a\"))
+        Assert.Equal("", helpers.f_String_Get_Previous_Path("a"))
+    End Sub
+
+    <Fact>
+    Public Sub File_name_rules_drop_only_the_last_extension()
+        Assert.Equal("b.part", helpers.f_FileNameWithoutExtension("b.part.ipt"))
+        Assert.Equal(".ipt", helpers.f_File_extension("b.part.ipt"))
+        Assert.Equal("", helpers.f_File_extension("readme"))
+        Assert.Equal("dir/b.part", helpers.f_File_FullFileNameWithoutExtension("dir/b.part.ipt"))
+    End Sub
+End Class
+
+''' <summary>Rules that map names to property sets, sides and view orientations.</summary>
+Public Class InventorHelpersNameRulesTests
+    Private ReadOnly helpers As New InventorHelpers
+
+    <Fact>
+    Public Sub Property_set_names_by_number_and_nothing_outside_one_to_five()
+        Assert.Equal({"Users", "Inventor User Defined Properties"}, helpers.f_PropertySetNameAndIName(4))
+        Assert.Null(helpers.f_PropertySetNameAndIName(6))
+    End Sub
+
+    <Fact>
+    Public Sub A_corner_gives_its_two_sides_and_an_unknown_corner_bottom_left()
+        Assert.Equal({Enum_Side.Right, Enum_Side.Top}, helpers.f_Enums_Corners_GetSidesFromCorner(Enum_Corner.TopRight))
+        Assert.Equal({Enum_Side.Left, Enum_Side.Bottom}, helpers.f_Enums_Corners_GetSidesFromCorner(CType(-1, Enum_Corner)))
+    End Sub
+
+    <Fact>
+    Public Sub A_view_name_is_a_face_a_corner_or_else_the_front()
+        Assert.Equal(ViewOrientationTypeEnum.kRightViewOrientation, helpers.f_Camera_FP_ViewOrientationTypeEnum("RIGHT"))
+        Assert.Equal(CType(10768, ViewOrientationTypeEnum), helpers.f_Camera_FP_ViewOrientationTypeEnum("TopLeft"))
+        Assert.Equal(ViewOrientationTypeEnum.kFrontViewOrientation, helpers.f_Camera_FP_ViewOrientationTypeEnum("nowhere"))
+    End Sub
+End Class
