@@ -94,7 +94,7 @@ Namespace Global.Inventor
         End Function
         Public Property Activated As Boolean
         Public Property Automation As Object
-        Public Property ClientId As Object
+        Public Property ClientId As String
         Public Function Deactivate() As Object
             Return Nothing
         End Function
