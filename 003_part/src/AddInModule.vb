@@ -312,12 +312,12 @@ Partial Friend NotInheritable Class AddInModule
 
             ' STEP 3: Resolve service factory
             If Not C_NetStatus.f_isOnlineNow(700) Then
-                Dim propOffline = TryCast(m_Broker.Resolve("UI_OFFLINE_ALLOWED"), Func(Of Boolean))
+                Dim propOffline = TryCast(m_Broker.Resolve("Net:DeskAvailable"), Func(Of Boolean))
 
-                ' A missing UI_OFFLINE_ALLOWED entry counts as allowed, so only an explicit False
+                ' A missing Net:DeskAvailable entry counts as allowed, so only an explicit False
                 ' blocks the hand-off.
                 If propOffline Is Nothing OrElse propOffline() Then
-                    Dim fnGetBridgeForm = TryCast(m_Broker.Resolve("EXT_BRIDGE_SERVICE_GET_FORM"), Action)
+                    Dim fnGetBridgeForm = TryCast(m_Broker.Resolve("Action:OpenDesk"), Action)
                     If fnGetBridgeForm IsNot Nothing Then
                         FileAndHashHelpers.WriteLogEntry(SolnoFen.Global.E_Level.Information, "ShowMainWindow: Offline mode — EXT_BRIDGE_SERVICE will be triggered.")
                         fnGetBridgeForm()

@@ -175,7 +175,7 @@ Partial Friend NotInheritable Class MainForm
             '** the toggle controls are present/visible.
             Try
                 If _broker IsNot Nothing Then
-                    Dim oCachedAccessObj As Object = _broker.Resolve("GetCachedLicenseExtended")
+                    Dim oCachedAccessObj As Object = _broker.Resolve("Access:Snapshot")
                     Dim oCachedAccess As Func(Of Dictionary(Of String, C_Access)) = TryCast(oCachedAccessObj, Func(Of Dictionary(Of String, C_Access)))
                     If oCachedAccess IsNot Nothing Then
                         Dim dAS As Dictionary(Of String, C_Access) = oCachedAccess()
@@ -207,7 +207,7 @@ Partial Friend NotInheritable Class MainForm
             '** Apply the load-blocked signal per module. Enabled rows that the load path would refuse are
             '** flagged LoadBlocked BEFORE the first DataGrid bind below, so the tooltip pass can explain them.
             Try
-                Dim oLoadBlockedObj As Object = _broker?.Resolve("CanLoadModule")
+                Dim oLoadBlockedObj As Object = _broker?.Resolve("Modules:LoadState")
                 Dim oLoadBlocked As Func(Of Dictionary(Of String, String)) = TryCast(oLoadBlockedObj, Func(Of Dictionary(Of String, String)))
                 If oLoadBlocked IsNot Nothing Then
                     Dim dBlocked As Dictionary(Of String, String) = oLoadBlocked()

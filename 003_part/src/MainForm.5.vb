@@ -46,7 +46,7 @@ Partial Friend NotInheritable Class MainForm
 				Return Nothing
 			End If
 
-			Dim buildFolders As String() = {"build.net", "build.netframework"}
+			Dim buildFolders As String() = {cc_FoldName, cc_FoldNameLeg}
 			For Each buildFolderName As String In buildFolders
 				Dim buildFolder As String = System.IO.Path.Combine(folderModule, buildFolderName)
 				If Not QuaneRia.oGF.f_Directory_exists(buildFolder) Then
@@ -123,7 +123,7 @@ Partial Friend NotInheritable Class MainForm
 			End If
 
 			Dim versionDllPaths As New List(Of String)()
-			Dim buildFolders As String() = {"build.net", "build.netframework"}
+			Dim buildFolders As String() = {cc_FoldName, cc_FoldNameLeg}
 			For Each buildFolderName As String In buildFolders
 				Dim buildFolder As String = System.IO.Path.Combine(folderModule, buildFolderName)
 				If Not QuaneRia.oGF.f_Directory_exists(buildFolder) Then
@@ -254,7 +254,7 @@ Partial Friend NotInheritable Class MainForm
 			End SyncLock
 
 			folderPrefix = String.Format("{0}_", requestedVersion)
-			Dim buildFolders As String() = {"build.net", "build.netframework"}
+			Dim buildFolders As String() = {cc_FoldName, cc_FoldNameLeg}
 			For Each buildFolderName As String In buildFolders
 				Dim buildFolder As String = System.IO.Path.Combine(moduleDirectory, buildFolderName)
 				If QuaneRia.oGF.f_Directory_exists(buildFolder) Then
@@ -310,7 +310,7 @@ Partial Friend NotInheritable Class MainForm
 		Dim versions As New List(Of String)()
 
 		Try
-			Dim buildFolders As String() = {"build.net", "build.netframework"}
+			Dim buildFolders As String() = {cc_FoldName, cc_FoldNameLeg}
 			For Each buildFolderName As String In buildFolders
 				Dim buildFolder As String = System.IO.Path.Combine(moduleDirectory, buildFolderName)
 				If Not QuaneRia.oGF.f_Directory_exists(buildFolder) Then

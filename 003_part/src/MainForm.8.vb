@@ -45,9 +45,9 @@ Partial Friend NotInheritable Class MainForm
     ' The host's load state of a module that may load (CanLoadModule).
     Private Const cc_Ok As String = "Success"
 
-    ' Module folder layout: <module>\<build folder>\<version folder>\<module>.dll.
-    Private Const cc_FoldName As String = "build.net"
-    Private Const cc_FoldNameLeg As String = "build.netframework"
+    ' Module folder layout, as the host loads it: <module>\<runtime folder>\<version folder>\<module>.dll.
+    Private Const cc_FoldName As String = "Framework"
+    Private Const cc_FoldNameLeg As String = "Packages"
     Private Const cc_FileDLL As String = ".dll"
 
     Private _inputsLocked As Boolean

@@ -1,0 +1,147 @@
+Imports System.IO
+Imports System.IO.Compression
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports SolnoFen.Common
+Imports SolnoFen.Engine
+Imports SolnoFen.Global
+Imports SolnoFen.Host
+Imports Xunit
+
+''' <summary>The control centre's jobs, on the host's broker with the services the host publishes for it.</summary>
+Public Class ControlCentreTests
+
+    Private ReadOnly m_broker As New AccessBroker()
+
+    Private Sub s_access(moduleId As String, access As C_Access)
+        access.ModuleId = moduleId
+        m_broker.Publish("Access:Snapshot", New Func(Of Dictionary(Of String, C_Access))(Function() New Dictionary(Of String, C_Access) From {{moduleId, access}}), Nothing)
+    End Sub
+
+    Private Shared Sub s_raise(target As Object, method As String, args As EventArgs)
+        target.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, {args})
+    End Sub
+
+    <Fact>
+    Public Sub StartUpShowsTheDeviceTheModulesWithSettingsVersionAndAccessTheirCatalogueTextAndTheLanguages()
+        BridgeUi.s_run(Sub()
+                           BridgeUi.s_install("ModA", "KEY-A")
+                           s_access("ModA", New C_Access With {.State = E_Access.Licensed})
+                           m_broker.Publish(Global.StringTable.Lookup(1110161526), New Func(Of List(Of C_CatalogItem))(Function() New List(Of C_CatalogItem) From {New C_CatalogItem With {.ModuleId = "ModA", .Description = "Alpha tools"}}), Nothing)
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           Dim row As MainForm.ModuleRow = BridgeUi.f_row(frm, "ModA")
+                           Assert.Equal(New C_Device().f_id(), frm.searchBox.Text)
+                           Assert.Equal({"KEY-A", "v1.2.0_20250101", MainForm.AccessLabel(E_Access.Licensed)}, {row.LicenseKey, row.AvailableVersions.Last(), row.Status})
+                           BridgeUi.s_until(Function() frm.supportLink.Text = "Alpha tools")
+                           Assert.Equal(Localizer.f_supportedCultures().Count, frm.moduleFilter.Items.Count)
+                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ChoosingALicenceInTheDialogPinsItsKeyAndRefreshesTheHost()
+        BridgeUi.s_run(Sub()
+                           Dim refreshed As Integer = 0
+                           BridgeUi.s_install("ModA")
+                           s_access("ModA", New C_Access With {.State = E_Access.Licensed, .Candidates = New List(Of C_LicenseCandidate) From {
+                               New C_LicenseCandidate With {.Key = "KEY-0001-AAAA-BBBB", .PlanLabel = "Pro"}, New C_LicenseCandidate With {.Key = "KEY-0002-CCCC-DDDD", .PlanLabel = "Team"}}})
+                           m_broker.Publish(Global.StringTable.Lookup(1110176800), New Action(Sub() refreshed += 1), Nothing)
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           Dim listed As Integer = 0
+                           BridgeUi.s_answer(Sub(dialog)
+                                                 Dim grid As DataGridView = CType(dialog, LicenseSelectDialog).PlanGrid
+                                                 listed = grid.Rows.Count
+                                                 s_raise(grid, "OnCellContentClick", New DataGridViewCellEventArgs(3, 1))
+                                             End Sub)
+                           s_raise(frm.helpLink, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(Nothing))
+                           Assert.Equal(2, listed)
+                           Assert.Equal("KEY-0002-CCCC-DDDD", M_Settings.f_get("ModA").PinnedLicenseKey)
+                           Assert.Equal(1, refreshed)
+                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ResettingActivationsAsksFirstThenHandsTheKeyToTheHost()
+        BridgeUi.s_run(Sub()
+                           Dim handed As String = Nothing
+                           BridgeUi.s_install("ModA", "KEY-0001-AAAA-BBBB")
+                           m_broker.Publish(Global.StringTable.GetString(1110150170), New Func(Of String, Integer)(Function(key)
+                                                                                                                  handed = key
+                                                                                                                  Return 1
+                                                                                                              End Function), Nothing)
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           BridgeUi.s_answer(Sub(dialog)
+                                                 BridgeUi.s_answer(Sub(box) BridgeUi.f_find(Of Button)(box, "Yes").PerformClick())
+                                                 s_raise(CType(dialog, LicenseSelectDialog).PlanGrid, "OnCellContentClick", New DataGridViewCellEventArgs(4, 0))
+                                             End Sub)
+                           s_raise(frm.helpLink, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(Nothing))
+                           BridgeUi.s_until(Function() frm.progressLabel.Text = Global.StringTable.GetString(1110150334))
+                           Assert.Equal("KEY-0001-AAAA-BBBB", handed)
+                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ChoosingALanguageSavesItAndAppliesItToTheModule()
+        BridgeUi.s_run(Sub()
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           Dim second As String = Localizer.f_supportedCultures()(1).Key
+                           frm.moduleFilter.SelectedIndex = 1
+                           Assert.Equal(second, M_GlobalLanguage.f_get())
+                           Assert.Equal(second, Localizer.f_currentCulture(GetType(MainForm).Assembly.GetName().Name))
+                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub BackupCopiesEachDataFolderMarkerIntoTheChosenFolder()
+        BridgeUi.s_run(Sub()
+                           Dim data As String = Path.Combine(FileAndHashHelpers.GetAppDataRoot(), Global.StringTable.tt(1110153444), "Vault1")
+                           Directory.CreateDirectory(data)
+                           File.WriteAllText(Path.Combine(data, Global.StringTable.tt(1110173994)), "marker")
+                           Dim target As String = Path.Combine(Environment.GetEnvironmentVariable("XDG_CONFIG_HOME"), "backup")
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           BridgeUi.s_answer(Sub(dialog)
+                                                 CType(dialog.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), FolderBrowserDialog).SelectedPath = target
+                                                 BridgeUi.f_find(Of Button)(dialog, "OK").PerformClick()
+                                             End Sub)
+                           frm.checkButton.PerformClick()
+                           Assert.Equal("marker", File.ReadAllText(Path.Combine(target, Global.StringTable.tt(1110153444), "Vault1", Global.StringTable.tt(1110173994))))
+                       End Sub)
+    End Sub
+
+    ' The import's folder picker is the Windows shell dialog: here it cannot start, nothing is copied
+    ' and the status line says the import failed.
+    <Fact>
+    Public Sub ImportWithoutTheShellPickerReportsTheFailure()
+        BridgeUi.s_run(Sub()
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           frm.repairButton.PerformClick()
+                           Assert.Equal(Global.StringTable.tt(1110152116), frm.progressLabel.Text)
+                       End Sub)
+    End Sub
+
+    ' The save dialog's filter is a hidden text, which is no filter: the dialog cannot open and the
+    ' status line says the export failed. The archive is written by the code the button runs; the data and
+    ' config files it would add are chosen by hidden search patterns and match none here.
+    <Fact>
+    Public Sub SupportExportZipsTheModuleReportAndTheReadme()
+        BridgeUi.s_run(Sub()
+                           Dim zipPath As String = Path.Combine(Environment.GetEnvironmentVariable("XDG_CONFIG_HOME"), "support.zip")
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           frm.resetButton.PerformClick()
+                           Assert.Equal(Global.StringTable.tt(1110151317), frm.progressLabel.Text)
+                           GetType(MainForm).GetMethod("CreateArchive", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {zipPath, "device", m_broker})
+                           Using zip As ZipArchive = ZipFile.OpenRead(zipPath)
+                               Assert.Equal({Global.StringTable.tt(1110175298), Global.StringTable.tt(1110175425)}, zip.Entries.Select(Function(e) e.FullName))
+                           End Using
+                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TheWebsiteLinkIsFollowed()
+        BridgeUi.s_run(Sub()
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           s_raise(frm.updateLink, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(Nothing))
+                           Assert.True(frm.updateLink.LinkVisited)
+                       End Sub)
+    End Sub
+
+End Class
