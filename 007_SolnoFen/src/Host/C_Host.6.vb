@@ -53,6 +53,8 @@ Namespace Host
                 _guard = New C_Guard()
                 _passport = New C_Passport(_pack, _device)
                 HookAssemblyResolver()
+                PurgePendingUninstalls()
+                InstallPendingBundles()
                 LoadModules()
                 MigrateLegacyAddIns()
                 _bootTask = Task.Run(AddressOf RunStartupChecks)
@@ -68,7 +70,7 @@ Namespace Host
             Try
                 ' The boot may wait for this (UI) thread, so messages are pumped meanwhile.
                 While _bootTask IsNot Nothing AndAlso Not _bootTask.Wait(50)
-                    Application.DoEvents()
+                    If _uiControl IsNot Nothing Then Application.DoEvents()
                 End While
                 _idleTimer?.Dispose()
                 _deferredTimer?.Dispose()
