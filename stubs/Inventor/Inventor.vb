@@ -21,6 +21,7 @@ Namespace Global.Inventor
         End Property
         Public Function Store(Of T)(item As T) As T
             Items.Add(item)
+            If TypeOf item Is ListMember Then CType(CObj(item), ListMember).Owner = Me
             Return item
         End Function
         Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Object
@@ -44,6 +45,15 @@ Namespace Global.Inventor
         End Function
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return Items.GetEnumerator()
+        End Function
+    End Class
+
+    ''' <summary>An item that can delete itself from the collection that made it.</summary>
+    Public Class ListMember
+        Friend Owner As ItemList
+        Public Function Delete() As Object
+            If Owner IsNot Nothing Then Owner.Items.Remove(Me)
+            Return Nothing
         End Function
     End Class
     Public Class _Document
@@ -651,11 +661,9 @@ Namespace Global.Inventor
         kByLayerColor = 1
     End Enum
     Public Class CommandControl
+        Inherits ListMember
         Public Property ChildControls As [CommandControls] = New CommandControls
         Public Property ControlDefinition As [ControlDefinition]
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
         Public Property InternalName As String
         Public Property ShowText As Object
         Public Property UseLargeIcon As Object
@@ -663,9 +671,6 @@ Namespace Global.Inventor
     End Class
     Public Class CommandControls
         Inherits ItemList
-        Public Function AddButton(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As Object
-            Return Nothing
-        End Function
         Public Function AddPopup(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing) As [CommandControl]
             Return Store(New CommandControl)
         End Function
@@ -677,6 +682,10 @@ Namespace Global.Inventor
                 Return ItemAt(a0)
             End Get
         End Property
+        ''' <summary>Arguments as the code passes them: control definition, use large icon, show text, target control, insert before.</summary>
+        Public Function AddButton(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As CommandControl
+            Return Store(New CommandControl With {.ControlDefinition = a0, .InternalName = a0.InternalName, .UseLargeIcon = a1, .ShowText = a2})
+        End Function
     End Class
     Public Class CommandControlsEnumerator
     End Class
@@ -804,10 +813,8 @@ Namespace Global.Inventor
     Public Class ContourFlangeFeatures
     End Class
     Public Class ControlDefinition
+        Inherits ListMember
         Public Property ClientId As String
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
         Public Function Execute() As Object
             Return Nothing
         End Function
@@ -2562,51 +2569,54 @@ Namespace Global.Inventor
     End Class
     Public Class Ribbon
         Public Property RibbonTabs As [RibbonTabs] = New RibbonTabs
+        Public Property InternalName As String
     End Class
     Public Class RibbonPanel
+        Inherits ListMember
         Public Property CommandControls As [CommandControls] = New CommandControls
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
         Public Property InternalName As String
     End Class
     Public Class RibbonPanels
         Inherits ItemList
-        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As [RibbonPanel]
-            Return Store(New RibbonPanel)
-        End Function
         Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [RibbonPanel]
             Get
                 Return ItemAt(a0)
             End Get
         End Property
+        ''' <summary>Arguments as the code passes them: display name, internal name, client id, target panel, insert before.</summary>
+        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As RibbonPanel
+            Return Store(New RibbonPanel With {.InternalName = a1})
+        End Function
     End Class
     Public Class Ribbons
         Inherits ItemList
-        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Ribbon]
+        ''' <summary>The CAD program has a ribbon for each environment; one is made on the first lookup of its name.</summary>
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Ribbon
             Get
-                Return ItemAt(a0)
+                For Each r As Ribbon In Items
+                    If r.InternalName = CStr(a0) Then Return r
+                Next
+                Return Store(New Ribbon With {.InternalName = CStr(a0)})
             End Get
         End Property
     End Class
     Public Class RibbonTab
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
+        Inherits ListMember
         Public Property InternalName As String
         Public Property RibbonPanels As [RibbonPanels] = New RibbonPanels
         Public Property Visible As Boolean
     End Class
     Public Class RibbonTabs
         Inherits ItemList
-        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing) As [RibbonTab]
-            Return Store(New RibbonTab)
-        End Function
         Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [RibbonTab]
             Get
                 Return ItemAt(a0)
             End Get
         End Property
+        ''' <summary>Arguments as the code passes them: display name, internal name, client id, target tab, insert before, contextual.</summary>
+        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing) As RibbonTab
+            Return Store(New RibbonTab With {.InternalName = a1})
+        End Function
     End Class
     Public Class SectionDrawingView
         Public Function ReverseDirection() As Object
