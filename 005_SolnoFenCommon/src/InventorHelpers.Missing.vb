@@ -5,19 +5,15 @@ Imports Inventor
 Friend Module aVar
     Friend aStr32 As String = "Select a part face"
     Friend aStr33 As String = "Select a work plane"
-    Friend aStr34 As String = "Front"
+    ''' <summary>What f_Camera_ViewCube_ViewOrientationType reports for a view that is not one of the six faces.</summary>
+    Friend aStr34 As String = "ISO"
     Friend aStr35 As String = "The selection is not normal to an origin axis."
-End Module
-
-Friend Module BmConst
-    Friend Const InventorProcessString As String = "Inventor"
-    Friend Const EmojiMultuple As String = "⚠ "
 End Module
 
 ''' <summary>Property set and property names of content centre parts; passed to PropertySets by name.</summary>
 Friend Module Enum_Content_Center_Parts_IProperties
-    Friend Const Parent_Property_Set_Name As String = "Content Library Component Properties"
-    Friend Const Cascade_Delete_Is_Disabled As String = "CascadeDeleteIsDisabled"
+    Friend Const Parent_Property_Set_Name As String = "Content Center Properties"
+    Friend Const Cascade_Delete_Is_Disabled As String = "Cascade Delete Is Disabled"
 End Module
 
 Partial Friend Class InventorHelpers
@@ -31,10 +27,10 @@ Partial Friend Class InventorHelpers
     Friend Const c_Copy_File As String = "Copy file: "
     Friend Const c_SPACE_Warning As String = " Warning: "
     ' Option names of the open and add options (NameValueMap keys).
-    Friend Const C_oTO_AssExpressModeBehavior As String = "ExpressModeBehavior"
+    Friend Const C_oTO_AssExpressModeBehavior As String = "AssExpressModeBehavior"
     Friend Const C_oTO_DeferUpdates As String = "DeferUpdates"
     Friend Const C_oTO_DesignViewRepresentation As String = "DesignViewRepresentation"
-    Friend Const C_oTO_DwgImportNonInventorDWG As String = "ImportNonInventorDWG"
+    Friend Const C_oTO_DwgImportNonInventorDWG As String = "DwgImportNonInventorDWG"
     Friend Const C_oTO_FileVersionOption As String = "FileVersionOption"
     Friend Const C_oTO_ModelState As String = "ModelState"
     Friend Const C_oTO_Password As String = "Password"
@@ -51,11 +47,8 @@ Partial Friend Class InventorHelpers
     Friend Const es_Dir_Ext As String = "Settings"
     Friend Const m_VLT_WorkFolder_Top As String = "$"
 
-    Friend ReadOnly Property f_CI_UniqueId As String
-        Get
-            Return g_addInClientId
-        End Get
-    End Property
+    ''' <summary>The middle part of the names made for mini toolbar controls and combo box items.</summary>
+    Friend Const f_CI_UniqueId As String = "_CI_"
 
     Friend ReadOnly Property S_Get_Vault_AddIn_Name As String
         Get
@@ -97,11 +90,9 @@ Partial Friend Class InventorHelpers
         Return IO.Path.Combine(IO.Path.GetDirectoryName(oTDoc.FullFileName), oFolderName)
     End Function
 
-    ''' <summary>A folder named after the document inside the base folder; created when missing.</summary>
+    ''' <summary>The folder named after the document inside the base folder.</summary>
     Friend Function GetExportFolder(oTDoc As Document, oBasePath As String) As String
-        Dim oFolder As String = IO.Path.Combine(oBasePath, IO.Path.GetFileNameWithoutExtension(oTDoc.FullFileName))
-        IO.Directory.CreateDirectory(oFolder)
-        Return oFolder
+        Return IO.Path.Combine(oBasePath, IO.Path.GetFileNameWithoutExtension(oTDoc.FullFileName))
     End Function
 
     Friend Function f_Get_Files_from_folder(oPath As String, oRecurse As Boolean, oExtensions As String()) As List(Of String)

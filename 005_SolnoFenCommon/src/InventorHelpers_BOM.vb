@@ -655,7 +655,7 @@ c_SkipCureentRowButtCheckChildRow:
             ' the next.
             oMainExPath = f_Path_FromDocumentOrDefault_SetDefaultPath(oFolderName, oMainExPath, oTAssemblyDoc)
 
-            If Not f_String_IsNotEmptyAndNotNothing(oMainExPath) Then
+            If f_String_IsNotEmptyAndNotNothing(oMainExPath) Then
 
                 ' The first failed export ends the loop; exports already written stay on disk.
                 If Not ExportTubeAssembly(oTActiveCDEF, oTSS, oAssemblyDoc, oMainExPath) Then Return False
