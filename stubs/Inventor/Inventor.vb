@@ -113,8 +113,11 @@ Namespace Global.Inventor
     End Class
     Public Class ApplicationAddIns
         Inherits ItemList
-        Public Function ItemById(Optional a0 As Object = Nothing) As [ApplicationAddIn]
-            Return Nothing
+        Public Function ItemById(Optional a0 As Object = Nothing) As ApplicationAddIn
+            For Each addIn As ApplicationAddIn In Items
+                If String.Equals(CStr(addIn.ClientId), CStr(a0), StringComparison.OrdinalIgnoreCase) Then Return addIn
+            Next
+            Throw New ArgumentException(CStr(a0))
         End Function
     End Class
     Public Interface ApplicationAddInServer
