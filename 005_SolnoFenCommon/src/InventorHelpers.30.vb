@@ -39,7 +39,7 @@ Partial Friend Class InventorHelpers
         End If
 
         Dim oDrawDoc As DrawingDocument = CType(oTSheet.Parent, DrawingDocument)
-        Dim oLayer As Layer = CType(FindLayer(oDrawDoc.StylesManager, oDrawingSketchName), Layer)
+        Dim oLayer As Layer = CType(f_DrawingSketch_Layer_Style(oDrawDoc.StylesManager, oDrawingSketchName), Layer)
         ' No layer means the plug-in never created these sketches, so there is nothing to clean
         ' up.
         If oLayer Is Nothing Then Return False

@@ -377,7 +377,7 @@ Partial Friend Class InventorHelpers
     Private Function SetSketchLineLayer(ByRef ByRef_SketchLine As SketchLine, oNewName As String, oLineWeight As Double, oVisible As Boolean, oType As LineTypeEnum) As Boolean
         Try
 
-            Dim oLayer As Inventor.Layer = CreateLayerForObject(ByRef_SketchLine, oNewName, "")
+            Dim oLayer As Inventor.Layer = f_DrawingSketch_Layer(ByRef_SketchLine, oNewName, "")
 
             If oLayer Is Nothing Then
                 Return False

@@ -72,8 +72,14 @@ Partial Friend Class InventorHelpers
         Return StringLookup.eh(id)
     End Function
 
+    ''' <summary>The first assembly on the call stack outside this library and the framework; this library when there is none.</summary>
     Friend Function f_CallingAssemblyDisplayName() As String
-        Return Reflection.Assembly.GetCallingAssembly().GetName().Name
+        Dim oOwn As Reflection.Assembly = GetType(InventorHelpers).Assembly
+        For Each oFrame As StackFrame In New StackTrace().GetFrames()
+            Dim oType As Type = oFrame.GetMethod()?.DeclaringType
+            If oType IsNot Nothing AndAlso oType.Assembly IsNot oOwn AndAlso Not oType.Assembly.GlobalAssemblyCache Then Return oType.Assembly.GetName().Name
+        Next
+        Return oOwn.GetName().Name
     End Function
 
     Friend Function f_Path_Combine(ParamArray oParts() As String) As String
@@ -163,12 +169,11 @@ Partial Friend Class InventorHelpers
     End Function
 
     Friend Function f_Faces_CheckMatchSurfaceType(oFace As Object, oTypes As SurfaceTypeEnum()) As Boolean
-        Return oTypes.Contains(CType(oFace.SurfaceType, SurfaceTypeEnum))
+        Return oTypes.Contains(f_AI_Feat_GetFaceSurfaceType(oFace))
     End Function
 
     Friend Function f_AI_Feat_GetPartFeatures(oTDoc As Document) As PartFeatures
-        Dim oDef As Object = oTDoc.ComponentDefinition
-        Return oDef.Features
+        Return f_AI_Feat_GetFeatures(CObj(oTDoc).ComponentDefinition)
     End Function
 
     ''' <summary>The drawing curves of the view that stand for the given faces.</summary>
@@ -190,21 +195,16 @@ Partial Friend Class InventorHelpers
         Return f_List_FirstOrDefault(FilterVisibleCurves(oCurves))
     End Function
 
-    Private Function FindLayer(oStyles As DrawingStylesManager, oName As String) As Object
-        Dim oManager As Object = oStyles
-        For Each oLayer In oManager.Layers
-            If oLayer.Name = oName Then Return oLayer
-        Next
-        Return Nothing
-    End Function
-
-    ''' <summary>A copy of the line's layer under the new name.</summary>
-    Private Function CreateLayerForObject(oLine As SketchLine, oName As String, oSuffix As String) As Layer
-        Return oLine.Layer.Copy(oName & oSuffix)
-    End Function
-
+    ''' <summary>Closes the bar, or shows it: a missing bar is made with iCount steps, an existing one gets the message.</summary>
     Friend Sub S_Progress_Bar(ByRef oProgressBar As Inventor.ProgressBar, oClose As Boolean, iCount As Integer, sMessage As String, bShow As Boolean)
-        If oClose Then F_ProgressBar_Close(oProgressBar) Else If bShow Then F_ProgressBar_Message(oProgressBar, sMessage)
+        Try
+            If oClose Then
+                F_ProgressBar_Close(oProgressBar)
+            ElseIf bShow Then
+                If oProgressBar Is Nothing Then oProgressBar = g_inventorApplication.CreateProgressBar(False, iCount, sMessage, True) Else F_ProgressBar_Message(oProgressBar, sMessage)
+            End If
+        Catch
+        End Try
     End Sub
 
     ''' <summary>

@@ -97,6 +97,10 @@ Namespace Global.Inventor
         Public Property UnitsOfMeasure As [UnitsOfMeasure]
         Public Property UserInterfaceManager As [UserInterfaceManager] = New UserInterfaceManager
         Public Property Views As [Views] = New Views
+        ''' <summary>Arguments: show in the status bar, number of steps, title, allow cancel.</summary>
+        Public Function CreateProgressBar(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing) As ProgressBar
+            Return New ProgressBar With {.Message = a2}
+        End Function
     End Class
     Public Class ApplicationAddIn
         Public Function Activate() As Object
