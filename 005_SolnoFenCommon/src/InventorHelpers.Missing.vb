@@ -315,8 +315,9 @@ Partial Friend Class InventorHelpers
     End Class
 End Class
 
-''' <summary>Saves the open documents that have changes.</summary>
+''' <summary>Saves the open documents that have changes; True when every one of them was saved.</summary>
 Friend Class AutoSaveWorker
+    ' No caller names a rule yet; the rules are kept as the other workers keep theirs.
     Private ReadOnly _rules As Dictionary(Of String, Object)
 
     Public Sub New(rules As Dictionary(Of String, Object))
@@ -324,9 +325,14 @@ Friend Class AutoSaveWorker
     End Sub
 
     Public Function Run() As Boolean
+        Dim bAllSaved As Boolean = True
         For Each oDoc As Document In g_inventorApplication.Documents
-            If oDoc.Dirty Then oDoc.Save()
+            Try
+                If oDoc.Dirty Then oDoc.Save()
+            Catch
+                bAllSaved = False
+            End Try
         Next
-        Return True
+        Return bAllSaved
     End Function
 End Class
