@@ -5,19 +5,15 @@ Imports Inventor
 Friend Module aVar
     Friend aStr32 As String = "Select a part face"
     Friend aStr33 As String = "Select a work plane"
-    Friend aStr34 As String = "Front"
+    ''' <summary>What f_Camera_ViewCube_ViewOrientationType reports for a view that is not one of the six faces.</summary>
+    Friend aStr34 As String = "ISO"
     Friend aStr35 As String = "The selection is not normal to an origin axis."
-End Module
-
-Friend Module BmConst
-    Friend Const InventorProcessString As String = "Inventor"
-    Friend Const EmojiMultuple As String = "⚠ "
 End Module
 
 ''' <summary>Property set and property names of content centre parts; passed to PropertySets by name.</summary>
 Friend Module Enum_Content_Center_Parts_IProperties
-    Friend Const Parent_Property_Set_Name As String = "Content Library Component Properties"
-    Friend Const Cascade_Delete_Is_Disabled As String = "CascadeDeleteIsDisabled"
+    Friend Const Parent_Property_Set_Name As String = "Content Center Properties"
+    Friend Const Cascade_Delete_Is_Disabled As String = "Cascade Delete Is Disabled"
 End Module
 
 Partial Friend Class InventorHelpers
@@ -31,10 +27,10 @@ Partial Friend Class InventorHelpers
     Friend Const c_Copy_File As String = "Copy file: "
     Friend Const c_SPACE_Warning As String = " Warning: "
     ' Option names of the open and add options (NameValueMap keys).
-    Friend Const C_oTO_AssExpressModeBehavior As String = "ExpressModeBehavior"
+    Friend Const C_oTO_AssExpressModeBehavior As String = "AssExpressModeBehavior"
     Friend Const C_oTO_DeferUpdates As String = "DeferUpdates"
     Friend Const C_oTO_DesignViewRepresentation As String = "DesignViewRepresentation"
-    Friend Const C_oTO_DwgImportNonInventorDWG As String = "ImportNonInventorDWG"
+    Friend Const C_oTO_DwgImportNonInventorDWG As String = "DwgImportNonInventorDWG"
     Friend Const C_oTO_FileVersionOption As String = "FileVersionOption"
     Friend Const C_oTO_ModelState As String = "ModelState"
     Friend Const C_oTO_Password As String = "Password"
@@ -51,11 +47,8 @@ Partial Friend Class InventorHelpers
     Friend Const es_Dir_Ext As String = "Settings"
     Friend Const m_VLT_WorkFolder_Top As String = "$"
 
-    Friend ReadOnly Property f_CI_UniqueId As String
-        Get
-            Return g_addInClientId
-        End Get
-    End Property
+    ''' <summary>The middle part of the names made for mini toolbar controls and combo box items.</summary>
+    Friend Const f_CI_UniqueId As String = "_CI_"
 
     Friend ReadOnly Property S_Get_Vault_AddIn_Name As String
         Get
@@ -79,8 +72,14 @@ Partial Friend Class InventorHelpers
         Return StringLookup.eh(id)
     End Function
 
+    ''' <summary>The first assembly on the call stack outside this library and the framework; this library when there is none.</summary>
     Friend Function f_CallingAssemblyDisplayName() As String
-        Return Reflection.Assembly.GetCallingAssembly().GetName().Name
+        Dim oOwn As Reflection.Assembly = GetType(InventorHelpers).Assembly
+        For Each oFrame As StackFrame In New StackTrace().GetFrames()
+            Dim oType As Type = oFrame.GetMethod()?.DeclaringType
+            If oType IsNot Nothing AndAlso oType.Assembly IsNot oOwn AndAlso Not oType.Assembly.GlobalAssemblyCache Then Return oType.Assembly.GetName().Name
+        Next
+        Return oOwn.GetName().Name
     End Function
 
     Friend Function f_Path_Combine(ParamArray oParts() As String) As String
@@ -97,11 +96,9 @@ Partial Friend Class InventorHelpers
         Return IO.Path.Combine(IO.Path.GetDirectoryName(oTDoc.FullFileName), oFolderName)
     End Function
 
-    ''' <summary>A folder named after the document inside the base folder; created when missing.</summary>
+    ''' <summary>The folder named after the document inside the base folder.</summary>
     Friend Function GetExportFolder(oTDoc As Document, oBasePath As String) As String
-        Dim oFolder As String = IO.Path.Combine(oBasePath, IO.Path.GetFileNameWithoutExtension(oTDoc.FullFileName))
-        IO.Directory.CreateDirectory(oFolder)
-        Return oFolder
+        Return IO.Path.Combine(oBasePath, IO.Path.GetFileNameWithoutExtension(oTDoc.FullFileName))
     End Function
 
     Friend Function f_Get_Files_from_folder(oPath As String, oRecurse As Boolean, oExtensions As String()) As List(Of String)
@@ -172,12 +169,11 @@ Partial Friend Class InventorHelpers
     End Function
 
     Friend Function f_Faces_CheckMatchSurfaceType(oFace As Object, oTypes As SurfaceTypeEnum()) As Boolean
-        Return oTypes.Contains(CType(oFace.SurfaceType, SurfaceTypeEnum))
+        Return oTypes.Contains(f_AI_Feat_GetFaceSurfaceType(oFace))
     End Function
 
     Friend Function f_AI_Feat_GetPartFeatures(oTDoc As Document) As PartFeatures
-        Dim oDef As Object = oTDoc.ComponentDefinition
-        Return oDef.Features
+        Return f_AI_Feat_GetFeatures(CObj(oTDoc).ComponentDefinition)
     End Function
 
     ''' <summary>The drawing curves of the view that stand for the given faces.</summary>
@@ -199,21 +195,16 @@ Partial Friend Class InventorHelpers
         Return f_List_FirstOrDefault(FilterVisibleCurves(oCurves))
     End Function
 
-    Private Function FindLayer(oStyles As DrawingStylesManager, oName As String) As Object
-        Dim oManager As Object = oStyles
-        For Each oLayer In oManager.Layers
-            If oLayer.Name = oName Then Return oLayer
-        Next
-        Return Nothing
-    End Function
-
-    ''' <summary>A copy of the line's layer under the new name.</summary>
-    Private Function CreateLayerForObject(oLine As SketchLine, oName As String, oSuffix As String) As Layer
-        Return oLine.Layer.Copy(oName & oSuffix)
-    End Function
-
+    ''' <summary>Closes the bar, or shows it: a missing bar is made with iCount steps, an existing one gets the message.</summary>
     Friend Sub S_Progress_Bar(ByRef oProgressBar As Inventor.ProgressBar, oClose As Boolean, iCount As Integer, sMessage As String, bShow As Boolean)
-        If oClose Then F_ProgressBar_Close(oProgressBar) Else If bShow Then F_ProgressBar_Message(oProgressBar, sMessage)
+        Try
+            If oClose Then
+                F_ProgressBar_Close(oProgressBar)
+            ElseIf bShow Then
+                If oProgressBar Is Nothing Then oProgressBar = g_inventorApplication.CreateProgressBar(False, iCount, sMessage, True) Else F_ProgressBar_Message(oProgressBar, sMessage)
+            End If
+        Catch
+        End Try
     End Sub
 
     ''' <summary>
@@ -324,8 +315,9 @@ Partial Friend Class InventorHelpers
     End Class
 End Class
 
-''' <summary>Saves the open documents that have changes.</summary>
+''' <summary>Saves the open documents that have changes; True when every one of them was saved.</summary>
 Friend Class AutoSaveWorker
+    ' No caller names a rule yet; the rules are kept as the other workers keep theirs.
     Private ReadOnly _rules As Dictionary(Of String, Object)
 
     Public Sub New(rules As Dictionary(Of String, Object))
@@ -333,9 +325,14 @@ Friend Class AutoSaveWorker
     End Sub
 
     Public Function Run() As Boolean
+        Dim bAllSaved As Boolean = True
         For Each oDoc As Document In g_inventorApplication.Documents
-            If oDoc.Dirty Then oDoc.Save()
+            Try
+                If oDoc.Dirty Then oDoc.Save()
+            Catch
+                bAllSaved = False
+            End Try
         Next
-        Return True
+        Return bAllSaved
     End Function
 End Class
