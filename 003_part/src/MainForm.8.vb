@@ -106,9 +106,6 @@ Partial Friend NotInheritable Class MainForm
         If _fallbackDescriptions.Count > 0 Then RefreshDetails()
     End Sub
 
-    Private Sub RunDeferredChecks(force As Boolean)
-    End Sub
-
     Private Sub UpdateDescription(row As ModuleRow)
         supportLink.Text = GetModuleDescription(row)
     End Sub
@@ -121,6 +118,8 @@ Partial Friend NotInheritable Class MainForm
     End Sub
 
     Private Sub ReapplyCurrentLanguage()
+        Localization.s_localizeForm(Me)
+        AppendVersionToTitle()
     End Sub
 
     Private Sub SelectModuleRow(moduleId As String)
@@ -144,6 +143,11 @@ Partial Friend NotInheritable Class MainForm
     Private Sub OnAutoStartCheckedChanged(sender As Object, e As EventArgs)
         Dim row As ModuleRow = GetSelectedModule()
         If row IsNot Nothing Then row.AutoSignIn = autoStartCheck.Checked
+    End Sub
+
+    ' Called or wired by the first commit, never written, and what they did cannot be read from the code
+    ' (captions and glyphs are hidden, no closure is left of them): they do nothing.
+    Private Sub RunDeferredChecks(force As Boolean)
     End Sub
 
     Private Sub OnSupportLinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs)
