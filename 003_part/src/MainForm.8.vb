@@ -42,7 +42,7 @@ Partial Friend NotInheritable Class MainForm
     Private Const _BRANCH_CANARY As String = "canary"
     Private Const _BRANCH_CANARY_LABEL As String = "Canary"
 
-    ' The host's load state of a module that may load (CanLoadModule).
+    ' The host's load state of a module that may load (Modules:LoadState).
     Private Const cc_Ok As String = "Success"
 
     ' Module folder layout, as the host loads it: <module>\<runtime folder>\<version folder>\<module>.dll.
@@ -98,8 +98,9 @@ Partial Friend NotInheritable Class MainForm
         TryCast(_broker?.Resolve(StringTable.Lookup(1110176800)), Action)?.Invoke()
     End Sub
 
+    ' Asks the host to enable and load the module, through the service the legacy link cell calls.
     Private Sub LoadModule(name As String)
-        TryCast(_broker?.Resolve(StringTable.GetString(1110150005)), Func(Of String, Integer))?.Invoke(name)
+        TryCast(_broker?.Resolve(StringTable.GetString(1110173313)), Action(Of String, Boolean))?.Invoke(name, True)
     End Sub
 
     Private Sub RefreshCatalog()
