@@ -657,7 +657,9 @@ Namespace Global.Inventor
     Public Class CommandControl
         Public Property ChildControls As [CommandControls] = New CommandControls
         Public Property ControlDefinition As [ControlDefinition]
+        Friend Owner As ItemList
         Public Function [Delete]() As Object
+            Owner?.Items.Remove(Me)
             Return Nothing
         End Function
         Public Property InternalName As String
@@ -668,7 +670,7 @@ Namespace Global.Inventor
     Public Class CommandControls
         Inherits ItemList
         Public Function AddButton(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As Object
-            Return Nothing
+            Return Store(New CommandControl With {.ControlDefinition = a0, .Owner = Me})
         End Function
         Public Function AddPopup(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing) As [CommandControl]
             Return Store(New CommandControl)
@@ -683,6 +685,7 @@ Namespace Global.Inventor
         End Property
     End Class
     Public Class CommandControlsEnumerator
+        Inherits ItemList
     End Class
     Public Class CommandManager
         Public Property ActiveCommand As String
@@ -808,8 +811,10 @@ Namespace Global.Inventor
     Public Class ContourFlangeFeatures
     End Class
     Public Class ControlDefinition
+        Friend Owner As ItemList
         Public Property ClientId As String
         Public Function [Delete]() As Object
+            Owner?.Items.Remove(Me)
             Return Nothing
         End Function
         Public Function Execute() As Object
@@ -831,7 +836,7 @@ Namespace Global.Inventor
         End Property
         ''' <summary>Arguments in the order the code passes them: display name, internal name, command type, client id, description, tool tip, standard icon, large icon, button display.</summary>
         Public Function AddButtonDefinition(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing, Optional a6 As Object = Nothing, Optional a7 As Object = Nothing, Optional a8 As Object = Nothing) As ButtonDefinition
-            Return Store(New ButtonDefinition With {.DisplayName = a0, .InternalName = a1, .ClientId = a3, .StandardIcon = a6, .LargeIcon = a7})
+            Return Store(New ButtonDefinition With {.DisplayName = a0, .InternalName = a1, .ClientId = a3, .StandardIcon = a6, .LargeIcon = a7, .Owner = Me})
         End Function
     End Class
     Public Class Curve2dEvaluator
@@ -3114,8 +3119,19 @@ Namespace Global.Inventor
         End Sub
     End Class
     Public Class UserInterfaceManager
+        ''' <summary>The ribbon controls that show the definition a0.</summary>
         Public Function AllReferencedControls(Optional a0 As Object = Nothing) As [CommandControlsEnumerator]
-            Return Nothing
+            Dim found As New CommandControlsEnumerator
+            For Each r As Ribbon In Ribbons
+                For Each t As RibbonTab In r.RibbonTabs
+                    For Each p As RibbonPanel In t.RibbonPanels
+                        For Each c As CommandControl In p.CommandControls
+                            If c.ControlDefinition Is a0 Then found.Store(c)
+                        Next
+                    Next
+                Next
+            Next
+            Return found
         End Function
         Public Property BalloonTips As [BalloonTips] = New BalloonTips
         Public Property DockableWindows As [DockableWindows] = New DockableWindows
