@@ -340,7 +340,7 @@ Public Class fPropertyComposer
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function p_ObtainTemplate_PropertySet_PropertySet() As List(Of Object)
-        ' iProperties are grouped by ToProp and parameters by parameter set. BOM has no case and
+        ' iProperties are grouped by property-set name and parameters by parameter type. BOM has no case and
         ' returns Nothing, so the property-set box is disabled for BOM.
         If oGF.f_List_CheckListIsNothingOrEmpty(Me.oAllProperties) Then Return Nothing
 
@@ -373,13 +373,13 @@ Public Class fPropertyComposer
         Select Case oCmbListType
 
             Case GF.Enum_PropertySource.iProperty
-                'Filter according to the selected item in cmbPropertySet, which is the iProperty ToProp
+                'Filter according to the selected item in cmbPropertySet, which is the iProperty set name
                 oReturn = Me.oAllProperties.Where(Function(x) x.PropSetName = Me.cmbPropertySet.Text).ToList
 
             Case GF.Enum_PropertySource.Parameter
 
                 'Filter the oallproperties
-                'Filter according to the selected item in cmbPropertySet, which is the parameter parametersetname
+                'Filter according to the selected item in cmbPropertySet, which is the parameter type name
                 oReturn = Me.oAllProperties.Where(Function(x) x.ParameterTypeDisplayName = Me.cmbPropertySet.Text).Distinct.ToList
 
             ' BOM is filtered only by the descriptor's source, not by cmbPropertySet.
