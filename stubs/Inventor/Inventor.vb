@@ -21,7 +21,7 @@ Namespace Global.Inventor
         End Property
         Public Function Store(Of T)(item As T) As T
             Items.Add(item)
-            If TypeOf item Is ListMember Then CType(CObj(item), ListMember).Owner = Me
+            If TypeOf item Is ListMember AndAlso CType(CObj(item), ListMember).Owner Is Nothing Then CType(CObj(item), ListMember).Owner = Me
             Return item
         End Function
         Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Object
