@@ -28,12 +28,17 @@ Partial Friend Class C_AtoDim_MiniToolbar
                 If m_bLayerF AndAlso m_bFrzF Then
                     m_bLayerF = False
                     m_bFrzF = False
-                    m_iFrzIndex = CInt(moCbo2.SelectedIndex) - 1
-                    m_sFrz = m_arstrFrzArray(m_iFrzIndex)
-                    For Each oSelected As Object In GuiFactory.f_Document_SelectSet(GuiFactory.f_Document_ActiveDocument)
-                        Dim oView As DrawingView = TryCast(oSelected, DrawingView)
-                        If oView IsNot Nothing Then Call New C_AutoDim().f_Draw_Dims_DimensionSets(oView, CInt(moCbo1.SelectedIndex) - 1, m_aSides(m_iFrzIndex), Nothing, True, CBool(moChkView.Checked))
-                    Next
+                    ' A run that fails is dropped, so the toolbar stays usable until Cancel.
+                    Try
+                        m_iFrzIndex = CInt(moCbo2.SelectedIndex) - 1
+                        m_sFrz = m_arstrFrzArray(m_iFrzIndex)
+                        For Each oSelected As Object In GuiFactory.f_Document_SelectSet(GuiFactory.f_Document_ActiveDocument)
+                            Dim oView As DrawingView = TryCast(oSelected, DrawingView)
+                            If oView IsNot Nothing Then Call New C_AutoDim().f_Draw_Dims_DimensionSets(oView, CInt(moCbo1.SelectedIndex) - 1, m_aSides(m_iFrzIndex), Nothing, True, CBool(moChkView.Checked))
+                        Next
+                    Catch
+                        Err.Clear()
+                    End Try
                 End If
             Loop
             Return True

@@ -48,13 +48,18 @@ Partial Friend Class C_BendDims_MiniToolbar
             Return _bApplied
         End Function
 
+        ''' <summary>A choice that cannot be read counts as Cancel, so the wait always ends.</summary>
         Private Sub s_Finish(applied As Boolean)
-            If applied Then
-                _iSelLastDimArt = CInt(_oComboBox1.SelectedIndex) - 1
-                _iCorner = Math.Max(0, CInt(_oComboBox2.SelectedIndex) - 1)
-                _sSelected = _oComboBoxItems(_iCorner)
-                _bContinusRunning = CBool(_oCheckBox1.Checked)
-            End If
+            Try
+                If applied Then
+                    _iSelLastDimArt = CInt(_oComboBox1.SelectedIndex) - 1
+                    _iCorner = Math.Max(0, CInt(_oComboBox2.SelectedIndex) - 1)
+                    _sSelected = _oComboBoxItems(_iCorner)
+                    _bContinusRunning = CBool(_oCheckBox1.Checked)
+                End If
+            Catch
+                applied = False
+            End Try
             _bApplied = applied
             _bCancelled = Not applied
             _bFinished = True
