@@ -34,4 +34,15 @@ Public Class LanguageTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TheLastUsedLanguageIsKeptBesideTheGlobalOneAndAnEmptyGlobalOneClearsBoth()
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Path.GetTempPath(), "solnofen-tests", Guid.NewGuid().ToString("N")))
+        M_GlobalLanguage.s_set("en")
+        M_GlobalLanguage.s_setLastUsed("xx")
+        Assert.Equal({"en", "xx"}, {M_GlobalLanguage.f_get(), M_GlobalLanguage.f_getLastUsed()})
+
+        M_GlobalLanguage.s_set(String.Empty)
+        Assert.Equal({"", ""}, {M_GlobalLanguage.f_get(), M_GlobalLanguage.f_getLastUsed()})
+    End Sub
+
 End Class
