@@ -17,17 +17,49 @@ Partial Friend Class C_BendDims_MiniToolbar
     End Function
 
     Partial Private NotInheritable Class BendDimDialog
-        ''' <summary>Takes the toolbar's controls and the caller's choices; True when the choices were applied.</summary>
-        Public Function f_BendMiniToolBarShow(oMiniToolBar As MiniToolbar, oComboBox1 As MiniToolbarComboBox, oComboBox2 As MiniToolbarComboBox, oCheckBox1 As MiniToolbarCheckBox, oItems As Object, ByRef oCorner As Integer, ByRef oSelLastDimArt As Integer, ByRef oContinusRunning As Boolean) As Boolean
+        ''' <summary>
+        ''' Waits until the toolbar's Apply or Cancel is pressed. On Apply the choices go back to the
+        ''' caller: the dimension type (the first combo's index less one), the corner (the Enum_Corner
+        ''' at the second combo's index, the order the items were listed in) and the checkbox.
+        ''' </summary>
+        Public Function f_BendMiniToolBarShow(oMiniToolBar As MiniToolbar, oComboBox1 As MiniToolbarComboBox, oComboBox2 As MiniToolbarComboBox, oCheckBox1 As MiniToolbarCheckBox, oItems As List(Of String), ByRef oCorner As Integer, ByRef oSelLastDimArt As Integer, ByRef oContinusRunning As Boolean) As Boolean
             _oMiniToolBar = oMiniToolBar
             _oComboBox1 = oComboBox1
             _oComboBox2 = oComboBox2
             _oCheckBox1 = oCheckBox1
+            _oComboBoxItems = oItems
             _iCorner = oCorner
             _iSelLastDimArt = oSelLastDimArt
             _bContinusRunning = oContinusRunning
+            AddHandler _oMiniToolBar.OnApply, AddressOf OnApply
+            AddHandler _oMiniToolBar.OnCancel, AddressOf OnCancel
+            Do Until _bFinished
+                GuiFactory.S_App_UserInterfaceManager_DoEvents()
+                Threading.Thread.Sleep(10)
+            Loop
+            RemoveHandler _oMiniToolBar.OnApply, AddressOf OnApply
+            RemoveHandler _oMiniToolBar.OnCancel, AddressOf OnCancel
+            If _bApplied Then
+                oSelLastDimArt = _iSelLastDimArt
+                oCorner = _iCorner
+                oContinusRunning = _bContinusRunning
+            End If
             Return _bApplied
         End Function
+
+        Private Sub OnApply()
+            _iSelLastDimArt = CInt(_oComboBox1.SelectedIndex) - 1
+            _sSelected = _oComboBoxItems(CInt(_oComboBox2.SelectedIndex))
+            _iCorner = CInt(GuiFactory.f_Enum_GetEnumValues(Of Enum_Corner)()(CInt(_oComboBox2.SelectedIndex)))
+            _bContinusRunning = CBool(_oCheckBox1.Checked)
+            _bApplied = True
+            _bFinished = True
+        End Sub
+
+        Private Sub OnCancel()
+            _bCancelled = True
+            _bFinished = True
+        End Sub
     End Class
 End Class
 

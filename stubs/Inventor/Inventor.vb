@@ -702,11 +702,6 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property ControlDefinitions As [ControlDefinitions] = New ControlDefinitions
-        Public ReadOnly Property CreateMiniToolbar As [MiniToolbar]
-            Get
-                Return New MiniToolbar
-            End Get
-        End Property
         Public Function DoSelect(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
@@ -719,6 +714,13 @@ Namespace Global.Inventor
         Public Function StopActiveCommand() As Object
             Return Nothing
         End Function
+        ''' <summary>The mini toolbars that are open, so that a runner or a test can press their buttons.</summary>
+        Public ReadOnly MiniToolbars As New ItemList
+        Public ReadOnly Property CreateMiniToolbar As MiniToolbar
+            Get
+                Return MiniToolbars.Store(New MiniToolbar)
+            End Get
+        End Property
     End Class
     Public Enum CommandTypesEnum
         kShapeEditCmdType = 1
@@ -1860,10 +1862,8 @@ Namespace Global.Inventor
         End Function
     End Class
     Public Class MiniToolbar
+        Inherits ListMember
         Public Property Controls As [MiniToolbarControls] = New MiniToolbarControls
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
         Public Property Position As [Point2d]
         Public Property ShowApply As Boolean
         Public Property ShowCancel As Boolean
@@ -1871,6 +1871,14 @@ Namespace Global.Inventor
         Public Property ShowOK As Boolean
         Public Property ShowOptionBox As Boolean
         Public Property Visible As Boolean
+        Public Event OnApply()
+        Public Event OnCancel()
+        Public Sub RaiseOnApply()
+            RaiseEvent OnApply()
+        End Sub
+        Public Sub RaiseOnCancel()
+            RaiseEvent OnCancel()
+        End Sub
     End Class
     Public Class MiniToolbarButton
     End Class
@@ -1900,11 +1908,9 @@ Namespace Global.Inventor
         Public Function AddCheckBox(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing) As [MiniToolbarCheckBox]
             Return Store(New MiniToolbarCheckBox)
         End Function
-        Public ReadOnly Property AddComboBox(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing) As [MiniToolbarComboBox]
-            Get
-                Return Nothing
-            End Get
-        End Property
+        Public Function AddComboBox(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing) As [MiniToolbarComboBox]
+            Return Store(New MiniToolbarComboBox)
+        End Function
         Public Function AddLabel(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As [MiniToolbarControl]
             Return Store(New MiniToolbarControl)
         End Function
