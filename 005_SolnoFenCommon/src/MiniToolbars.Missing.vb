@@ -65,7 +65,10 @@ End Class
 
 Partial Friend Class C_AtoDim_MiniToolbar
     Partial Private NotInheritable Class MiniToolbarState
-        ''' <summary>Takes the toolbar's controls and the frozen-state choices.</summary>
+        ''' <summary>
+        ''' Shows the frozen-state entry at index iIndex and waits until the toolbar's Cancel, its only
+        ''' button, is pressed; the choices are then read into the fields.
+        ''' </summary>
         Public Sub f_MiniToolbar_WithView(oMiniToolBar As MiniToolbar, oCbo1 As MiniToolbarComboBox, oCbo2 As MiniToolbarComboBox, oChkView As MiniToolbarCheckBox, oFrzArray As String(), iIndex As Integer)
             moMiniToolBar = oMiniToolBar
             moCbo1 = oCbo1
@@ -73,6 +76,20 @@ Partial Friend Class C_AtoDim_MiniToolbar
             moChkView = oChkView
             m_arstrFrzArray = oFrzArray
             m_iFrzIndex = iIndex
+            moCbo2.SelectedIndex = iIndex
+            AddHandler moMiniToolBar.OnCancel, AddressOf OnCancel
+            Do While m_sEvent Is Nothing
+                QuaneRia.GuiFactory.S_App_UserInterfaceManager_DoEvents()
+                Threading.Thread.Sleep(10)
+            Loop
+            RemoveHandler moMiniToolBar.OnCancel, AddressOf OnCancel
+        End Sub
+
+        Private Sub OnCancel()
+            m_iFrzIndex = CInt(moCbo2.SelectedIndex)
+            m_sFrz = m_arstrFrzArray(m_iFrzIndex)
+            m_bFrzOnly = CBool(moChkView.Checked)
+            m_sEvent = "Cancel"
         End Sub
     End Class
 End Class
