@@ -11,7 +11,7 @@ Partial Friend Class C_AtoDim_MiniToolbar
         ''' Runs the toolbar until Cancel. Once both combos are chosen, the drawing views selected
         ''' on the active sheet are dimensioned by C_AutoDim: the first combo gives the dimension
         ''' type (ordinate, baseline, chain), the second the sides, the checkbox continuous
-        ''' running. The combo indexes are 1-based, as the toolbar's own list indexes are.
+        ''' running. Combo indexes count from 0, in the order the entries were added.
         ''' </summary>
         Friend Function f_MiniToolbar_WithView(oMiniToolbar As MiniToolbar, oCbo1 As MiniToolbarComboBox, oCbo2 As MiniToolbarComboBox, oChkView As MiniToolbarCheckBox, arstrFrzArray() As String, i As Integer) As Boolean
             moMiniToolBar = oMiniToolbar
@@ -30,11 +30,11 @@ Partial Friend Class C_AtoDim_MiniToolbar
                     m_bFrzF = False
                     ' A run that fails is dropped, so the toolbar stays usable until Cancel.
                     Try
-                        m_iFrzIndex = CInt(moCbo2.SelectedIndex) - 1
+                        m_iFrzIndex = CInt(moCbo2.SelectedIndex)
                         m_sFrz = m_arstrFrzArray(m_iFrzIndex)
                         For Each oSelected As Object In GuiFactory.f_Document_SelectSet(GuiFactory.f_Document_ActiveDocument)
                             Dim oView As DrawingView = TryCast(oSelected, DrawingView)
-                            If oView IsNot Nothing Then Call New C_AutoDim().f_Draw_Dims_DimensionSets(oView, CInt(moCbo1.SelectedIndex) - 1, m_aSides(m_iFrzIndex), Nothing, True, CBool(moChkView.Checked))
+                            If oView IsNot Nothing Then Call New C_AutoDim().f_Draw_Dims_DimensionSets(oView, CInt(moCbo1.SelectedIndex), m_aSides(m_iFrzIndex), Nothing, True, CBool(moChkView.Checked))
                         Next
                     Catch
                         Err.Clear()

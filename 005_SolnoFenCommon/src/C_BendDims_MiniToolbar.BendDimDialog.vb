@@ -27,7 +27,8 @@ Partial Friend Class C_BendDims_MiniToolbar
         ''' <summary>
         ''' Waits until the user ends the toolbar. Apply writes the chosen dimension type, corner
         ''' and continuous-running back and returns True; Cancel changes nothing and returns False.
-        ''' The combo indexes are 1-based, as the toolbar's own list indexes are.
+        ''' The dimension type is the first combo's index less one, as f_BendDim_MiniToolBar set it; the
+        ''' corner is the second combo's index into the corner list.
         ''' </summary>
         Friend Function f_BendMiniToolBarShow(oMiniToolBar As MiniToolbar, oComboBox1 As MiniToolbarComboBox, oComboBox2 As MiniToolbarComboBox, oCheckBox1 As MiniToolbarCheckBox, oComboBoxItems As List(Of String), ByRef oCorner As Integer, ByRef oSelLastDimArt As Integer, ByRef oContinusRunning As Boolean) As Boolean
             _oMiniToolBar = oMiniToolBar
@@ -53,7 +54,7 @@ Partial Friend Class C_BendDims_MiniToolbar
             Try
                 If applied Then
                     _iSelLastDimArt = CInt(_oComboBox1.SelectedIndex) - 1
-                    _iCorner = Math.Max(0, CInt(_oComboBox2.SelectedIndex) - 1)
+                    _iCorner = CInt(_oComboBox2.SelectedIndex)
                     _sSelected = _oComboBoxItems(_iCorner)
                     _bContinusRunning = CBool(_oCheckBox1.Checked)
                 End If
