@@ -207,7 +207,7 @@ Partial Friend Class InventorHelpers
         Try
             Dim s As String = value.ToString()
             ' A lone "k" is kept rather than turned into an empty string.
-            If s.ToLower.StartsWith(oStartChar.ToLower) AndAlso s.Length > 1 Then
+            If oStartChar <> "" AndAlso s.ToLower.StartsWith(oStartChar.ToLower) AndAlso s.Length > 1 Then
                 s = s.Substring(1)
             End If
             ' A space goes only between a lowercase letter or digit and a capital, so runs of

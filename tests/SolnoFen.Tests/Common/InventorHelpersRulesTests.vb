@@ -74,9 +74,9 @@ Public Class InventorHelpersNameRulesTests
     End Sub
 
     <Fact>
-    Public Sub A_corner_gives_its_two_sides_and_an_unknown_corner_bottom_left()
-        Assert.Equal({Enum_Side.Right, Enum_Side.Top}, helpers.f_Enums_Corners_GetSidesFromCorner(Enum_Corner.TopRight))
-        Assert.Equal({Enum_Side.Left, Enum_Side.Bottom}, helpers.f_Enums_Corners_GetSidesFromCorner(CType(-1, Enum_Corner)))
+    Public Sub Enum_names_lose_only_the_given_prefix_and_get_spaces_before_capitals()
+        Assert.Equal("Bom Structure", helpers.f_Enum_ConvertEnumToString(InventorHelpers.Enum_BOM_Property.kBomStructure))
+        Assert.Equal("Bottom Left", helpers.f_Enum_ConvertEnumToString(Enum_Corner.BottomLeft, ""))
     End Sub
 
     <Fact>
@@ -84,5 +84,25 @@ Public Class InventorHelpersNameRulesTests
         Assert.Equal(ViewOrientationTypeEnum.kRightViewOrientation, helpers.f_Camera_FP_ViewOrientationTypeEnum("RIGHT"))
         Assert.Equal(CType(10768, ViewOrientationTypeEnum), helpers.f_Camera_FP_ViewOrientationTypeEnum("TopLeft"))
         Assert.Equal(ViewOrientationTypeEnum.kFrontViewOrientation, helpers.f_Camera_FP_ViewOrientationTypeEnum("nowhere"))
+    End Sub
+End Class
+
+''' <summary>Rules for the sides of a view that dimensions are placed on.</summary>
+Public Class InventorHelpersSideRulesTests
+    Private ReadOnly helpers As New InventorHelpers
+
+    <Fact>
+    Public Sub A_corner_gives_its_two_sides_and_an_unknown_corner_bottom_left()
+        Assert.Equal({Enum_Side.Right, Enum_Side.Top}, helpers.f_Enums_Corners_GetSidesFromCorner(Enum_Corner.TopRight))
+        Assert.Equal({Enum_Side.Left, Enum_Side.Bottom}, helpers.f_Enums_Corners_GetSidesFromCorner(CType(-1, Enum_Corner)))
+    End Sub
+
+    <Fact>
+    Public Sub The_points_on_a_side_are_all_those_at_its_extreme_coordinate()
+        Dim at = Function(x As Double, y As Double) New GeometryIntent With {.PointOnSheet = New Point2d With {.X = x, .Y = y}}
+        Dim intents As New List(Of GeometryIntent) From {at(0, 0), at(0, 5), at(3, 1)}
+        Assert.Equal({intents(0), intents(1)}, helpers.f_Sheet_GeometryIntent_GetAllPointsOnSide(intents, Enum_Side.Left))
+        Assert.Equal({intents(1)}, helpers.f_Sheet_GeometryIntent_GetAllPointsOnSide(intents, Enum_Side.Top))
+        Assert.Null(helpers.f_Sheet_GeometryIntent_GetAllPointsOnSide(New List(Of GeometryIntent) From {New GeometryIntent}, Enum_Side.Right))
     End Sub
 End Class
