@@ -1209,7 +1209,7 @@ Namespace Global.Inventor
     End Class
     Public Class DrawingDocument
         Inherits Document
-        Public Property ActiveSheet As [Sheet] = New Sheet
+        Public Property ActiveSheet As [Sheet]
         Public Property BorderDefinitions As [BorderDefinitions] = New BorderDefinitions
         Public Function DrawingBOMs(Optional a0 As Object = Nothing) As [DrawingBOM]
             Return Nothing
@@ -1312,7 +1312,7 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property Name As String
-        Public Property Parent As [Sheet] = New Sheet
+        Public Property Parent As [Sheet]
         Public Property Position As [Point2d]
         Public Property ReferencedDocumentDescriptor As [DocumentDescriptor]
         Public Property ReferencedFile As [File]
@@ -1326,7 +1326,7 @@ Namespace Global.Inventor
             End Get
         End Property
         Public Property ShowLabel As Boolean
-        Public Property Sketches As DrawingSketches
+        Public Property Sketches As DrawingSketches = New DrawingSketches
         Public Property Top As Double
         Public Property [Type] As [ObjectTypeEnum]
         Public Property ViewStyle As [DrawingViewStyleEnum]
@@ -1438,11 +1438,7 @@ Namespace Global.Inventor
         End Function
     End Class
     Public Class Face
-        Public ReadOnly Property CreatedByFeature As [PartFeature]
-            Get
-                Return New PartFeature
-            End Get
-        End Property
+        Public Property CreatedByFeature As [PartFeature]
         Public Property EdgeLoops As [EdgeLoops] = New EdgeLoops
         Public Property Edges As [Edges] = New Edges
         Public Property Evaluator As [SurfaceEvaluator]
@@ -1843,7 +1839,7 @@ Namespace Global.Inventor
         Public Function TransformBy(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
-        Public Property Translation As [Vector] = New Vector
+        Public Property Translation As [Vector]
         Private ReadOnly cells As New Dictionary(Of String, Double)
         Public Property Cell(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Double
             Get
@@ -2663,15 +2659,8 @@ Namespace Global.Inventor
         End Function
     End Class
     Public Class Sheet
-        Inherits ItemList
         Public Function Activate() As Object
             Return Nothing
-        End Function
-        Public Function AddBorder(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [Border]
-            Return Store(New Border)
-        End Function
-        Public Function AddTitleBlock(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As [TitleBlock]
-            Return Store(New TitleBlock)
         End Function
         Public Property Balloons As [Balloons] = New Balloons
         Public Property Border As [Border]
@@ -2679,9 +2668,6 @@ Namespace Global.Inventor
         Public Property Centermarks As [Centermarks] = New Centermarks
         Public Function CopyTo(Optional a0 As Object = Nothing) As [Sheet]
             Return Nothing
-        End Function
-        Public Function CreateGeometryIntent(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [GeometryIntent]
-            Return New GeometryIntent
         End Function
         Public Function [Delete](Optional a0 As Object = Nothing) As Object
             Return Nothing
@@ -2705,13 +2691,25 @@ Namespace Global.Inventor
         Public Property RevisionTables As [RevisionTables] = New RevisionTables
         Public Property Size As [DrawingSheetSizeEnum]
         Public Property SketchedSymbols As [SketchedSymbols] = New SketchedSymbols
-        Public Property Sketches As DrawingSketches
+        Public Property Sketches As DrawingSketches = New DrawingSketches
         Public Property SurfaceTextureSymbols As [SurfaceTextureSymbols] = New SurfaceTextureSymbols
         Public Property TitleBlock As [TitleBlock]
         Public Function Update() As Object
             Return Nothing
         End Function
         Public Property Width As Double
+        Public Function AddBorder(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Border
+            Border = New Border
+            Return Border
+        End Function
+        Public Function AddTitleBlock(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As TitleBlock
+            TitleBlock = New TitleBlock
+            Return TitleBlock
+        End Function
+        ''' <summary>Arguments: the geometry and the intent.</summary>
+        Public Function CreateGeometryIntent(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As GeometryIntent
+            Return New GeometryIntent With {.Geometry = a0, .Intent = a1}
+        End Function
     End Class
     Public Class SheetFormat
         Public Property Size As [DrawingSheetSizeEnum]
@@ -2989,10 +2987,10 @@ Namespace Global.Inventor
             Return New Line2d
         End Function
         Public Function CreateLineSegment(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [LineSegment]
-            Return New LineSegment
+            Return New LineSegment With {.StartPoint = a0, .EndPoint = a1}
         End Function
         Public Function CreateLineSegment2d(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [LineSegment2d]
-            Return New LineSegment2d
+            Return New LineSegment2d With {.StartPoint = a0, .EndPoint = a1}
         End Function
         Public ReadOnly Property CreateMatrix As [Matrix]
             Get
@@ -3014,7 +3012,7 @@ Namespace Global.Inventor
     End Class
     Public Class TransientObjects
         Public Function CreateColor(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing) As [Color]
-            Return New Color
+            Return New Color With {.Red = a0, .Green = a1, .Blue = a2}
         End Function
         Public ReadOnly Property CreateDataMedium As [DataMedium]
             Get
@@ -3093,7 +3091,7 @@ Namespace Global.Inventor
         kYardLengthUnits = 10
     End Enum
     Public Class UnitVector
-        Public Property AsVector As [Vector] = New Vector
+        Public Property AsVector As [Vector]
         Public Function CrossProduct(Optional a0 As Object = Nothing) As [UnitVector]
             Return Nothing
         End Function
@@ -3154,7 +3152,6 @@ Namespace Global.Inventor
         kStringType = 1
     End Enum
     Public Class Vector
-        Inherits ItemList
         Public Function AddVector(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
