@@ -2457,9 +2457,6 @@ Namespace Global.Inventor
     End Class
     Public Class PropertySet
         Inherits ItemList
-        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [Property]
-            Return Store(New [Property])
-        End Function
         Public Function [Delete]() As Object
             Return Nothing
         End Function
@@ -2471,12 +2468,13 @@ Namespace Global.Inventor
             End Get
         End Property
         Public Property Name As String
+        ''' <summary>Arguments as the code passes them: value, name.</summary>
+        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [Property]
+            Return Store(New [Property] With {.Value = a0, .Name = a1, .DisplayName = a1, .Parent = Me})
+        End Function
     End Class
     Public Class PropertySets
         Inherits ItemList
-        Public Function Add(Optional a0 As Object = Nothing) As [PropertySet]
-            Return Store(New PropertySet)
-        End Function
         Public Function FlushToFile() As Object
             Return Nothing
         End Function
@@ -2485,11 +2483,18 @@ Namespace Global.Inventor
                 Return ItemAt(a0)
             End Get
         End Property
-        Public Function PropertySetExists(Optional a0 As Object = Nothing) As Boolean
-            Return Nothing
-        End Function
         Public Function RefreshFromFile() As Object
             Return Nothing
+        End Function
+        Public Function Add(Optional a0 As Object = Nothing) As PropertySet
+            Return Store(New PropertySet With {.Name = a0, .DisplayName = a0})
+        End Function
+        Public Function PropertySetExists(Optional a0 As Object = Nothing) As Boolean
+            Try
+                Return ItemAt(CStr(a0)) IsNot Nothing
+            Catch ex As ArgumentException
+                Return False
+            End Try
         End Function
     End Class
     Public Enum PropertyTypeEnum
@@ -2758,9 +2763,6 @@ Namespace Global.Inventor
     End Class
     Public Class Sheets
         Inherits ItemList
-        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As [Sheet]
-            Return Store(New Sheet)
-        End Function
         Public Function AddUsingSheetFormat(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing) As [Sheet]
             Return Store(New Sheet)
         End Function
@@ -2769,6 +2771,10 @@ Namespace Global.Inventor
                 Return ItemAt(a0)
             End Get
         End Property
+        ''' <summary>Arguments as the code passes them: size, orientation, name.</summary>
+        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As Sheet
+            Return Store(New Sheet With {.Size = a0, .Orientation = a1, .Name = a2})
+        End Function
     End Class
     Public Class Sketch
     End Class

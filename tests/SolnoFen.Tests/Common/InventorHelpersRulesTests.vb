@@ -74,6 +74,16 @@ Public Class InventorHelpersNameRulesTests
     End Sub
 
     <Fact>
+    Public Sub A_custom_property_is_found_by_name_in_set_four_and_made_only_with_a_default()
+        Dim doc As New Document
+        doc.PropertySets.Add("Inventor User Defined Properties")
+        Assert.Null(helpers.f_PropertySet_Custom_Property(doc, "Material"))
+        Dim made As [Property] = helpers.f_PropertySet_Custom_Property(doc, "Material", "Steel")
+        Assert.Equal("Steel", made.Value)
+        Assert.Same(made, helpers.f_PropertySet_Custom_Property(doc, "Material"))
+    End Sub
+
+    <Fact>
     Public Sub Enum_names_lose_only_the_given_prefix_and_get_spaces_before_capitals()
         Assert.Equal("Bom Structure", helpers.f_Enum_ConvertEnumToString(InventorHelpers.Enum_BOM_Property.kBomStructure))
         Assert.Equal("Bottom Left", helpers.f_Enum_ConvertEnumToString(Enum_Corner.BottomLeft, ""))
