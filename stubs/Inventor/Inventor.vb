@@ -103,17 +103,19 @@ Namespace Global.Inventor
         End Function
     End Class
     Public Class ApplicationAddIn
-        Public Function Activate() As Object
-            Return Nothing
-        End Function
         Public Property Activated As Boolean
         Public Property Automation As Object
         Public Property ClientId As Object
-        Public Function Deactivate() As Object
-            Return Nothing
-        End Function
         Public Property DisplayName As String
         Public Property Location As String
+        Public Function Activate() As Object
+            Activated = True
+            Return Nothing
+        End Function
+        Public Function Deactivate() As Object
+            Activated = False
+            Return Nothing
+        End Function
     End Class
     Public Class ApplicationAddIns
         Inherits ItemList
@@ -526,6 +528,11 @@ Namespace Global.Inventor
     Public Class ButtonDefinition
         Inherits ControlDefinition
         Public Property DisplayName As String
+        ''' <summary>Running the command raises OnExecute, as the CAD program does.</summary>
+        Public Overrides Function Execute() As Object
+            RaiseOnExecute(Nothing)
+            Return Nothing
+        End Function
         Public Event OnExecute(Context As NameValueMap)
         Public Sub RaiseOnExecute(Context As NameValueMap)
             RaiseEvent OnExecute(Context)
@@ -824,15 +831,15 @@ Namespace Global.Inventor
     Public Class ControlDefinition
         Inherits ListMember
         Public Property ClientId As String
-        Public Function Execute() As Object
-            Return Nothing
-        End Function
         Public Function Execute2(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
         Public Property InternalName As String
         Public Property LargeIcon As Object
         Public Property StandardIcon As Object
+        Public Overridable Function Execute() As Object
+            Return Nothing
+        End Function
     End Class
     Public Class ControlDefinitions
         Inherits ItemList
