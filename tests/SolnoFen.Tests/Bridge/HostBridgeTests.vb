@@ -7,7 +7,7 @@ Imports Xunit
 Public Class HostBridgeTests
 
     <Fact>
-    Public Sub TheHostLaunchesTheBridgeWhoseButtonOpensTheControlCentreListingTheInstalledModules()
+    Public Sub TheHostLaunchesTheBridgeWhoseRibbonButtonOpensTheControlCentreListingTheInstalledModules()
         BridgeUi.s_run(Sub()
                            BridgeUi.s_install("ModA", "KEY-A")
                            Dim bridgeFolder As String = Path.Combine(LorlatoLib.f_modulesRoot(), QuaneRia.cc_LorlatoModuleId, "Framework", "v27.0.7.0_20250101")
@@ -16,6 +16,10 @@ Public Class HostBridgeTests
                            Dim app As New Inventor.Application()
                            Dim host As New SolnoFen.Host.C_Host()
                            host.Activate(New Inventor.ApplicationAddInSite With {.Application = app}, True)
+                           Dim bridgePanels As Func(Of Integer) = Function() app.UserInterfaceManager.Ribbons.Items.Cast(Of Inventor.Ribbon)().
+                               SelectMany(Function(r) r.RibbonTabs.Items.Cast(Of Inventor.RibbonTab)().Where(Function(t) t.InternalName = "BM.Ribbon.Tab.Main")).
+                               SelectMany(Function(t) t.RibbonPanels.Items.Cast(Of Inventor.RibbonPanel)()).Count(Function(p) p.CommandControls.Count = 1 AndAlso p.CommandControls(1).InternalName = "cmd_BM_BridgeWorkshop")
+                           Assert.Equal(4, bridgePanels())
                            Try
                                CType(app.CommandManager.ControlDefinitions("cmd_BM_BridgeWorkshop"), Inventor.ButtonDefinition).RaiseOnExecute(Nothing)
                                Dim frm As MainForm = Application.OpenForms.OfType(Of MainForm)().Single()
@@ -30,6 +34,8 @@ Public Class HostBridgeTests
                            Finally
                                host.Deactivate()
                            End Try
+                           ' Retiring takes the button and its panel off the tab they were made on.
+                           Assert.Equal(0, bridgePanels())
                        End Sub)
     End Sub
 
