@@ -1,3 +1,4 @@
+Imports System.ComponentModel
 Imports SolnoFen.Engine
 Imports SolnoFen.Global
 
@@ -146,6 +147,27 @@ Partial Friend NotInheritable Class MainForm
         If row IsNot Nothing Then row.AutoSignIn = autoStartCheck.Checked
     End Sub
 
+    ' Trials: for the selected module with the contact typed beside the button, or for every listed module.
+    Private Sub OnSaveProfileClick(sender As Object, e As EventArgs)
+        StartTrials({GetSelectedModule()?.ModuleId})
+    End Sub
+
+    Private Sub OnInstallClick(sender As Object, e As EventArgs)
+        StartTrials(If(_moduleRows, New BindingList(Of ModuleRow)()).Select(Function(r) r.ModuleId))
+    End Sub
+
+    ' The host runs each trial request (TrialCheckRunner); TrialSummary reports and enables the buttons again.
+    Private Sub StartTrials(moduleIds As IEnumerable(Of String))
+        Dim runner As New TrialCheckRunner(Nothing) With {.Host = Me, .LicenseKey2 = profileNameBox.Text.Trim(),
+            .ModuleIds = moduleIds.Where(Function(id) Not FileAndHashHelpers.IsBlank(id)).ToList(),
+            .TrialChecker = TryCast(_broker?.Resolve("Action:StartTrial"), Func(Of String, String, C_TrialResult))}
+        If runner.TrialChecker Is Nothing OrElse runner.ModuleIds.Count = 0 Then Return
+        saveProfileButton.Enabled = False
+        installButton.Enabled = False
+        SetBusyState(True, String.Empty)
+        Task.Run(AddressOf runner.RunTrialChecks)
+    End Sub
+
     ' Called or wired by the first commit, never written, and what they did cannot be read from the code
     ' (captions and glyphs are hidden, no closure is left of them): they do nothing.
     Private Sub RunDeferredChecks(force As Boolean)
@@ -181,13 +203,7 @@ Partial Friend NotInheritable Class MainForm
     Private Sub OnDisableClick(sender As Object, e As EventArgs)
     End Sub
 
-    Private Sub OnInstallClick(sender As Object, e As EventArgs)
-    End Sub
-
     Private Sub OnUninstallClick(sender As Object, e As EventArgs)
-    End Sub
-
-    Private Sub OnSaveProfileClick(sender As Object, e As EventArgs)
     End Sub
 
     Friend NotInheritable Class CatalogDescriptionUpdater

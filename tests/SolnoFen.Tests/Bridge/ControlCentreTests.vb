@@ -80,6 +80,29 @@ Public Class ControlCentreTests
     End Sub
 
     <Fact>
+    Public Sub ATrialForTheSelectedModuleIsAskedOfTheHostAndItsRefusalShown()
+        BridgeUi.s_run(Sub()
+                           Dim asked As String = Nothing
+                           BridgeUi.s_install("ModA")
+                           m_broker.Publish("Action:StartTrial", New Func(Of String, String, C_TrialResult)(Function(moduleId, contact)
+                                                                                                               asked = moduleId & " " & contact
+                                                                                                               Return New C_TrialResult With {.ModuleId = moduleId, .Reason = "trial_refused"}
+                                                                                                           End Function), Nothing)
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           frm.profileNameBox.Text = "user@example.org"
+                           Dim told As Boolean = False
+                           BridgeUi.s_answer(Sub(box)
+                                                 told = True
+                                                 BridgeUi.f_find(Of Button)(box, "OK").PerformClick()
+                                             End Sub)
+                           frm.saveProfileButton.PerformClick()
+                           BridgeUi.s_until(Function() told AndAlso frm.saveProfileButton.Enabled)
+                           Assert.Equal("ModA user@example.org", asked)
+                           Assert.Equal(Global.StringTable.GetString(1110149529), frm.profileLabel.Text)
+                       End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ChoosingALanguageSavesItAndAppliesItToTheModule()
         BridgeUi.s_run(Sub()
                            Dim frm As MainForm = BridgeUi.f_open(m_broker)
