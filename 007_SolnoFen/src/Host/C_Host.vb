@@ -50,7 +50,7 @@ Partial Public Class C_Host
             Threading.Tasks.Task.Run(
                 Sub()
                     Try
-                        ProcessPendingModules()
+                        LaunchEnabledModules()
                     Catch ex As Exception
                         Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473308385), ex.Message))
                     End Try
