@@ -51,7 +51,7 @@ Public Class HostTests
     End Sub
 
     <Fact>
-    Public Sub VersionFolderFailingTheTrustCheckIsNotLoaded()
+    Public Sub ModuleVersionFolderFailingTheTrustCheckIsNotLoaded()
         mInstall("Alpha")
         Dim signed As String = mInstall("Beta")
         File.WriteAllText(Path.Combine(signed, "FRUECHTE_Manifest.txt"), "{""fileName"":""Beta.dll""}")
