@@ -80,7 +80,7 @@ Partial Public Class C_Host
                         Dim l_deferredSettings As C_Settings = M_Settings.f_get(as_moduleNameId)
                         If l_deferredSettings IsNot Nothing Then
                             ' Declining sets DeferredByLegacy. That flag is cleared again once
-                            ' CollectLegacyHits finds no live legacy add-in.
+                            ' CollectLegacyAddIns finds no live legacy add-in.
                             l_deferredSettings.Enabled = False
                             l_deferredSettings.DeferredByLegacy = True
                             M_Settings.s_write(as_moduleNameId, l_deferredSettings)
@@ -136,8 +136,8 @@ Partial Public Class C_Host
             If l_clientIds.Count = 0 Then Return l_legacyHits
 
             Dim l_bundleRoot As String = GetAddInRootFolder()
-            ' Rows here carry ModuleId, while the sweep uses GetName(). Later lookups by
-            ' m_moduleNameId see whichever name was stored.
+            ' Rows here carry ModuleId, while the sweep uses GetModuleId(). Later lookups by
+            ' ModuleName see whichever name was stored.
             Dim l_moduleNameId As String = aby_module.ModuleId
 
             For Each l_addIn As Inventor.ApplicationAddIn In _inventorApplication.ApplicationAddIns
