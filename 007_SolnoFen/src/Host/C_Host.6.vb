@@ -32,7 +32,7 @@ Namespace Host
         ''' </summary>
         Public Sub Activate(site As Inventor.ApplicationAddInSite, firstTime As Boolean) Implements Inventor.ApplicationAddInServer.Activate
             Try
-                Logger.Log(E_Level.Info, $"[C_Host] Activate (first time: {firstTime})")
+                Logger.Log(E_Level.Info, $"[C_Host] Activate, first time = {firstTime}")
                 _inventorApplication = site.Application
                 QuaneRia.g_inventorApplication = _inventorApplication
                 Try

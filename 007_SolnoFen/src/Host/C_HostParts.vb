@@ -123,7 +123,7 @@ Namespace Host
                 Dim gate = TryCast(_broker.Resolve(ae.ed(-509941432)), Func(Of String, String, String))
                 Dim refusal = If(gate Is Nothing, "no trust check", gate(versionFolder, dll))
                 If Not Logger.IsEmpty(refusal) Then
-                    Logger.Log(E_Level.Warning, $"[AddInContext] [{moduleId}] not loaded: {refusal}")
+                    Logger.Log(E_Level.Warning, $"[AddInContext] [{moduleId}] not loaded ({refusal})")
                     Return New ModuleEntry(moduleId, Nothing, refusal)
                 End If
                 Dim moduleType = Reflection.Assembly.LoadFrom(dll).GetTypes().FirstOrDefault(Function(t) GetType(I_Module).IsAssignableFrom(t) AndAlso Not t.IsAbstract AndAlso Not t.IsInterface)
