@@ -36,8 +36,7 @@ Public Class C_RelayStandIn
         BaseUrl = $"http://127.0.0.1:{port}/"
         m_listener.Prefixes.Add(BaseUrl)
         m_listener.Start()
-        Dim t As New Threading.Thread(AddressOf mServe) With {.IsBackground = True}
-        t.Start()
+        m_listener.BeginGetContext(AddressOf mAccept, Nothing)
     End Sub
 
     ''' <summary>The modulus (base64url, exponent AQAB) of the key pair that signs every manifest and
@@ -72,14 +71,13 @@ Public Class C_RelayStandIn
         End Using
     End Sub
 
-    Private Sub mServe()
-        While m_listener.IsListening
-            Try
-                Dim ctx = m_listener.GetContext()
-                Threading.ThreadPool.QueueUserWorkItem(Sub() mAnswer(ctx))
-            Catch
-            End Try
-        End While
+    Private Sub mAccept(ar As IAsyncResult)
+        Try
+            Dim ctx = m_listener.EndGetContext(ar)
+            m_listener.BeginGetContext(AddressOf mAccept, Nothing)
+            mAnswer(ctx)
+        Catch
+        End Try
     End Sub
 
     Private Sub mAnswer(ctx As HttpListenerContext)

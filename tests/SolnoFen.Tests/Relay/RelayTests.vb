@@ -7,26 +7,19 @@ Imports SolnoFen.Global
 Imports Xunit
 
 ''' <summary>
-''' The engine's network jobs against the relay stand-in, on a free loopback port, with a temporary
-''' data folder and a folder of two module packages.
+''' One relay stand-in on a free loopback port, serving a folder of two module packages.
 ''' </summary>
-Public Class RelayTests
+Public Class RelayFixture
     Implements IDisposable
 
-    Private ReadOnly m_root As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-    Private ReadOnly m_relay As Relay.C_RelayStandIn
-    Private ReadOnly m_pack As New C_Pack()
-    Private ReadOnly m_device As New C_Device()
+    Friend ReadOnly Root As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+    Friend ReadOnly Relay As Relay.C_RelayStandIn
 
     Public Sub New()
-        Dim packages As String = Path.Combine(m_root, "packages")
-        Directory.CreateDirectory(packages)
-        mPackage(Path.Combine(packages, "ModA-1.2.0.zip"), "ModA", "1.2.0")
-        mPackage(Path.Combine(packages, "ModB-2.0.1.zip"), "ModB", "2.0.1")
-        EngineHome.s_fresh()
-        m_relay = New Relay.C_RelayStandIn(mFreePort(), packages)
-        Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, m_relay.BaseUrl)
-        Environment.SetEnvironmentVariable(C_Pack.Trust_Setting, m_relay.PublicKey)
+        Directory.CreateDirectory(Root)
+        mPackage(Path.Combine(Root, "ModA-1.2.0.zip"), "ModA", "1.2.0")
+        mPackage(Path.Combine(Root, "ModB-2.0.1.zip"), "ModB", "2.0.1")
+        Relay = New Relay.C_RelayStandIn(f_freePort(), Root)
     End Sub
 
     Private Shared Sub mPackage(zipPath As String, moduleId As String, version As String)
@@ -40,13 +33,34 @@ Public Class RelayTests
         End Using
     End Sub
 
-    Private Shared Function mFreePort() As Integer
+    Friend Shared Function f_freePort() As Integer
         Dim l As New TcpListener(IPAddress.Loopback, 0)
         l.Start()
         Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
         l.Stop()
         Return port
     End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Relay.Dispose()
+        Directory.Delete(Root, True)
+    End Sub
+End Class
+
+''' <summary>
+''' The engine's network jobs through the relay stand-in, each in a fresh data folder.
+''' </summary>
+Public Class RelayTests
+    Implements IClassFixture(Of RelayFixture), IDisposable
+
+    Private ReadOnly m_pack As New C_Pack()
+    Private ReadOnly m_device As New C_Device()
+
+    Public Sub New(fixture As RelayFixture)
+        EngineHome.s_fresh()
+        Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, fixture.Relay.BaseUrl)
+        Environment.SetEnvironmentVariable(C_Pack.Trust_Setting, fixture.Relay.PublicKey)
+    End Sub
 
     <Fact>
     Public Sub SignInIsRefused()
@@ -85,7 +99,7 @@ Public Class RelayTests
 
     <Fact>
     Public Sub UnreachableRelayTakesTheOfflinePath()
-        m_relay.Dispose()
+        Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, $"http://127.0.0.1:{RelayFixture.f_freePort()}/")
         Assert.False(C_NetStatus.f_isOnlineNow(700))
         Assert.Equal(E_SignInResult.Offline, New C_Courier(m_pack).f_signIn(m_device, New C_Store(m_pack, m_device), "KEY-1234"))
         Assert.Equal(1, C_Connectivity.f_read().ConsecutiveOffline)
@@ -93,8 +107,6 @@ Public Class RelayTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        m_relay.Dispose()
         Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, Nothing)
-        Directory.Delete(m_root, True)
     End Sub
 End Class
