@@ -3,12 +3,6 @@ Imports System.Runtime.InteropServices
 
 Partial Friend Class InventorHelpers
 
-    ''' <summary>
-    ''' Frees a Win32 icon handle; a handle must be destroyed exactly once.
-    ''' </summary>
-    <DllImport("user32.dll", EntryPoint:="DestroyIcon", CharSet:=CharSet.Auto)>
-    Private Shared Function DestroyIcon(hIcon As IntPtr) As Boolean
-    End Function
 
 #Region "Reader"
 
@@ -661,7 +655,7 @@ c_SkipCureentRowButtCheckChildRow:
             ' the next.
             oMainExPath = f_Path_FromDocumentOrDefault_SetDefaultPath(oFolderName, oMainExPath, oTAssemblyDoc)
 
-            If Not f_String_IsNotEmptyAndNotNothing(oMainExPath) Then
+            If f_String_IsNotEmptyAndNotNothing(oMainExPath) Then
 
                 ' The first failed export ends the loop; exports already written stay on disk.
                 If Not ExportTubeAssembly(oTActiveCDEF, oTSS, oAssemblyDoc, oMainExPath) Then Return False
