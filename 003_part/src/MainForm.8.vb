@@ -42,12 +42,12 @@ Partial Friend NotInheritable Class MainForm
     Private Const _BRANCH_CANARY As String = "canary"
     Private Const _BRANCH_CANARY_LABEL As String = "Canary"
 
-    ' The host's load state of a module that may load (CanLoadModule).
+    ' The host's load state of a module that may load (Modules:LoadState).
     Private Const cc_Ok As String = "Success"
 
-    ' Module folder layout: <module>\<build folder>\<version folder>\<module>.dll.
-    Private Const cc_FoldName As String = "build.net"
-    Private Const cc_FoldNameLeg As String = "build.netframework"
+    ' Module folder layout, as the host loads it: <module>\<runtime folder>\<version folder>\<module>.dll.
+    Private Const cc_FoldName As String = "Framework"
+    Private Const cc_FoldNameLeg As String = "Packages"
     Private Const cc_FileDLL As String = ".dll"
 
     Private _inputsLocked As Boolean
@@ -98,15 +98,13 @@ Partial Friend NotInheritable Class MainForm
         TryCast(_broker?.Resolve(StringTable.Lookup(1110176800)), Action)?.Invoke()
     End Sub
 
+    ' Asks the host to enable and load the module, through the service the legacy link cell calls.
     Private Sub LoadModule(name As String)
-        TryCast(_broker?.Resolve(StringTable.GetString(1110150005)), Func(Of String, Integer))?.Invoke(name)
+        TryCast(_broker?.Resolve(StringTable.GetString(1110173313)), Action(Of String, Boolean))?.Invoke(name, True)
     End Sub
 
     Private Sub RefreshCatalog()
         If _fallbackDescriptions.Count > 0 Then RefreshDetails()
-    End Sub
-
-    Private Sub RunDeferredChecks(force As Boolean)
     End Sub
 
     Private Sub UpdateDescription(row As ModuleRow)
@@ -121,6 +119,8 @@ Partial Friend NotInheritable Class MainForm
     End Sub
 
     Private Sub ReapplyCurrentLanguage()
+        Localization.s_localizeForm(Me)
+        AppendVersionToTitle()
     End Sub
 
     Private Sub SelectModuleRow(moduleId As String)
@@ -144,6 +144,11 @@ Partial Friend NotInheritable Class MainForm
     Private Sub OnAutoStartCheckedChanged(sender As Object, e As EventArgs)
         Dim row As ModuleRow = GetSelectedModule()
         If row IsNot Nothing Then row.AutoSignIn = autoStartCheck.Checked
+    End Sub
+
+    ' Called or wired by the first commit, never written, and what they did cannot be read from the code
+    ' (captions and glyphs are hidden, no closure is left of them): they do nothing.
+    Private Sub RunDeferredChecks(force As Boolean)
     End Sub
 
     Private Sub OnSupportLinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs)
