@@ -40,6 +40,8 @@ Module M_Runner
             Else
                 Console.WriteLine($"firing {button.InternalName}")
                 button.RaiseOnExecute(Nothing)
+                ' The CAD program's message loop: a window the button opened stays until it is closed.
+                If System.Windows.Forms.Application.OpenForms.Count > 0 Then System.Windows.Forms.Application.Run(System.Windows.Forms.Application.OpenForms(0))
             End If
         End If
         shim.Deactivate()
