@@ -220,6 +220,16 @@ Partial Public Class C_Host
                     Function(user As String) TrySignInBlocking(user)
                 _broker.Publish("Action:TrySignInBlocking", mTrySignIn, vlHost)
 
+                ' The control centre (003) reads these services under hidden ids; both sides' resolvers give the id's text.
+                _broker.Publish(StringTable.GetString(1110161204), mInfoSnapshot, vlHost)
+                _broker.Publish(StringTable.GetString(1110161526), mGetCatalog, vlHost)
+                _broker.Publish(StringTable.GetString(1110154887), mSubscribe, vlHost)
+                _broker.Publish(StringTable.GetString(1110174622), mAccessStore, vlHost)
+                _broker.Publish(StringTable.GetString(1110173313), mSetModuleEnabled, vlHost)
+                _broker.Publish(StringTable.GetString(1110176800), mRefreshAccess, vlHost)
+                _broker.Publish(StringTable.GetString(1110150170), mRemoveLicenseKey, vlHost)
+                _broker.Publish(StringTable.GetString(1110150005), mAdoptBundleKey, vlHost)
+
                 PublishUiServices(vlHost)
                 PublishHandlers(vlHost)
             Catch ex As Exception

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Reflection
 Imports System.Windows.Forms
 Imports SolnoFen.Common
 Imports SolnoFen.Global
@@ -20,6 +21,12 @@ Public Class HostBridgeTests
                                SelectMany(Function(r) r.RibbonTabs.Items.Cast(Of Inventor.RibbonTab)().Where(Function(t) t.InternalName = "BM.Ribbon.Tab.Main")).
                                SelectMany(Function(t) t.RibbonPanels.Items.Cast(Of Inventor.RibbonPanel)()).Count(Function(p) p.CommandControls.Count = 1 AndAlso p.CommandControls(1).InternalName = "cmd_BM_BridgeWorkshop")
                            Assert.Equal(4, bridgePanels())
+                           ' The host publishes every service the bridge reads, under the key the bridge reads it by.
+                           Dim broker = CType(GetType(SolnoFen.Host.C_Host).GetField("_broker", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(host), I_Broker)
+                           For Each key As String In {"INVENTOR_APP", "Access:Snapshot", "Modules:LoadState", "Net:DeskAvailable", "Action:OpenDesk", "Action:StartTrial", "bridge_ia_dispo_git", "install_GitHub_module"}.
+                               Concat({1110161204, 1110161526, 1110154887, 1110174622, 1110173313, 1110176800, 1110150170, 1110150005}.Select(Function(id) Global.StringTable.tt(id)))
+                               Assert.True(broker.Resolve(key) IsNot Nothing, key)
+                           Next
                            Try
                                CType(app.CommandManager.ControlDefinitions("cmd_BM_BridgeWorkshop"), Inventor.ButtonDefinition).RaiseOnExecute(Nothing)
                                Dim frm As MainForm = Application.OpenForms.OfType(Of MainForm)().Single()
