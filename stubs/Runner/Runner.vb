@@ -40,8 +40,16 @@ Module M_Runner
             Else
                 Console.WriteLine($"firing {button.InternalName}")
                 button.RaiseOnExecute(Nothing)
-                ' The CAD program's message loop: a window the button opened stays until it is closed.
-                If System.Windows.Forms.Application.OpenForms.Count > 0 Then System.Windows.Forms.Application.Run(System.Windows.Forms.Application.OpenForms(0))
+                ' The CAD program's message loop: a window the button opened stays until it is closed or Enter is pressed.
+                If System.Windows.Forms.Application.OpenForms.Count > 0 Then
+                    Dim opened As System.Windows.Forms.Form = System.Windows.Forms.Application.OpenForms(0)
+                    Console.WriteLine($"window open: {opened.Name}; close it or press Enter to go on")
+                    Threading.Tasks.Task.Run(Sub()
+                                                 Console.ReadLine()
+                                                 opened.BeginInvoke(New Action(AddressOf opened.Close))
+                                             End Sub)
+                    System.Windows.Forms.Application.Run(opened)
+                End If
             End If
         End If
         shim.Deactivate()
