@@ -676,7 +676,7 @@ Friend Module FileAndHashHelpers
 
     ' Recursively copies sourceFolder to targetFolder, creating directories as needed,
     ' and returns the number of files copied.
-    Private Function CopyDirectory(sourceFolder As String, targetFolder As String, overwrite As Boolean) As Integer
+    Friend Function CopyDirectory(sourceFolder As String, targetFolder As String, overwrite As Boolean) As Integer
         Dim total = 0
         Try
             ' The target is created even for a source folder with no files, unlike

@@ -78,7 +78,7 @@ Partial Friend NotInheritable Class MainForm
     ''' </summary>
     Private Sub WireEvents()
         AddHandler searchButton.Click, AddressOf OnSearchClick
-        AddHandler browseButton.Click, AddressOf OnBrowseClick
+        AddHandler browseButton.Click, AddressOf OnApplyClick
         AddHandler applyButton.Click, AddressOf OnApplyClick
         AddHandler importButton.Click, AddressOf OnDisableAllClick
         AddHandler exportButton.Click, AddressOf OnExportModulesClick

@@ -233,7 +233,7 @@ Partial Friend NotInheritable Class MainForm
 	End Function
 
 	Private Shared Function CopyModuleFolder(ByVal as_Path As String, ByVal as_Dir As String) As Integer
-		' Copies the marker file of a single folder into the target directory.
+		' Copies a single folder that holds the marker file into the target directory.
 		' Returns 1 if it is found and copied, 0 otherwise.
 		If FileAndHashHelpers.IsBlank(as_Path) OrElse Not QuaneRia.oGF.f_Directory_exists(as_Path) Then Return 0
 		Dim ls_vbp As String = Path.Combine(as_Path, StringTable.GetString(1110173994))
@@ -244,11 +244,8 @@ Partial Friend NotInheritable Class MainForm
 		Dim ls_folderName As String = Path.GetFileName(as_Path.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar))
 		If FileAndHashHelpers.IsBlank(ls_folderName) Then Return 0
 
-		Dim ls_dstDir As String = Path.Combine(as_Dir, ls_folderName)
-		Directory.CreateDirectory(ls_dstDir)
-		' An existing marker file at the target is overwritten. IO errors from here propagate to
-		' the caller.
-		File.Copy(ls_vbp, Path.Combine(ls_dstDir, StringTable.GetString(1110173994)), True)
+		' Existing files at the target are overwritten.
+		FileAndHashHelpers.CopyDirectory(as_Path, Path.Combine(as_Dir, ls_folderName), True)
 		Return 1
 	End Function
 
@@ -265,12 +262,7 @@ Partial Friend NotInheritable Class MainForm
 			If Not String.IsNullOrEmpty(ls_vaultName) Then
 				Dim ls_vbpSrc As String = Path.Combine(ls_vaultDir, StringTable.GetString(1110173994))
 				If QuaneRia.oGF.f_File_exists(ls_vbpSrc) Then
-					Dim ls_dstDir As String = Path.Combine(as_Dir, ls_vaultName)
-					Directory.CreateDirectory(ls_dstDir)
-					Dim ls_dstVbp As String = Path.Combine(ls_dstDir, StringTable.GetString(1110173994))
-					' There is no Try here. A failing copy throws out of the loop, and the count
-					' of earlier copies is lost.
-					File.Copy(ls_vbpSrc, ls_dstVbp, True)
+					FileAndHashHelpers.CopyDirectory(ls_vaultDir, Path.Combine(as_Dir, ls_vaultName), True)
 					li_Copied += 1
 				End If
 			End If

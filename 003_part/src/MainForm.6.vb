@@ -286,8 +286,9 @@ Partial Friend NotInheritable Class MainForm
             SetInputsLocked(True)
             SetBusyState(True, StringTable.Lookup(1110176581))
 
-            ' ModuleName receives the trimmed licence key, not a module id.
+            ' ModuleName receives the trimmed licence key; the module loaded again is the selected one.
             worker.ModuleName = key_s
+            worker.ModuleId = GetSelectedModule()?.ModuleId
             ' Task.Run starts the worker on a thread pool thread and this method returns at once.
             ' This method unlocks the inputs only when starting the worker throws.
             System.Threading.Tasks.Task.Run(AddressOf worker.StartModuleLoad)

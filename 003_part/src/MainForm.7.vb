@@ -78,6 +78,7 @@ Partial Friend NotInheritable Class MainForm
 
     Friend NotInheritable Class ActivationWorker
         Public ModuleName As String
+        Public ModuleId As String
         Public Host As MainForm
 
         Friend Sub StartModuleLoad()
@@ -98,7 +99,7 @@ Partial Friend NotInheritable Class MainForm
                 ' Load and reload failures are ignored here, so ApplyLoadStatus is still posted
                 ' and the loading state is cleared.
                 Try
-                    Host.LoadModule(ModuleName)
+                    Host.LoadModule(ModuleId)
                 Catch ex As Exception
                 End Try
                 Try

@@ -168,42 +168,120 @@ Partial Friend NotInheritable Class MainForm
         Task.Run(AddressOf runner.RunTrialChecks)
     End Sub
 
-    ' Called or wired by the first commit, never written, and what they did cannot be read from the code
-    ' (captions and glyphs are hidden, no closure is left of them): they do nothing.
+    ' Left as the first commit has them: what they did cannot be read from the code.
     Private Sub RunDeferredChecks(force As Boolean)
-    End Sub
-
-    Private Sub OnSupportLinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs)
-    End Sub
-
-    Private Sub OnSearchClick(sender As Object, e As EventArgs)
-    End Sub
-
-    Private Sub OnBrowseClick(sender As Object, e As EventArgs)
-    End Sub
-
-    Private Sub OnApplyClick(sender As Object, e As EventArgs)
-    End Sub
-
-    Private Sub OnDisableAllClick(sender As Object, e As EventArgs)
     End Sub
 
     Private Sub OnExportModulesClick(sender As Object, e As EventArgs)
     End Sub
 
+    ' The module's website, from the host's module infos, behind its description.
+    Private Sub OnSupportLinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs)
+        Dim info As C_ModuleInfo = Nothing
+        If _moduleInfos.TryGetValue(If(GetSelectedModule()?.ModuleId, String.Empty), info) AndAlso Not FileAndHashHelpers.IsBlank(info?.Website) Then oGF.S_Start_website(info.Website)
+    End Sub
+
+    ' The module catalogue (list, install, update) in its own window; the grid is read again after it.
+    Private Sub OnSearchClick(sender As Object, e As EventArgs)
+        Using catalog As New CatalogForm(_broker)
+            catalog.ShowDialog(Me)
+        End Using
+        RefreshModules()
+        RefreshDetails()
+    End Sub
+
+    ' Sign-in with the typed key, which becomes the module's: the host's sign-in service answers; when granted,
+    ' ModuleStarter hands the key on to the modules it also unlocks, else StatusTextUpdater shows the answer.
+    Private Sub OnApplyClick(sender As Object, e As EventArgs)
+        Dim row As ModuleRow = GetSelectedModule()
+        Dim signIn = TryCast(_broker?.Resolve("Action:TrySignInBlocking"), Func(Of String, E_SignInResult))
+        Dim key As String = detailsPathBox.Text.Trim()
+        If row Is Nothing OrElse signIn Is Nothing OrElse FileAndHashHelpers.IsBlank(key) Then Return
+        Dim s As C_Settings = M_Settings.f_get(row.ModuleId)
+        s.LicenseKey = key
+        M_Settings.s_write(row.ModuleId, s)
+        SetLoading(True)
+        Task.Run(Sub()
+                     Dim answer As E_SignInResult = signIn(key)
+                     If answer = E_SignInResult.Ok Then
+                         Dim starter As New ModuleStarter With {.Host = Me, .ModuleName = row.ModuleId}
+                         starter.StartModule()
+                     Else
+                         Dim updater As New StatusTextUpdater With {.StatusText = answer.ToString(), .Context = New StatusTarget With {.Host = Me}}
+                         BeginInvoke(New MethodInvoker(AddressOf updater.ApplyStatusText))
+                     End If
+                 End Sub)
+    End Sub
+
     Private Sub OnReloadClick(sender As Object, e As EventArgs)
+        ReloadModuleStates(True)
+        LoadModulesAsync()
+        LoadCatalogAsync()
+        RequestRefresh()
     End Sub
 
+    ' Enable: the module's settings say enabled, then ModuleActivator has the host load it.
     Private Sub OnEnableClick(sender As Object, e As EventArgs)
-    End Sub
-
-    Private Sub OnUpdateClick(sender As Object, e As EventArgs)
+        Dim row As ModuleRow = WriteEnabled(GetSelectedModule(), True, False)
+        If row Is Nothing Then Return
+        Dim activator As New ModuleActivator(Nothing) With {.Host = Me, .TargetModule = row.ModuleId, .ReadyText = row.ModuleId}
+        SetLoading(True)
+        Task.Run(AddressOf activator.ActivateModule)
     End Sub
 
     Private Sub OnDisableClick(sender As Object, e As EventArgs)
+        DisableModules({GetSelectedModule()}, False)
     End Sub
 
+    Private Sub OnDisableAllClick(sender As Object, e As EventArgs)
+        DisableModules(_moduleRows, False)
+    End Sub
+
+    ' Uninstall, once confirmed: the module is disabled and marked PendingUninstall; the host's purge deletes its
+    ' folder at its next start.
     Private Sub OnUninstallClick(sender As Object, e As EventArgs)
+        Dim row As ModuleRow = GetSelectedModule()
+        If row IsNot Nothing AndAlso MessageBox.Show(Me, row.ModuleId, uninstallButton.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes Then DisableModules({row}, True)
+    End Sub
+
+    ' Each module's settings say disabled (and, for an uninstall, pending removal), then the host unloads it.
+    Private Sub DisableModules(rows As IEnumerable(Of ModuleRow), uninstall As Boolean)
+        For Each row As ModuleRow In rows.ToList()
+            If WriteEnabled(row, False, uninstall) IsNot Nothing Then TryCast(_broker?.Resolve(StringTable.GetString(1110173313)), Action(Of String, Boolean))?.Invoke(row.ModuleId, False)
+        Next
+        RefreshModules()
+        RefreshDetails()
+    End Sub
+
+    Private Shared Function WriteEnabled(row As ModuleRow, enabled As Boolean, uninstall As Boolean) As ModuleRow
+        If row Is Nothing Then Return Nothing
+        Dim s As C_Settings = M_Settings.f_get(row.ModuleId)
+        s.Enabled = enabled
+        s.PendingUninstall = s.PendingUninstall OrElse uninstall
+        M_Settings.s_write(row.ModuleId, s)
+        Return row
+    End Function
+
+    ' Update: the host installs the catalogue's entry for the module when its latest revision is newer than the
+    ' row's version; the status line shows the installed revision, the host's refusal, or the version kept.
+    Private Sub OnUpdateClick(sender As Object, e As EventArgs)
+        Dim row As ModuleRow = GetSelectedModule()
+        Dim catalog = TryCast(_broker?.Resolve(StringTable.Lookup(1110161526)), Func(Of List(Of C_CatalogItem)))
+        Dim install = TryCast(_broker?.Resolve("install_GitHub_module"), Func(Of C_CatalogItem, String))
+        If row Is Nothing OrElse catalog Is Nothing OrElse install Is Nothing Then Return
+        SetBusyState(True, row.ModuleId)
+        Task.Run(Sub()
+                     Dim item As C_CatalogItem = catalog()?.FirstOrDefault(Function(i) String.Equals(i?.ModuleId, row.ModuleId, StringComparison.OrdinalIgnoreCase))
+                     Dim done As New BusyStateArgs With {.Host = Me, .StatusText = row.Version}
+                     If item IsNot Nothing AndAlso FileAndHashHelpers.IsVersionOlder(row.Version, item.LatestRev) Then done.StatusText = install(item)
+                     If FileAndHashHelpers.IsBlank(done.StatusText) Then done.StatusText = item.LatestRev
+                     ReloadModuleStates(True)
+                     BeginInvoke(New MethodInvoker(Sub()
+                                                       RefreshModules()
+                                                       RefreshDetails()
+                                                       done.ApplyEnabledState()
+                                                   End Sub))
+                 End Sub)
     End Sub
 
     Friend NotInheritable Class CatalogDescriptionUpdater

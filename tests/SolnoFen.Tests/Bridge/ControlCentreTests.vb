@@ -62,8 +62,9 @@ Public Class ControlCentreTests
     <Fact>
     Public Sub ResettingActivationsAsksFirstThenHandsTheKeyToTheHost()
         BridgeUi.s_run(Sub()
-                           Dim handed As String = Nothing
+                           Dim handed As String = Nothing, loaded As String = Nothing
                            BridgeUi.s_install("ModA", "KEY-0001-AAAA-BBBB")
+                           m_broker.Publish(Global.StringTable.GetString(1110173313), New Action(Of String, Boolean)(Sub(id, enabled) loaded = id), Nothing)
                            m_broker.Publish(Global.StringTable.GetString(1110150170), New Func(Of String, Integer)(Function(key)
                                                                                                                   handed = key
                                                                                                                   Return 1
@@ -75,7 +76,7 @@ Public Class ControlCentreTests
                                              End Sub)
                            s_raise(frm.helpLink, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(Nothing))
                            BridgeUi.s_until(Function() frm.progressLabel.Text = Global.StringTable.GetString(1110150334))
-                           Assert.Equal("KEY-0001-AAAA-BBBB", handed)
+                           Assert.Equal({"KEY-0001-AAAA-BBBB", "ModA"}, {handed, loaded})
                        End Sub)
     End Sub
 
@@ -103,6 +104,93 @@ Public Class ControlCentreTests
     End Sub
 
     <Fact>
+    Public Sub SignInWithTheTypedKeyKeepsItAsTheModulesAndShowsTheHostsRefusal()
+        BridgeUi.s_run(Sub()
+                           Dim asked As String = Nothing
+                           BridgeUi.s_install("ModA")
+                           m_broker.Publish("Action:TrySignInBlocking", New Func(Of String, E_SignInResult)(Function(key)
+                                                                                                              asked = key
+                                                                                                              Return E_SignInResult.Refused
+                                                                                                          End Function), Nothing)
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           frm.detailsPathBox.Text = "KEY-B"
+                           frm.applyButton.PerformClick()
+                           BridgeUi.s_until(Function() frm.statusLabel.Text = "Refused")
+                           Assert.Equal({"KEY-B", "KEY-B"}, {asked, M_Settings.f_get("ModA").LicenseKey})
+                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub DisableAndEnableWriteTheModulesSettingAndTellTheHost()
+        BridgeUi.s_run(Sub()
+                           Dim told As New List(Of String)
+                           BridgeUi.s_install("ModA")
+                           m_broker.Publish(Global.StringTable.GetString(1110173313), New Action(Of String, Boolean)(Sub(id, enabled) told.Add(id & " " & enabled)), Nothing)
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           frm.disableButton.PerformClick()
+                           Assert.False(M_Settings.f_get("ModA").Enabled)
+                           frm.enableButton.PerformClick()
+                           BridgeUi.s_until(Function() told.Count = 2)
+                           Assert.True(M_Settings.f_get("ModA").Enabled)
+                           Assert.Equal({"ModA False", "ModA True"}, told)
+                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SaveKeepsTheGridsEdits()
+        BridgeUi.s_run(Sub()
+                           BridgeUi.s_install("ModA")
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           frm.moduleGrid.Rows(0).Cells("AutoUpdate").Value = False
+                           frm.openFolderButton.PerformClick()
+                           Assert.False(M_Settings.f_get("ModA").AutoUpdate)
+                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub UninstallOnceConfirmedMarksTheModuleForRemoval()
+        BridgeUi.s_run(Sub()
+                           BridgeUi.s_install("ModA")
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           BridgeUi.s_answer(Sub(box) BridgeUi.f_find(Of Button)(box, "Yes").PerformClick())
+                           frm.uninstallButton.PerformClick()
+                           Assert.True(M_Settings.f_get("ModA").PendingUninstall)
+                           Assert.False(M_Settings.f_get("ModA").Enabled)
+                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub UpdateHasTheHostInstallTheCataloguesNewerVersion()
+        BridgeUi.s_run(Sub()
+                           Dim installed As C_CatalogItem = Nothing
+                           BridgeUi.s_install("ModA")
+                           m_broker.Publish(Global.StringTable.Lookup(1110161526), New Func(Of List(Of C_CatalogItem))(Function() New List(Of C_CatalogItem) From {New C_CatalogItem With {.ModuleId = "ModA", .LatestRev = "2.0.0"}}), Nothing)
+                           m_broker.Publish("install_GitHub_module", New Func(Of C_CatalogItem, String)(Function(item)
+                                                                                                           installed = item
+                                                                                                           Return String.Empty
+                                                                                                       End Function), Nothing)
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           frm.updateButton.PerformClick()
+                           BridgeUi.s_until(Function() frm.progressLabel.Text = "2.0.0")
+                           Assert.Equal("ModA", installed.ModuleId)
+                       End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TheCatalogueWindowOpens()
+        BridgeUi.s_run(Sub()
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           Dim opened As Boolean = False
+                           BridgeUi.s_answer(Sub(dialog)
+                                                 opened = TypeOf dialog Is CatalogForm
+                                                 dialog.Close()
+                                             End Sub)
+                           frm.searchButton.PerformClick()
+                           Assert.True(opened)
+                       End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ChoosingALanguageSavesItAndAppliesItToTheModule()
         BridgeUi.s_run(Sub()
                            Dim frm As MainForm = BridgeUi.f_open(m_broker)
@@ -114,11 +202,12 @@ Public Class ControlCentreTests
     End Sub
 
     <Fact>
-    Public Sub BackupCopiesEachDataFolderMarkerIntoTheChosenFolder()
+    Public Sub BackupCopiesEachDataFolderWithItsMarkerIntoTheChosenFolder()
         BridgeUi.s_run(Sub()
                            Dim data As String = Path.Combine(FileAndHashHelpers.GetAppDataRoot(), Global.StringTable.tt(1110153444), "Vault1")
                            Directory.CreateDirectory(data)
                            File.WriteAllText(Path.Combine(data, Global.StringTable.tt(1110173994)), "marker")
+                           File.WriteAllText(Path.Combine(data, "notes.txt"), "notes")
                            Dim target As String = Path.Combine(Environment.GetEnvironmentVariable("XDG_CONFIG_HOME"), "backup")
                            Dim frm As MainForm = BridgeUi.f_open(m_broker)
                            BridgeUi.s_answer(Sub(dialog)
@@ -126,7 +215,7 @@ Public Class ControlCentreTests
                                                  BridgeUi.f_find(Of Button)(dialog, "OK").PerformClick()
                                              End Sub)
                            frm.checkButton.PerformClick()
-                           Assert.Equal("marker", File.ReadAllText(Path.Combine(target, Global.StringTable.tt(1110153444), "Vault1", Global.StringTable.tt(1110173994))))
+                           Assert.Equal({"marker", "notes"}, {Global.StringTable.tt(1110173994), "notes.txt"}.Select(Function(f) File.ReadAllText(Path.Combine(target, Global.StringTable.tt(1110153444), "Vault1", f))))
                        End Sub)
     End Sub
 
