@@ -275,7 +275,6 @@ Partial Friend NotInheritable Class MainForm
                      Dim done As New BusyStateArgs With {.Host = Me, .StatusText = row.Version}
                      If item IsNot Nothing AndAlso FileAndHashHelpers.IsVersionOlder(row.Version, item.LatestRev) Then done.StatusText = install(item)
                      If FileAndHashHelpers.IsBlank(done.StatusText) Then done.StatusText = item.LatestRev
-                     ReloadModuleStates(True)
                      BeginInvoke(New MethodInvoker(Sub()
                                                        RefreshModules()
                                                        RefreshDetails()
