@@ -402,6 +402,7 @@ Partial Friend NotInheritable Class MainForm
                 moduleGrid.RowTemplate.MinimumHeight = _rowHeight
                 For Each dgvR_ As DataGridViewRow In moduleGrid.Rows
                     If dgvR_.MinimumHeight <> _rowHeight Then dgvR_.MinimumHeight = _rowHeight
+                    dgvR_.Height = Math.Max(dgvR_.Height, _rowHeight)
                 Next
             Catch
             End Try

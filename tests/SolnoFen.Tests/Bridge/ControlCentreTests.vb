@@ -32,6 +32,7 @@ Public Class ControlCentreTests
                            Dim row As MainForm.ModuleRow = BridgeUi.f_row(frm, "ModA")
                            Assert.Equal(New C_Device().f_id(), frm.searchBox.Text)
                            Assert.Equal({"KEY-A", "v1.2.0_20250101", MainForm.AccessLabel(E_Access.Licensed)}, {row.LicenseKey, row.AvailableVersions.Last(), row.Status})
+                           Assert.True(frm.moduleGrid.Rows(0).Height >= frm.moduleGrid.Rows(0).MinimumHeight)
                            BridgeUi.s_until(Function() frm.supportLink.Text = "Alpha tools")
                            Assert.Equal(Localizer.f_supportedCultures().Count, frm.moduleFilter.Items.Count)
                        End Sub)
