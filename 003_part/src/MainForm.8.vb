@@ -168,7 +168,7 @@ Partial Friend NotInheritable Class MainForm
         Task.Run(AddressOf runner.RunTrialChecks)
     End Sub
 
-    ' Left as the first commit has them: what they did cannot be read from the code.
+    ' Called or wired by the first commit, never written, and what they did cannot be read from the code: they do nothing.
     Private Sub RunDeferredChecks(force As Boolean)
     End Sub
 

@@ -178,6 +178,22 @@ Public Class ControlCentreTests
     End Sub
 
     <Fact>
+    Public Sub ReloadAsksTheHostToRefreshAndReadsTheModuleInfosAgain()
+        BridgeUi.s_run(Sub()
+                           Dim refreshed As Integer = 0, read As Integer = 0
+                           m_broker.Publish(Global.StringTable.Lookup(1110176800), New Action(Sub() refreshed += 1), Nothing)
+                           m_broker.Publish(Global.StringTable.Lookup(1110161204), New Func(Of Dictionary(Of String, C_ModuleInfo))(Function()
+                                                                                                                                    read += 1
+                                                                                                                                    Return New Dictionary(Of String, C_ModuleInfo)
+                                                                                                                                End Function), Nothing)
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           frm.reloadButton.PerformClick()
+                           BridgeUi.s_until(Function() read = 2)
+                           Assert.Equal(1, refreshed)
+                       End Sub)
+    End Sub
+
+    <Fact>
     Public Sub TheCatalogueWindowOpens()
         BridgeUi.s_run(Sub()
                            Dim frm As MainForm = BridgeUi.f_open(m_broker)
