@@ -21,6 +21,7 @@ Namespace Global.Inventor
         End Property
         Public Function Store(Of T)(item As T) As T
             Items.Add(item)
+            If TypeOf item Is ListMember AndAlso CType(CObj(item), ListMember).Owner Is Nothing Then CType(CObj(item), ListMember).Owner = Me
             Return item
         End Function
         Default Public ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Object
@@ -44,6 +45,15 @@ Namespace Global.Inventor
         End Function
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return Items.GetEnumerator()
+        End Function
+    End Class
+
+    ''' <summary>An item that can delete itself from the collection that made it.</summary>
+    Public Class ListMember
+        Friend Owner As ItemList
+        Public Function Delete() As Object
+            If Owner IsNot Nothing Then Owner.Items.Remove(Me)
+            Return Nothing
         End Function
     End Class
     Public Class _Document
@@ -87,24 +97,33 @@ Namespace Global.Inventor
         Public Property UnitsOfMeasure As [UnitsOfMeasure]
         Public Property UserInterfaceManager As [UserInterfaceManager] = New UserInterfaceManager
         Public Property Views As [Views] = New Views
+        ''' <summary>Arguments: show in the status bar, number of steps, title, allow cancel.</summary>
+        Public Function CreateProgressBar(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing) As ProgressBar
+            Return New ProgressBar With {.Message = a2}
+        End Function
     End Class
     Public Class ApplicationAddIn
-        Public Function Activate() As Object
-            Return Nothing
-        End Function
         Public Property Activated As Boolean
         Public Property Automation As Object
         Public Property ClientId As Object
-        Public Function Deactivate() As Object
-            Return Nothing
-        End Function
         Public Property DisplayName As String
         Public Property Location As String
+        Public Function Activate() As Object
+            Activated = True
+            Return Nothing
+        End Function
+        Public Function Deactivate() As Object
+            Activated = False
+            Return Nothing
+        End Function
     End Class
     Public Class ApplicationAddIns
         Inherits ItemList
-        Public Function ItemById(Optional a0 As Object = Nothing) As [ApplicationAddIn]
-            Return Nothing
+        Public Function ItemById(Optional a0 As Object = Nothing) As ApplicationAddIn
+            For Each addIn As ApplicationAddIn In Items
+                If String.Equals(CStr(addIn.ClientId), CStr(a0), StringComparison.OrdinalIgnoreCase) Then Return addIn
+            Next
+            Throw New ArgumentException(CStr(a0))
         End Function
     End Class
     Public Interface ApplicationAddInServer
@@ -513,6 +532,11 @@ Namespace Global.Inventor
     Public Class ButtonDefinition
         Inherits ControlDefinition
         Public Property DisplayName As String
+        ''' <summary>Running the command raises OnExecute, as the CAD program does.</summary>
+        Public Overrides Function Execute() As Object
+            RaiseOnExecute(Nothing)
+            Return Nothing
+        End Function
         Public Event OnExecute(Context As NameValueMap)
         Public Sub RaiseOnExecute(Context As NameValueMap)
             RaiseEvent OnExecute(Context)
@@ -655,11 +679,9 @@ Namespace Global.Inventor
         kByLayerColor = 1
     End Enum
     Public Class CommandControl
+        Inherits ListMember
         Public Property ChildControls As [CommandControls] = New CommandControls
         Public Property ControlDefinition As [ControlDefinition]
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
         Public Property InternalName As String
         Public Property ShowText As Object
         Public Property UseLargeIcon As Object
@@ -667,9 +689,6 @@ Namespace Global.Inventor
     End Class
     Public Class CommandControls
         Inherits ItemList
-        Public Function AddButton(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As Object
-            Return Nothing
-        End Function
         Public Function AddPopup(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing) As [CommandControl]
             Return Store(New CommandControl)
         End Function
@@ -681,8 +700,13 @@ Namespace Global.Inventor
                 Return ItemAt(a0)
             End Get
         End Property
+        ''' <summary>Arguments as the code passes them: control definition, use large icon, show text, target control, insert before.</summary>
+        Public Function AddButton(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As CommandControl
+            Return Store(New CommandControl With {.ControlDefinition = a0, .InternalName = a0.InternalName, .UseLargeIcon = a1, .ShowText = a2})
+        End Function
     End Class
     Public Class CommandControlsEnumerator
+        Inherits ItemList
     End Class
     Public Class CommandManager
         Public Property ActiveCommand As String
@@ -690,11 +714,6 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property ControlDefinitions As [ControlDefinitions] = New ControlDefinitions
-        Public ReadOnly Property CreateMiniToolbar As [MiniToolbar]
-            Get
-                Return New MiniToolbar
-            End Get
-        End Property
         Public Function DoSelect(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
@@ -707,6 +726,13 @@ Namespace Global.Inventor
         Public Function StopActiveCommand() As Object
             Return Nothing
         End Function
+        ''' <summary>The mini toolbars that are open, so that a runner or a test can press their buttons.</summary>
+        Public ReadOnly MiniToolbars As New ItemList
+        Public ReadOnly Property CreateMiniToolbar As MiniToolbar
+            Get
+                Return MiniToolbars.Store(New MiniToolbar)
+            End Get
+        End Property
     End Class
     Public Enum CommandTypesEnum
         kShapeEditCmdType = 1
@@ -808,19 +834,17 @@ Namespace Global.Inventor
     Public Class ContourFlangeFeatures
     End Class
     Public Class ControlDefinition
+        Inherits ListMember
         Public Property ClientId As String
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
-        Public Function Execute() As Object
-            Return Nothing
-        End Function
         Public Function Execute2(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
         Public Property InternalName As String
         Public Property LargeIcon As Object
         Public Property StandardIcon As Object
+        Public Overridable Function Execute() As Object
+            Return Nothing
+        End Function
     End Class
     Public Class ControlDefinitions
         Inherits ItemList
@@ -1197,7 +1221,7 @@ Namespace Global.Inventor
     End Class
     Public Class DrawingDocument
         Inherits Document
-        Public Property ActiveSheet As [Sheet] = New Sheet
+        Public Property ActiveSheet As [Sheet]
         Public Property BorderDefinitions As [BorderDefinitions] = New BorderDefinitions
         Public Function DrawingBOMs(Optional a0 As Object = Nothing) As [DrawingBOM]
             Return Nothing
@@ -1300,7 +1324,7 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property Name As String
-        Public Property Parent As [Sheet] = New Sheet
+        Public Property Parent As [Sheet]
         Public Property Position As [Point2d]
         Public Property ReferencedDocumentDescriptor As [DocumentDescriptor]
         Public Property ReferencedFile As [File]
@@ -1314,7 +1338,7 @@ Namespace Global.Inventor
             End Get
         End Property
         Public Property ShowLabel As Boolean
-        Public Property Sketches As DrawingSketches
+        Public Property Sketches As DrawingSketches = New DrawingSketches
         Public Property Top As Double
         Public Property [Type] As [ObjectTypeEnum]
         Public Property ViewStyle As [DrawingViewStyleEnum]
@@ -1426,11 +1450,7 @@ Namespace Global.Inventor
         End Function
     End Class
     Public Class Face
-        Public ReadOnly Property CreatedByFeature As [PartFeature]
-            Get
-                Return New PartFeature
-            End Get
-        End Property
+        Public Property CreatedByFeature As [PartFeature]
         Public Property EdgeLoops As [EdgeLoops] = New EdgeLoops
         Public Property Edges As [Edges] = New Edges
         Public Property Evaluator As [SurfaceEvaluator]
@@ -1831,7 +1851,7 @@ Namespace Global.Inventor
         Public Function TransformBy(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
-        Public Property Translation As [Vector] = New Vector
+        Public Property Translation As [Vector]
         Private ReadOnly cells As New Dictionary(Of String, Double)
         Public Property Cell(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Double
             Get
@@ -1850,6 +1870,15 @@ Namespace Global.Inventor
         End Function
     End Class
     Public Class MiniToolbar
+        Inherits ListMember
+        Public Property Controls As [MiniToolbarControls] = New MiniToolbarControls
+        Public Property Position As [Point2d]
+        Public Property ShowApply As Boolean
+        Public Property ShowCancel As Boolean
+        Public Property ShowHandle As Boolean
+        Public Property ShowOK As Boolean
+        Public Property ShowOptionBox As Boolean
+        Public Property Visible As Boolean
         Public Event OnApply()
         Public Event OnCancel()
         Public Sub RaiseOnApply()
@@ -1858,17 +1887,6 @@ Namespace Global.Inventor
         Public Sub RaiseOnCancel()
             RaiseEvent OnCancel()
         End Sub
-        Public Property Controls As [MiniToolbarControls] = New MiniToolbarControls
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
-        Public Property Position As [Point2d]
-        Public Property ShowApply As Boolean
-        Public Property ShowCancel As Boolean
-        Public Property ShowHandle As Boolean
-        Public Property ShowOK As Boolean
-        Public Property ShowOptionBox As Boolean
-        Public Property Visible As Boolean
     End Class
     Public Class MiniToolbarButton
     End Class
@@ -1902,11 +1920,9 @@ Namespace Global.Inventor
         Public Function AddCheckBox(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing) As [MiniToolbarCheckBox]
             Return Store(New MiniToolbarCheckBox)
         End Function
-        Public ReadOnly Property AddComboBox(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing) As [MiniToolbarComboBox]
-            Get
-                Return Nothing
-            End Get
-        End Property
+        Public Function AddComboBox(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing) As [MiniToolbarComboBox]
+            Return Store(New MiniToolbarComboBox)
+        End Function
         Public Function AddLabel(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As [MiniToolbarControl]
             Return Store(New MiniToolbarControl)
         End Function
@@ -2457,9 +2473,6 @@ Namespace Global.Inventor
     End Class
     Public Class PropertySet
         Inherits ItemList
-        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [Property]
-            Return Store(New [Property])
-        End Function
         Public Function [Delete]() As Object
             Return Nothing
         End Function
@@ -2471,12 +2484,13 @@ Namespace Global.Inventor
             End Get
         End Property
         Public Property Name As String
+        ''' <summary>Arguments as the code passes them: value, name.</summary>
+        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [Property]
+            Return Store(New [Property] With {.Value = a0, .Name = a1, .DisplayName = a1, .Parent = Me})
+        End Function
     End Class
     Public Class PropertySets
         Inherits ItemList
-        Public Function Add(Optional a0 As Object = Nothing) As [PropertySet]
-            Return Store(New PropertySet)
-        End Function
         Public Function FlushToFile() As Object
             Return Nothing
         End Function
@@ -2485,11 +2499,18 @@ Namespace Global.Inventor
                 Return ItemAt(a0)
             End Get
         End Property
-        Public Function PropertySetExists(Optional a0 As Object = Nothing) As Boolean
-            Return Nothing
-        End Function
         Public Function RefreshFromFile() As Object
             Return Nothing
+        End Function
+        Public Function Add(Optional a0 As Object = Nothing) As PropertySet
+            Return Store(New PropertySet With {.Name = a0, .DisplayName = a0})
+        End Function
+        Public Function PropertySetExists(Optional a0 As Object = Nothing) As Boolean
+            Try
+                Return ItemAt(CStr(a0)) IsNot Nothing
+            Catch ex As ArgumentException
+                Return False
+            End Try
         End Function
     End Class
     Public Enum PropertyTypeEnum
@@ -2578,51 +2599,54 @@ Namespace Global.Inventor
     End Class
     Public Class Ribbon
         Public Property RibbonTabs As [RibbonTabs] = New RibbonTabs
+        Public Property InternalName As String
     End Class
     Public Class RibbonPanel
+        Inherits ListMember
         Public Property CommandControls As [CommandControls] = New CommandControls
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
         Public Property InternalName As String
     End Class
     Public Class RibbonPanels
         Inherits ItemList
-        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As [RibbonPanel]
-            Return Store(New RibbonPanel)
-        End Function
         Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [RibbonPanel]
             Get
                 Return ItemAt(a0)
             End Get
         End Property
+        ''' <summary>Arguments as the code passes them: display name, internal name, client id, target panel, insert before.</summary>
+        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As RibbonPanel
+            Return Store(New RibbonPanel With {.InternalName = a1})
+        End Function
     End Class
     Public Class Ribbons
         Inherits ItemList
-        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Ribbon]
+        ''' <summary>The CAD program has a ribbon for each environment; one is made on the first lookup of its name.</summary>
+        Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Ribbon
             Get
-                Return ItemAt(a0)
+                For Each r As Ribbon In Items
+                    If r.InternalName = CStr(a0) Then Return r
+                Next
+                Return Store(New Ribbon With {.InternalName = CStr(a0)})
             End Get
         End Property
     End Class
     Public Class RibbonTab
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
+        Inherits ListMember
         Public Property InternalName As String
         Public Property RibbonPanels As [RibbonPanels] = New RibbonPanels
         Public Property Visible As Boolean
     End Class
     Public Class RibbonTabs
         Inherits ItemList
-        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing) As [RibbonTab]
-            Return Store(New RibbonTab)
-        End Function
         Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [RibbonTab]
             Get
                 Return ItemAt(a0)
             End Get
         End Property
+        ''' <summary>Arguments as the code passes them: display name, internal name, client id, target tab, insert before, contextual.</summary>
+        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing) As RibbonTab
+            Return Store(New RibbonTab With {.InternalName = a1})
+        End Function
     End Class
     Public Class SectionDrawingView
         Public Function ReverseDirection() As Object
@@ -2656,15 +2680,8 @@ Namespace Global.Inventor
         End Function
     End Class
     Public Class Sheet
-        Inherits ItemList
         Public Function Activate() As Object
             Return Nothing
-        End Function
-        Public Function AddBorder(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [Border]
-            Return Store(New Border)
-        End Function
-        Public Function AddTitleBlock(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As [TitleBlock]
-            Return Store(New TitleBlock)
         End Function
         Public Property Balloons As [Balloons] = New Balloons
         Public Property Border As [Border]
@@ -2672,9 +2689,6 @@ Namespace Global.Inventor
         Public Property Centermarks As [Centermarks] = New Centermarks
         Public Function CopyTo(Optional a0 As Object = Nothing) As [Sheet]
             Return Nothing
-        End Function
-        Public Function CreateGeometryIntent(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [GeometryIntent]
-            Return New GeometryIntent
         End Function
         Public Function [Delete](Optional a0 As Object = Nothing) As Object
             Return Nothing
@@ -2698,13 +2712,25 @@ Namespace Global.Inventor
         Public Property RevisionTables As [RevisionTables] = New RevisionTables
         Public Property Size As [DrawingSheetSizeEnum]
         Public Property SketchedSymbols As [SketchedSymbols] = New SketchedSymbols
-        Public Property Sketches As DrawingSketches
+        Public Property Sketches As DrawingSketches = New DrawingSketches
         Public Property SurfaceTextureSymbols As [SurfaceTextureSymbols] = New SurfaceTextureSymbols
         Public Property TitleBlock As [TitleBlock]
         Public Function Update() As Object
             Return Nothing
         End Function
         Public Property Width As Double
+        Public Function AddBorder(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Border
+            Border = New Border
+            Return Border
+        End Function
+        Public Function AddTitleBlock(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As TitleBlock
+            TitleBlock = New TitleBlock
+            Return TitleBlock
+        End Function
+        ''' <summary>Arguments: the geometry and the intent.</summary>
+        Public Function CreateGeometryIntent(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As GeometryIntent
+            Return New GeometryIntent With {.Geometry = a0, .Intent = a1}
+        End Function
     End Class
     Public Class SheetFormat
         Public Property Size As [DrawingSheetSizeEnum]
@@ -2753,9 +2779,6 @@ Namespace Global.Inventor
     End Class
     Public Class Sheets
         Inherits ItemList
-        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As [Sheet]
-            Return Store(New Sheet)
-        End Function
         Public Function AddUsingSheetFormat(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing, Optional a5 As Object = Nothing) As [Sheet]
             Return Store(New Sheet)
         End Function
@@ -2764,6 +2787,10 @@ Namespace Global.Inventor
                 Return ItemAt(a0)
             End Get
         End Property
+        ''' <summary>Arguments as the code passes them: size, orientation, name.</summary>
+        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As Sheet
+            Return Store(New Sheet With {.Size = a0, .Orientation = a1, .Name = a2})
+        End Function
     End Class
     Public Class Sketch
     End Class
@@ -2982,10 +3009,10 @@ Namespace Global.Inventor
             Return New Line2d
         End Function
         Public Function CreateLineSegment(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [LineSegment]
-            Return New LineSegment
+            Return New LineSegment With {.StartPoint = a0, .EndPoint = a1}
         End Function
         Public Function CreateLineSegment2d(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [LineSegment2d]
-            Return New LineSegment2d
+            Return New LineSegment2d With {.StartPoint = a0, .EndPoint = a1}
         End Function
         Public ReadOnly Property CreateMatrix As [Matrix]
             Get
@@ -3007,7 +3034,7 @@ Namespace Global.Inventor
     End Class
     Public Class TransientObjects
         Public Function CreateColor(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing) As [Color]
-            Return New Color
+            Return New Color With {.Red = a0, .Green = a1, .Blue = a2}
         End Function
         Public ReadOnly Property CreateDataMedium As [DataMedium]
             Get
@@ -3086,7 +3113,7 @@ Namespace Global.Inventor
         kYardLengthUnits = 10
     End Enum
     Public Class UnitVector
-        Public Property AsVector As [Vector] = New Vector
+        Public Property AsVector As [Vector]
         Public Function CrossProduct(Optional a0 As Object = Nothing) As [UnitVector]
             Return Nothing
         End Function
@@ -3114,8 +3141,19 @@ Namespace Global.Inventor
         End Sub
     End Class
     Public Class UserInterfaceManager
+        ''' <summary>The ribbon controls that show the definition a0.</summary>
         Public Function AllReferencedControls(Optional a0 As Object = Nothing) As [CommandControlsEnumerator]
-            Return Nothing
+            Dim found As New CommandControlsEnumerator
+            For Each r As Ribbon In Ribbons
+                For Each t As RibbonTab In r.RibbonTabs
+                    For Each p As RibbonPanel In t.RibbonPanels
+                        For Each c As CommandControl In p.CommandControls
+                            If c.ControlDefinition Is a0 Then found.Store(c)
+                        Next
+                    Next
+                Next
+            Next
+            Return found
         End Function
         Public Property BalloonTips As [BalloonTips] = New BalloonTips
         Public Property DockableWindows As [DockableWindows] = New DockableWindows
@@ -3147,7 +3185,6 @@ Namespace Global.Inventor
         kStringType = 1
     End Enum
     Public Class Vector
-        Inherits ItemList
         Public Function AddVector(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
