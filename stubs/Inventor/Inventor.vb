@@ -30,6 +30,8 @@ Namespace Global.Inventor
             End Get
         End Property
         Protected Function ItemAt(index As Object) As Object
+            ' A Char travels as its 16-bit code, as COM hands it over.
+            If TypeOf index Is Char Then index = AscW(index)
             If TypeOf index Is String Then
                 For Each o In Items
                     For Each key In {"Name", "InternalName"}
@@ -44,7 +46,8 @@ Namespace Global.Inventor
             Return Items(CInt(index) - 1)
         End Function
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator()
+            ' A copy, so that an item deleted while the collection is walked does not end the walk.
+            Return Items.ToArray().GetEnumerator()
         End Function
     End Class
 
@@ -219,13 +222,14 @@ Namespace Global.Inventor
     Public Class AssetsEnumerator
     End Class
     Public Class Attribute
+        Public Property Name As String
         Public Property Value As Object
         Public Property ValueType As [ValueTypeEnum]
     End Class
     Public Class AttributeSet
         Inherits ItemList
         Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As [Attribute]
-            Return Store(New Attribute)
+            Return Store(New Attribute With {.Name = a0, .ValueType = a1, .Value = a2})
         End Function
         Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Attribute]
             Get
@@ -237,7 +241,7 @@ Namespace Global.Inventor
     Public Class AttributeSets
         Inherits ItemList
         Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [AttributeSet]
-            Return Store(New AttributeSet)
+            Return Store(New AttributeSet With {.Name = a0})
         End Function
         Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [AttributeSet]
             Get
@@ -263,11 +267,9 @@ Namespace Global.Inventor
         Public Property ProjectionParallelAxis As Object
     End Class
     Public Class Balloon
+        Inherits ListMember
         Public Property Attached As Boolean
         Public Property BalloonValueSets As [BalloonValueSets] = New BalloonValueSets
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
         Public Property Leader As [Leader]
         Public Property ParentView As DrawingView
         Public Property PlacementDirection As [BalloonDirectionEnum]
@@ -449,8 +451,11 @@ Namespace Global.Inventor
         Public Property RangeBox As Box2d
     End Class
     Public Class BorderDefinition
+        ''' <summary>As TitleBlockDefinition.CopyTo.</summary>
         Public Function CopyTo(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [BorderDefinition]
-            Return Nothing
+            Dim defs As BorderDefinitions = a0.BorderDefinitions
+            If a1 Then defs.Items.RemoveAll(Function(d) d.Name = Name)
+            Return defs.Store(New BorderDefinition With {.Name = Name})
         End Function
         Public Property IsDefault As Boolean
         Public Property Name As String
@@ -480,8 +485,10 @@ Namespace Global.Inventor
         End Function
         Public Property AllowReorder As Boolean
         Public Property BrowserNode As [BrowserNode]
+        Public Property Name As String
+        Public ReadOnly Property [Type] As ObjectTypeEnum = ObjectTypeEnum.kBrowserFolderObject
         Public Function [Delete](Optional a0 As Object = Nothing) As Object
-            Return Nothing
+            Return BrowserNode.Delete()
         End Function
     End Class
     Public Class BrowserFoldersEnumerator
@@ -493,6 +500,8 @@ Namespace Global.Inventor
         End Property
     End Class
     Public Class BrowserNode
+        Inherits ListMember
+        Public ReadOnly Property [Type] As ObjectTypeEnum = ObjectTypeEnum.kBrowserNodeObject
         Public Property BrowserFolders As [BrowserFoldersEnumerator] = New BrowserFoldersEnumerator
         Public Property BrowserNodes As [BrowserNodesEnumerator] = New BrowserNodesEnumerator
         Public Property Expanded As Boolean
@@ -510,13 +519,32 @@ Namespace Global.Inventor
     End Class
     Public Class BrowserPane
         Inherits ItemList
+        ''' <summary>A folder named a0 takes the place of the first node of a1 and holds all of them.</summary>
         Public Function AddBrowserFolder(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [BrowserFolder]
-            Return Store(New BrowserFolder)
+            Dim first As BrowserNode = a1(1)
+            Dim parent As BrowserNode = first.Parent
+            Dim folder = Store(New BrowserFolder With {.Name = a0})
+            folder.BrowserNode = New BrowserNode With {.NativeObject = folder, .Parent = parent, .Owner = parent.BrowserNodes}
+            parent.BrowserNodes.Items.Insert(parent.BrowserNodes.Items.IndexOf(first), folder.BrowserNode)
+            parent.BrowserFolders.Store(folder)
+            For Each node As BrowserNode In a1
+                node.Delete()
+                node.Owner = Nothing
+                node.Parent = folder.BrowserNode
+                folder.BrowserNode.BrowserNodes.Store(node)
+            Next
+            Return folder
         End Function
         Public Function GetBrowserNodeFromObject(Optional a0 As Object = Nothing) As [BrowserNode]
             Return Nothing
         End Function
+        ''' <summary>Moves node a2 next to node a0, before it when a1 is True.</summary>
         Public Function Reorder(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing) As Object
+            Dim target As BrowserNode = a0, node As BrowserNode = a2
+            node.Delete()
+            node.Owner = target.Owner
+            node.Parent = target.Parent
+            target.Owner.Items.Insert(target.Owner.Items.IndexOf(target) + If(a1, 0, 1), node)
             Return Nothing
         End Function
         Public Property TopNode As [BrowserNode]
@@ -761,7 +789,9 @@ Namespace Global.Inventor
         End Property
     End Class
     Public Class ComponentOccurrence
+        Public Property [Type] As ObjectTypeEnum = ObjectTypeEnum.kComponentOccurrenceObject
         Public Property Adaptive As Boolean
+        Public Property BOMStructure As BOMStructureEnum
         Public Function CreateGeometryProxy(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Object
             Return Nothing
         End Function
@@ -2244,8 +2274,9 @@ Namespace Global.Inventor
         Public Property Value As Object
     End Class
     Public Class PartsListColumn
+        Inherits ListMember
         Public Function Remove() As Object
-            Return Nothing
+            Return Delete()
         End Function
         Public Property Title As String
         Public Property Width As Double
@@ -2283,9 +2314,7 @@ Namespace Global.Inventor
         Public Function ReferencedFiles(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
-        Public Function ReferencedRows(Optional a0 As Object = Nothing) As [DrawingBOMRow]
-            Return Nothing
-        End Function
+        Public ReadOnly Property ReferencedRows As New ItemList
         Public Property Visible As Boolean
     End Class
     Public Class PartsListRows
@@ -2951,8 +2980,12 @@ Namespace Global.Inventor
         Public Property RangeBox As Box2d
     End Class
     Public Class TitleBlockDefinition
+        Public Property Name As String
+        ''' <summary>Stores a copy of this definition, under its name, in drawing a0; a1 True first takes out the one of that name there.</summary>
         Public Function CopyTo(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [TitleBlockDefinition]
-            Return Nothing
+            Dim defs As TitleBlockDefinitions = a0.TitleBlockDefinitions
+            If a1 Then defs.Items.RemoveAll(Function(d) d.Name = Name)
+            Return defs.Store(New TitleBlockDefinition With {.Name = Name})
         End Function
     End Class
     Public Class TitleBlockDefinitions
