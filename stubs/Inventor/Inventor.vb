@@ -1230,9 +1230,7 @@ Namespace Global.Inventor
         Inherits ItemList
     End Class
     Public Class DrawingDimension
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
+        Inherits ListMember
         Public Property DimensionLine As Object
         Public Property ModelValue As Double
         Public Property ModelValueOverridden As Object
@@ -1625,14 +1623,16 @@ Namespace Global.Inventor
     End Enum
     Public Class GeneralDimension
         Inherits DrawingDimension
+        Public Property IntentOne As GeometryIntent
+        Public Property IntentTwo As GeometryIntent
     End Class
     Public Class GeneralDimensions
         Inherits ItemList
         Public Function AddDiameter(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Object
-            Return Nothing
+            Return Store(New GeneralDimension With {.IntentOne = a1})
         End Function
         Public Function AddLinear(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As [LinearGeneralDimension]
-            Return Store(New LinearGeneralDimension)
+            Return Store(New LinearGeneralDimension With {.IntentOne = a1, .IntentTwo = a2, .DimensionType = a3, .Attached = a1 IsNot Nothing AndAlso a2 IsNot Nothing})
         End Function
         Public ReadOnly Property GetRetrievableDimensions(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [ObjectCollection]
             Get
@@ -1815,6 +1815,7 @@ Namespace Global.Inventor
         Inherits GeneralDimension
         Public Property ArrowheadsInside As Object
         Public Property Attached As Boolean
+        Public Property DimensionType As DimensionTypeEnum
         Shadows Public Property DimensionLine As [LineSegment2d]
             Get
                 Return MyBase.DimensionLine
@@ -2758,7 +2759,17 @@ Namespace Global.Inventor
         End Function
         ''' <summary>Arguments: the geometry and the intent.</summary>
         Public Function CreateGeometryIntent(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As GeometryIntent
-            Return New GeometryIntent With {.Geometry = a0, .Intent = a1}
+            Dim intent As New GeometryIntent With {.Geometry = a0, .Intent = a1}
+            ' The start, end or centre point of a drawing curve lies on the sheet where the curve keeps it; any
+            ' other point would have to be computed by the CAD program and stays Nothing.
+            If TypeOf a0 Is DrawingCurve AndAlso TypeOf a1 Is PointIntentEnum Then
+                Select Case a1
+                    Case PointIntentEnum.kStartPointIntent : intent.PointOnSheet = a0.StartPoint
+                    Case PointIntentEnum.kEndPointIntent : intent.PointOnSheet = a0.EndPoint
+                    Case PointIntentEnum.kCenterPointIntent : intent.PointOnSheet = a0.CenterPoint
+                End Select
+            End If
+            Return intent
         End Function
     End Class
     Public Class SheetFormat
