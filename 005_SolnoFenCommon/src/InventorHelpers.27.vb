@@ -325,7 +325,7 @@ Partial Friend Class InventorHelpers
     End Function
 
     Public Sub S_Draw_Dims_Overall_Dimension(ByRef oSheet As Sheet, oView As DrawingView, oHZ As Boolean, oVK As Boolean, Optional ByRef oHZDim As LinearGeneralDimension = Nothing, Optional ByRef oVKDim As LinearGeneralDimension = Nothing)
-        M_Draw_Dims_Overall_Dimensions.Draw_Add_Overall_Dimensions(oSheet, oView, oHZ, oVK, Nothing, Nothing)
+        M_Draw_Dims_Overall_Dimensions.Draw_Add_Overall_Dimensions(oSheet, oView, oHZ, oVK, oHZDim, oVKDim)
     End Sub
 
     ''' <summary>
