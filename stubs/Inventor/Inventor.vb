@@ -593,10 +593,8 @@ Namespace Global.Inventor
         Public Property ViewOrientationType As [ViewOrientationTypeEnum]
     End Class
     Public Class Centerline
+        Inherits ListMember
         Public Property Attached As Boolean
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
         Public Property EndPoint As Object
         Public Property FitPoints As [ObjectsEnumerator] = New ObjectsEnumerator
         Public Property GeometryType As Object
@@ -619,11 +617,9 @@ Namespace Global.Inventor
         End Function
     End Class
     Public Class Centermark
+        Inherits ListMember
         Public Property Attached As Boolean
         Public Property AttachedEntity As Object
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
         ''' <summary>As with the CAD program's interfaces, a collection converts to a mark only when it is Nothing.</summary>
         Public Shared Narrowing Operator CType(c As ObjectCollection) As Centermark
             If c Is Nothing Then Return Nothing
@@ -1334,7 +1330,10 @@ Namespace Global.Inventor
         Public Property DisplayTangentEdges As Object
         Public Property DisplayThreadFeatures As Object
         Public Property DrawingCurves As [DrawingCurvesEnumerator] = New DrawingCurvesEnumerator
-        Public Function GetAutomatedCenterlineSettings(Optional a0 As Object = Nothing) As Object
+        Private _centerlineSettings As New AutomatedCenterlineSettings
+        ''' <summary>Hands out (in a0) the view's settings for automated centre lines.</summary>
+        Public Function GetAutomatedCenterlineSettings(Optional ByRef a0 As Object = Nothing) As Object
+            a0 = _centerlineSettings
             Return Nothing
         End Function
         Public Property Height As Double
@@ -1360,11 +1359,11 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property Scale As Double
-        Public ReadOnly Property SetAutomatedCenterlineSettings(Optional a0 As Object = Nothing) As [ObjectsEnumerator]
-            Get
-                Return Nothing
-            End Get
-        End Property
+        ''' <summary>Keeps the settings; the centre lines they give come from the model's geometry, which only the CAD program has.</summary>
+        Public Function SetAutomatedCenterlineSettings(Optional a0 As Object = Nothing) As [ObjectsEnumerator]
+            _centerlineSettings = a0
+            Return Nothing
+        End Function
         Public Property ShowLabel As Boolean
         Public Property Sketches As DrawingSketches = New DrawingSketches
         Public Property Top As Double
