@@ -144,6 +144,9 @@ Partial Friend Module M_BMButton
             GuiFactory.S_App_Add_ButtonToControlDefs(oCDef, baM_Button_Control_Definition_1, baM_Params(0), baM_Uni_Params(0), baM_Locs(0), AddInClientID(), oSm_Icon, oLrg_Icon, oTT, iCommandType)
             GuiFactory.S_App_Add_ButtonToControlDefs(oCDef, baM_Button_Control_Definition_2, baM_Params(1), baM_Uni_Params(1), baM_Locs(1), AddInClientID(), oSm_Icon, oLrg_Icon, oTT, iCommandType)
             baM_Button_Create_Panel_and_Add_into_RIBB()
+            ' Button 1 starts the licence manager; the hidden button 2, run by f_DeactivateAdd_ins, disables the add-ins.
+            AddHandler baM_Button_Control_Definition_1.OnExecute, AddressOf baM_App_Events_OnQuit
+            AddHandler baM_Button_Control_Definition_2.OnExecute, AddressOf baM_App_Events_OnStartComplete
         Catch
             Err.Clear()
         End Try
