@@ -143,8 +143,9 @@ Public Class C_RelayStandIn
             doc = New With {.Ok = False, .Days = 0, .Reason = "trial_refused"}
         Else
             Dim mods As New Dictionary(Of String, Object)
-            For Each p In m_packages
-                mods(p.f_get("ModuleId")) = New With {.State = "locked", .Reason = "refused", .KeyReason = "key_refused"}
+            ' Each module's latest package in the catalogue is the revision offered as its update.
+            For Each p In m_packages.OrderBy(Function(x) New Version(x.f_get("Version")))
+                mods(p.f_get("ModuleId")) = New With {.State = "locked", .Reason = "refused", .KeyReason = "key_refused", .HasUpdate = True, .LatestRev = p.f_get("Version")}
             Next
             doc = New With {.ServerMoment = DateTime.UtcNow, .Grace_Days = 6, .Modules = mods,
                             .Notices = New List(Of String), .RevokedCerts = New List(Of String)}

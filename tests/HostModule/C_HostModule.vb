@@ -2,10 +2,10 @@ Imports SolnoFen.Global
 
 ''' <summary>
 ''' The smallest module for the host tests: it notes in the AppDomain each call the host makes, with
-''' the access state as a number.
+''' the access state as a number, and hands the host's broker to the test; it takes over one legacy add-in.
 ''' </summary>
 Public Class C_HostModule
-    Implements I_Module
+    Implements I_Module, I_LegacyMigrator
 
     Public ReadOnly Property ModuleId As String = "HostModule" Implements I_Module.ModuleId
     Public ReadOnly Property ModuleRev As String Implements I_Module.ModuleRev
@@ -19,6 +19,7 @@ Public Class C_HostModule
 
     Public Sub Attach(broker As I_Broker) Implements I_Module.Attach
         Note("Attach")
+        AppDomain.CurrentDomain.SetData("HostBroker", broker)
     End Sub
 
     Public Sub Launch(access As C_Access) Implements I_Module.Launch
@@ -31,6 +32,12 @@ Public Class C_HostModule
 
     Public Sub Retire() Implements I_Module.Retire
         Note("Retire")
+    End Sub
+
+    Public ReadOnly Property LegacyClientIds As IList(Of String) = {"{6A1F2E3D-5B4C-4A39-8E27-1D0C9B8A7F60}"} Implements I_LegacyMigrator.LegacyClientIds
+
+    Public Sub MigrateLegacyState(legacyPath As String) Implements I_LegacyMigrator.MigrateLegacyState
+        Note("Migrate")
     End Sub
 
     Public Function Capabilities() As List(Of String) Implements I_Module.Capabilities

@@ -18,19 +18,23 @@ Public Class HostTests
     Public Sub New()
         EngineHome.s_fresh()
         AppDomain.CurrentDomain.SetData("HostModule", Nothing)
-        Dim packages As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
-        Directory.CreateDirectory(packages)
+        m_relay = f_relay(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())).FullName)
+    End Sub
+
+    ' The relay stand-in on a free port serving the packages of the folder, the engine pointed at it.
+    Friend Shared Function f_relay(packages As String) As Relay.C_RelayStandIn
         Dim l As New TcpListener(IPAddress.Loopback, 0)
         l.Start()
         Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
         l.Stop()
-        m_relay = New Relay.C_RelayStandIn(port, packages)
-        Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, m_relay.BaseUrl)
-        Environment.SetEnvironmentVariable(C_Pack.Trust_Setting, m_relay.PublicKey)
-    End Sub
+        Dim relay As New Relay.C_RelayStandIn(port, packages)
+        Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, relay.BaseUrl)
+        Environment.SetEnvironmentVariable(C_Pack.Trust_Setting, relay.PublicKey)
+        Return relay
+    End Function
 
     ' Modules\{id}\Framework\v1.0.0_test\{id}.dll, the layout the host loads.
-    Private Shared Function mInstall(moduleId As String) As String
+    Friend Shared Function mInstall(moduleId As String) As String
         Dim version As String = Path.Combine(LorlatoLib.f_appData(), "Modules", moduleId, "Framework", "v1.0.0_test")
         Directory.CreateDirectory(version)
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HostModule.dll"), Path.Combine(version, moduleId & ".dll"))
