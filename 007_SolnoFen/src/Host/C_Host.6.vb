@@ -55,8 +55,8 @@ Namespace Host
                 HookAssemblyResolver()
                 PurgePendingUninstalls()
                 InstallPendingBundles()
+                ' A module held back by a legacy add-in is queued for the migration prompt (ScheduleDeferredLoad).
                 LoadModules()
-                MigrateLegacyAddIns()
                 _bootTask = Task.Run(AddressOf RunStartupChecks)
             Catch ex As Exception
                 Logger.Log(E_Level.Error, $"[C_Host] Activate failed: {ex.Message}")
@@ -77,7 +77,7 @@ Namespace Host
                 Heartbeat?.Stop()
                 _appWatcher?.Dispose()
                 If _modules IsNot Nothing Then
-                    For Each entry In _modules.Where(Function(e) e.IsValid())
+                    For Each entry In _modules.Where(Function(e) e.IsValid() AndAlso LaunchedModules.ContainsKey(e.GetModuleId()) AndAlso LaunchedModules(e.GetModuleId()))
                         Try
                             entry.GetModule().Retire()
                             LaunchedModules(entry.GetModuleId()) = False

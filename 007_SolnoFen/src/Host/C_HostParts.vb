@@ -68,6 +68,7 @@ Namespace Host
     ''' <summary>
     ''' Loads the modules: Modules\{id}\{channel}\v{version}_…\{id}.dll, the newest version, once the
     ''' broker's trust check has passed it; the module's I_Module class is created and attached.
+    ''' A module disabled only while a legacy add-in held it back is loaded too (the host relaunches it once that is gone).
     ''' </summary>
     Friend NotInheritable Class AddInContext
 
@@ -103,7 +104,7 @@ Namespace Host
                 Dim moduleId = IO.Path.GetFileName(folder)
                 If _filter IsNot Nothing AndAlso _filter(moduleId) Then
                     entries.Add(New ModuleEntry(moduleId, Nothing, "deferred — legacy predecessor still loaded"))
-                ElseIf Not M_Settings.f_get(moduleId).Enabled Then
+                ElseIf Not M_Settings.f_get(moduleId).Enabled AndAlso Not M_Settings.f_get(moduleId).DeferredByLegacy Then
                     entries.Add(New ModuleEntry(moduleId, Nothing, "disabled"))
                 Else
                     entries.Add(LoadFromFolder(folder))

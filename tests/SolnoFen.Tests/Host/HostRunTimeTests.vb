@@ -115,15 +115,17 @@ Public Class HostRunTimeTests
     <Fact>
     Public Sub OneHostRunsTheSessionAndAnotherTakesItOverOnItsPeriodicCheck()
         HostTests.mInstall("Alpha")
-        Dim leader As C_Host = mActivate(), follower As C_Host = mActivate()
         Dim free As Func(Of Boolean) = Function()
                                            Using probe As New ActivationState()
                                                Return probe.ck()
                                            End Using
                                        End Function
-        ' Both boots are done once both periodic checks are set; the follower's 60-second check then comes at once.
+        ' A boot is done once its periodic check is set; the follower's 60-second check then comes at once.
         Dim timer As Reflection.FieldInfo = GetType(C_Host).GetField("_idleTimer", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-        Assert.True(f_until(Function() timer.GetValue(leader) IsNot Nothing AndAlso timer.GetValue(follower) IsNot Nothing))
+        Dim leader As C_Host = mActivate()
+        Assert.True(f_until(Function() timer.GetValue(leader) IsNot Nothing))
+        Dim follower As C_Host = mActivate()
+        Assert.True(f_until(Function() timer.GetValue(follower) IsNot Nothing))
         Assert.False(free())
         leader.Deactivate()
         Assert.True(free())
@@ -160,7 +162,7 @@ Public Class HostRunTimeTests
 
     <Fact>
     Public Sub ALegacyAddInInTheAddInListIsMigratedOnceTheUserAgrees()
-        HostTests.mInstall("Alpha")
+        HostTests.mInstall("HostModule")
         ' Deep enough that the host's search of the add-in's folder and its three parents stays in the temp folder.
         Dim legacy As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "solnofen-tests", Path.GetRandomFileName(), "Addins", "Legacy")).FullName
         Dim clientId As String = "{6A1F2E3D-5B4C-4A39-8E27-1D0C9B8A7F60}"
@@ -169,10 +171,13 @@ Public Class HostRunTimeTests
         Dim app As New Inventor.Application()
         app.ApplicationAddIns.Store(New Inventor.ApplicationAddIn With {.ClientId = clientId, .DisplayName = "Legacy", .Location = Path.Combine(legacy, "Legacy.dll")})
         Dim host As C_Host = mActivate(app)
-        Assert.True(File.Exists(Path.Combine(legacy, "-1473308275.disabled")))
+        Assert.True(f_until(Function() File.Exists(Path.Combine(legacy, "-1473308275.disabled"))))
         Assert.Contains("Migrate", mNotes())
         host.Deactivate()
-        SolnoFen.Common.M_LegacySession.f_drainPending()
+        ' At the next start the module, held back until then, is launched.
+        AppDomain.CurrentDomain.SetData("HostModule", Nothing)
+        mActivate(app).Deactivate()
+        Assert.StartsWith("Attach Launch", mNotes())
     End Sub
 
     <Fact>
