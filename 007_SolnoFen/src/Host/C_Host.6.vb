@@ -209,12 +209,12 @@ Namespace Host
             Return True
         End Function
 
-        ''' <summary>The module ids whose settings are enabled but which are not launched yet get launched.</summary>
+        ''' <summary>The module ids whose settings are enabled but which are not launched yet get launched, on the UI thread.</summary>
         Private Sub LaunchEnabledModules()
             For Each moduleId In M_Settings.f_moduleIds()
                 Dim launched As Boolean = False
                 If M_Settings.f_get(moduleId).Enabled AndAlso Not (LaunchedModules.TryGetValue(moduleId, launched) AndAlso launched) Then
-                    ApplyModuleToggle(moduleId, True, False, False)
+                    RunOnUiThread(Sub() ApplyModuleToggle(moduleId, True, False, False))
                 End If
             Next
         End Sub
