@@ -154,7 +154,10 @@ Namespace Host
                 Try
                     LorlatoLib.f_folder(LorlatoLib.f_statePath())
                     _lock = New IO.FileStream(IO.Path.Combine(LorlatoLib.f_statePath(), "host.lock"), IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.None)
+                    ' Mono keeps the share mode within the process; the byte lock holds between processes.
+                    _lock.Lock(0, 1)
                 Catch
+                    Dispose()
                 End Try
             End If
             Return _lock IsNot Nothing
