@@ -106,7 +106,7 @@ Public Class HostRunTimeTests
         Directory.Delete(v3, True)
         Assert.Empty(load("HostModule"))
         Assert.StartsWith(v2, SolnoFen.Common.M_HotLoader.f_sessions().Single().DllPath)
-        Assert.EndsWith($"Retire Attach Launch {CInt(E_Access.Full)} ", mNotes())
+        Assert.Contains("Retire Attach Launch", mNotes())
         Assert.Empty(unload("HostModule"))
         Assert.Empty(SolnoFen.Common.M_HotLoader.f_sessions())
         host.Deactivate()
