@@ -7,14 +7,6 @@ Imports System.Runtime.InteropServices
 Partial Friend NotInheritable Class MainForm
 	Inherits Form
 
-	<DllImport("user32.dll", EntryPoint:="SetForegroundWindow", SetLastError:=True)>
-	Private Shared Function SetForegroundWindow(ByVal hWnd As IntPtr) As Boolean
-	End Function
-
-	<DllImport("user32.dll", EntryPoint:="ShowWindow", SetLastError:=True)>
-	Private Shared Function ShowWindow(ByVal hWnd As IntPtr, ByVal nCmdShow As Integer) As Boolean
-	End Function
-
 	Friend Shared Function LoadImageResource(ByVal Project As String) As Image
 		'Verifica se o módulo é carregada como Assembly
 		Try
@@ -49,12 +41,12 @@ Partial Friend NotInheritable Class MainForm
 				End If
 			Next
 
-			Dim folderModule As String = System.IO.Path.Combine(FileAndHashHelpers.GetAppDataRoot(), "Modules", Project)
+			Dim folderModule As String = System.IO.Path.Combine(LorlatoLib.f_modulesRoot(), Project)
 			If Not QuaneRia.oGF.f_Directory_exists(folderModule) Then
 				Return Nothing
 			End If
 
-			Dim buildFolders As String() = {"build.net", "build.netframework"}
+			Dim buildFolders As String() = {cc_FoldName, cc_FoldNameLeg}
 			For Each buildFolderName As String In buildFolders
 				Dim buildFolder As String = System.IO.Path.Combine(folderModule, buildFolderName)
 				If Not QuaneRia.oGF.f_Directory_exists(buildFolder) Then
@@ -125,13 +117,13 @@ Partial Friend NotInheritable Class MainForm
 				End If
 			Next
 
-			Dim folderModule As String = System.IO.Path.Combine(FileAndHashHelpers.GetAppDataRoot(), "Modules", Project)
+			Dim folderModule As String = System.IO.Path.Combine(LorlatoLib.f_modulesRoot(), Project)
 			If Not QuaneRia.oGF.f_Directory_exists(folderModule) Then
 				Return Nothing
 			End If
 
 			Dim versionDllPaths As New List(Of String)()
-			Dim buildFolders As String() = {"build.net", "build.netframework"}
+			Dim buildFolders As String() = {cc_FoldName, cc_FoldNameLeg}
 			For Each buildFolderName As String In buildFolders
 				Dim buildFolder As String = System.IO.Path.Combine(folderModule, buildFolderName)
 				If Not QuaneRia.oGF.f_Directory_exists(buildFolder) Then
@@ -262,7 +254,7 @@ Partial Friend NotInheritable Class MainForm
 			End SyncLock
 
 			folderPrefix = String.Format("{0}_", requestedVersion)
-			Dim buildFolders As String() = {"build.net", "build.netframework"}
+			Dim buildFolders As String() = {cc_FoldName, cc_FoldNameLeg}
 			For Each buildFolderName As String In buildFolders
 				Dim buildFolder As String = System.IO.Path.Combine(moduleDirectory, buildFolderName)
 				If QuaneRia.oGF.f_Directory_exists(buildFolder) Then
@@ -318,7 +310,7 @@ Partial Friend NotInheritable Class MainForm
 		Dim versions As New List(Of String)()
 
 		Try
-			Dim buildFolders As String() = {"build.net", "build.netframework"}
+			Dim buildFolders As String() = {cc_FoldName, cc_FoldNameLeg}
 			For Each buildFolderName As String In buildFolders
 				Dim buildFolder As String = System.IO.Path.Combine(moduleDirectory, buildFolderName)
 				If Not QuaneRia.oGF.f_Directory_exists(buildFolder) Then
@@ -548,7 +540,7 @@ Partial Friend NotInheritable Class MainForm
 				fillColor = Color.FromArgb(150, 156, 164)
 			End If
 
-			Dim dpiScale As Single = If(Me.DeviceDpi > 0, Me.DeviceDpi, 96.0F) / 96.0F
+			Dim dpiScale As Single = If(Me.CurrentAutoScaleDimensions.Width > 0, Me.CurrentAutoScaleDimensions.Width, 96.0F) / 96.0F
 			' 20 pixels at 96 DPI, e.g. 30 at 144 DPI.
 			Dim indicatorSize As Integer = CInt(20.0F * dpiScale)
 			Dim centerX As Integer = e.CellBounds.Left + (e.CellBounds.Width - indicatorSize) \ 2

@@ -108,7 +108,7 @@ Namespace Global.Inventor
     Public Class ApplicationAddIn
         Public Property Activated As Boolean
         Public Property Automation As Object
-        Public Property ClientId As Object
+        Public Property ClientId As String
         Public Property DisplayName As String
         Public Property Location As String
         Public Function Activate() As Object
