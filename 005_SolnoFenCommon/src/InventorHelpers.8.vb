@@ -418,7 +418,7 @@ Partial Friend Class InventorHelpers
     Public Function f_Assembly_OCCS_OCC_REF_Doc(ByVal oCC As Object) As Inventor.Document
         Try
             ' oCC is late-bound. A missing member throws and gives Nothing.
-            If oCC.ReferencedDocumentDescriptor Then Return f_Doc_From_DocumentDescriptor(oCC.Definition, False)
+            If oCC.ReferencedDocumentDescriptor IsNot Nothing Then Return f_Doc_From_DocumentDescriptor(oCC.ReferencedDocumentDescriptor, False)
             Return oCC.Definition.Document
         Catch
             Err.Clear()

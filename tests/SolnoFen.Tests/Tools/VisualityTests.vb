@@ -13,7 +13,7 @@ Public Class VisualityTests
         ' The member check reads the Suppressed flag of the occurrence's parent (GetNestedBoolFlag).
         Dim occs = {bolt, plate, bolt}.Select(Function(d) asm.ComponentDefinition.Occurrences.AllLeafOccurrences.Store(
             New ComponentOccurrence With {.Visible = True, .Parent = New ComponentOccurrence With {.Suppressed = True},
-                                          .Definition = New PartComponentDefinition With {.Document = d}})).ToArray()
+                                          .ReferencedDocumentDescriptor = New DocumentDescriptor With {.ReferencedDocument = d}})).ToArray()
         Dim rules As New Dictionary(Of String, Object) From {
             {StringLookup.eh(-703964469), StringLookup.eh(-703964429)}, {StringLookup.eh(-703964480), False}}
 
