@@ -808,11 +808,13 @@ Namespace Global.Inventor
         End Function
         Public Property SubOccurrences As [ComponentOccurrencesEnumerator] = New ComponentOccurrencesEnumerator
         Public Function Suppress(Optional a0 As Object = Nothing) As Object
+            Suppressed = True
             Return Nothing
         End Function
         Public Property Suppressed As Boolean
         Public Property Transformation As [Matrix]
         Public Function Unsuppress() As Object
+            Suppressed = False
             Return Nothing
         End Function
         Public Property Visible As Boolean
