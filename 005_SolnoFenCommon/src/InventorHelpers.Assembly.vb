@@ -297,9 +297,9 @@ Partial Friend Class InventorHelpers
             If oVerwrite = False Then
                 Return oCC.Suppressed
             ElseIf oNewValue = False Then
-                If oCC.Suppressed = False Then oCC.Unsuppress()
+                If oCC.Suppressed Then oCC.Unsuppress()
             Else
-                If oCC.Suppressed Then oCC.Suppress()
+                If oCC.Suppressed = False Then oCC.Suppress()
             End If
             Return oCC.Suppressed
         Catch

@@ -5,7 +5,7 @@ Imports Xunit
 Public Class VisualityTests
 
     <Fact>
-    Public Sub TheContentCenterPartsOfTheActiveAssemblyAreHidden()
+    Public Sub TheContentCenterPartsOfTheActiveAssemblyAreHiddenOrSuppressed()
         Dim asm As New AssemblyDocument With {.DocumentType = DocumentTypeEnum.kAssemblyDocumentObject, .ComponentDefinition = New AssemblyComponentDefinition}
         g_inventorApplication = New Application With {.ActiveDocument = asm}
         Dim bolt As New PartDocument, plate As New PartDocument
@@ -20,6 +20,10 @@ Public Class VisualityTests
         Assert.True(New VisualityWorker(rules).Run())
 
         Assert.Equal({False, True, False}, occs.Select(Function(o) o.Visible))
+        rules(StringLookup.eh(-703964469)) = StringLookup.eh(-703981643)
+        rules(StringLookup.eh(-703964480)) = True
+        Assert.True(New VisualityWorker(rules).Run())
+        Assert.Equal({True, False, True}, occs.Select(Function(o) o.Suppressed))
     End Sub
 
 End Class
