@@ -28,9 +28,10 @@ Public Class BendDimensionTests
                 SpinWait.SpinUntil(Function() bars.Count > 0 AndAlso CType(bars(1), MiniToolbar).Visible, 10000)
                 Dim bar As MiniToolbar = bars(1)
                 bar.Controls.Items.OfType(Of MiniToolbarComboBox)().First().SelectedIndex = 3
-                Do
+                For i = 1 To 20
                     bar.RaiseOnApply()
-                Loop Until SpinWait.SpinUntil(Function() bars.Count = 0, 1000)
+                    If SpinWait.SpinUntil(Function() bars.Count = 0, 1000) Then Exit For
+                Next
             End Sub)
         Dim dimArt As Integer = 1
 
