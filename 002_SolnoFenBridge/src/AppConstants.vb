@@ -7,4 +7,16 @@ Partial Friend NotInheritable Class AppConstants
     Friend Shared ReadOnly SecondValue As String = BuildSecondValue()
     Friend Shared ReadOnly ThirdValue As String = BuildThirdValue()
 
+    Private Shared Function BuildFirstValue() As String
+        Return BuildInfo.ProductName
+    End Function
+
+    Private Shared Function BuildSecondValue() As String
+        Return BuildInfo.VersionText
+    End Function
+
+    Private Shared Function BuildThirdValue() As String
+        Return BuildInfo.BuildStamp
+    End Function
+
 End Class

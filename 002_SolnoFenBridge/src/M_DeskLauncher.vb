@@ -29,11 +29,11 @@ Public Module M_DeskLauncher
             Application.SetCompatibleTextRenderingDefault(False)
 
             ' Synchronous license gate before any UI.
-            If Not Bd_ControlCenter.xm() Then
-                ' When the gate fails, the information box appears only if hc() is False.
+            If Not MainForm.TryAcquireInstance() Then
+                ' When the gate fails, the information box appears only if ActivateRunningInstance() is False.
                 ' Either way the launcher returns here, so no host registration, control
                 ' center or server notice follows.
-                If Not Bd_ControlCenter.hc() Then
+                If Not MainForm.ActivateRunningInstance() Then
                     MessageBox.Show(
                         StringResolver.qn(-2098235413),
                         StringResolver.qn(-2098237302),
@@ -52,18 +52,18 @@ Public Module M_DeskLauncher
             ' does not stop the launch.
             Try
                 Dim bmLogHook As Action(Of String) =
-                    Sub(s As String) SettingsHelpers.mz(E_Level.Info, s)
-                M_Loc.g_logHook = bmLogHook
+                    Sub(s As String) FileAndHashHelpers.WriteLogEntry(E_Level.Info, s)
+                Localizer.g_logHook = bmLogHook
             Catch
             End Try
 
             Try
-                AppStartup.uk()
+                AppSettings2.ux()
             Catch
             End Try
 
             Try
-                AppStartup.ui()
+                AppSettings2.uv()
             Catch
             End Try
 
@@ -90,7 +90,7 @@ Public Module M_DeskLauncher
             ' Application.Run blocks until the control center closes. The Finally runs even if
             ' the message loop throws, and that exception then reaches the outer Catch.
             Try
-                Application.Run(New Bd_ControlCenter(appSettings))
+                Application.Run(New MainForm(appSettings))
             Finally
                 ' Deregistration comes before the server notice. Each has its own Try so that
                 ' one failing does not skip the other.
@@ -125,10 +125,10 @@ Public Module M_DeskLauncher
         ' the shared folder.
         AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf m_ResolveAssembly
         Try
-            ' When hb() is True, only a log line is written. Nothing is registered or
+            ' When IsInstanceRunning() is True, only a log line is written. Nothing is registered or
             ' validated.
-            If Bd_ControlCenter.hb() Then
-                SettingsHelpers.mz(E_Level.Info, StringResolver.qn(-2098236898))
+            If MainForm.IsInstanceRunning() Then
+                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.qn(-2098236898))
                 Return
             End If
 
@@ -142,7 +142,7 @@ Public Module M_DeskLauncher
                 Dim appSettings As New ServiceBroker()
 
                 Dim isValid As Boolean = appSettings.zh()
-                SettingsHelpers.mz(
+                FileAndHashHelpers.WriteLogEntry(
                     E_Level.Info,
                     String.Format(StringResolver.qn(-2098236741),
                                   If(isValid, StringResolver.qn(-2098236663), StringResolver.qn(-2098236568))))
@@ -154,7 +154,7 @@ Public Module M_DeskLauncher
             End Try
         Catch ex As Exception
             ' This path has no UI. Only the exception message is logged, not the stack.
-            SettingsHelpers.mz(E_Level.Error, String.Format(StringResolver.qn(-2098236647), ex.Message))
+            FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format(StringResolver.qn(-2098236647), ex.Message))
         End Try
     End Sub
 
@@ -167,21 +167,21 @@ Public Module M_DeskLauncher
         Try
             Dim otherCount As Integer = M_HostRegistry.f_othersAlive(Nothing)
             If otherCount > 0 Then
-                SettingsHelpers.mz(E_Level.Info, String.Format(StringResolver.qn(-2098236623), otherCount))
+                FileAndHashHelpers.WriteLogEntry(E_Level.Info, String.Format(StringResolver.qn(-2098236623), otherCount))
                 Return
             End If
 
             Dim packLc As New C_Pack()
             Dim devLc As New C_Device()
             Dim idLc As String = devLc.f_id()
-            If SettingsHelpers.yu(idLc) Then Return
+            If FileAndHashHelpers.IsBlank(idLc) Then Return
 
             Dim stoLc As New C_Store(packLc, devLc, StringResolver.qn(-2098213902))
             Dim relLc As C_RelayResponse = stoLc.f_recall()
             ' When nothing is recalled (Nothing), the notice is still sent. Only an explicit
             ' AutoLink = False stops it.
             If relLc IsNot Nothing AndAlso Not relLc.AutoLink Then
-                SettingsHelpers.mz(E_Level.Info, StringResolver.qn(-2098234302))
+                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.qn(-2098234302))
                 Return
             End If
 
@@ -189,7 +189,7 @@ Public Module M_DeskLauncher
             Dim bodyLc As New Dictionary(Of String, String) From {
                 {StringResolver.qn(-2098210425), StringResolver.qn(-2098235434)},
                 {StringResolver.qn(-2098210415), idLc},
-                {StringResolver.qn(-2098210279), SettingsHelpers.mz(SettingsHelpers.mz())}
+                {StringResolver.qn(-2098210279), FileAndHashHelpers.FormatUtcIso(FileAndHashHelpers.GetUtcNowSafe())}
             }
             ' pingOk is written on the worker thread. It is read only when Wait reports that
             ' the task finished, so a late write after a timeout is never seen.
@@ -208,14 +208,14 @@ Public Module M_DeskLauncher
             ' Three outcomes: a response came back, the send finished without one, or the
             ' 2-second wait timed out.
             If doneLc AndAlso pingOk Then
-                SettingsHelpers.mz(E_Level.Info, StringResolver.qn(-2098234155))
+                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.qn(-2098234155))
             ElseIf doneLc Then
-                SettingsHelpers.mz(E_Level.Info, StringResolver.qn(-2098234016))
+                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.qn(-2098234016))
             Else
-                SettingsHelpers.mz(E_Level.Info, StringResolver.qn(-2098233963))
+                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.qn(-2098233963))
             End If
         Catch ex As Exception
-            SettingsHelpers.mz(E_Level.Error, String.Format(StringResolver.qn(-2098233806), ex.Message))
+            FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format(StringResolver.qn(-2098233806), ex.Message))
         End Try
     End Sub
 

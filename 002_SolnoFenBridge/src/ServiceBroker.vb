@@ -39,7 +39,7 @@ Partial Friend NotInheritable Class ServiceBroker
     Private Iterator Function GetModuleNames() As IEnumerable(Of String)
         Dim oResult As HashSet(Of String) = New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Try
-            Dim sBase As String = Path.Combine(SettingsHelpers.GetRootFolder(), StringResolver.Resolve(-2098214112))
+            Dim sBase As String = Path.Combine(FileAndHashHelpers.GetAppDataRoot(), StringResolver.Resolve(-2098214112))
             If QuaneRia.oGF.f_Directory_exists(sBase) Then
                 Dim dirs() As String = Directory.GetDirectories(sBase)
                 For Each dir As String In dirs
@@ -55,6 +55,34 @@ Partial Friend NotInheritable Class ServiceBroker
         For Each result As String In oResult
             Yield result
         Next
+    End Function
+
+    ''' <summary>Builds this seat's engine objects and recalls its last trusted relay response.</summary>
+    Friend Sub os()
+        _pack = New SolnoFen.Engine.C_Pack()
+        _device = New SolnoFen.Engine.C_Device()
+        _courier = New SolnoFen.Engine.C_Courier(_pack)
+        _store = New SolnoFen.Engine.C_Store(_pack, _device)
+        _passport = New SolnoFen.Engine.C_Passport(_pack, _device)
+        _relayResponse = _store.f_recall()
+    End Sub
+
+    ''' <summary>True while this seat holds no trusted relay response, so the first-run welcome is due.</summary>
+    Friend Function ot() As Boolean
+        Return _relayResponse Is Nothing
+    End Function
+
+    ''' <summary>Headless licence check: a device id and either a valid offline passport or a trusted relay response.</summary>
+    Friend Function zh() As Boolean
+        os()
+        If FileAndHashHelpers.IsBlank(_device.f_id()) Then Return False
+        If SolnoFen.Engine.C_Passport.f_exists() AndAlso _passport.f_load(_relayResponse?.RevokedCerts).Ok Then Return True
+        Return _relayResponse IsNot Nothing
+    End Function
+
+    ''' <summary>The Bridge itself is never listed as a module.</summary>
+    Private Function IsExcludedModule(moduleId As String) As Boolean
+        Return String.Equals(moduleId, GetType(ServiceBroker).Assembly.GetName().Name, StringComparison.OrdinalIgnoreCase)
     End Function
 
 End Class
