@@ -72,12 +72,17 @@ Partial Friend NotInheritable Class ServiceBroker
         Return _relayResponse Is Nothing
     End Function
 
-    ''' <summary>Headless licence check: a device id and either a valid offline passport or a trusted relay response.</summary>
+    ''' <summary>
+    ''' Headless licence check, in the host's order: a valid offline passport, else the relay's answer to a
+    ''' sync, else the last trusted one; valid when that answer grants a module (active or trial).
+    ''' </summary>
     Friend Function zh() As Boolean
         os()
         If FileAndHashHelpers.IsBlank(_device.f_id()) Then Return False
         If SolnoFen.Engine.C_Passport.f_exists() AndAlso _passport.f_load(_relayResponse?.RevokedCerts).Ok Then Return True
-        Return _relayResponse IsNot Nothing
+        Dim response As SolnoFen.Engine.C_RelayResponse = If(_courier.f_sync(_device, _store), _relayResponse)
+        Return response IsNot Nothing AndAlso response.Modules IsNot Nothing AndAlso
+            response.Modules.Values.Any(Function(m) m IsNot Nothing AndAlso (m.State = "active" OrElse m.State = "trial"))
     End Function
 
     ''' <summary>The Bridge itself is never listed as a module.</summary>
