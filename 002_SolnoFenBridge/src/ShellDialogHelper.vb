@@ -54,14 +54,14 @@ Partial Friend Module ShellDialogHelper
             ' request below depends on.
             openfiledialognet.SetOptions(options)
 
-            If Not FileAndHashHelpers.IsBlank(dialogTitle) Then
+            If Not SettingsHelpers.yu(dialogTitle) Then
                 openfiledialognet.SetTitle(dialogTitle)
             End If
 
             'Set initial directory if provided.
             ' Only call SetFolder for paths that exist so a stale or deleted path
             ' falls back to the dialog default.
-            If Not FileAndHashHelpers.IsBlank(initialDirectory) AndAlso
+            If Not SettingsHelpers.yu(initialDirectory) AndAlso
                QuaneRia.oGF.f_Directory_exists(initialDirectory) Then
                 Dim dialogPlace As IShellItemNode = Nothing
                 Try
@@ -75,7 +75,7 @@ Partial Friend Module ShellDialogHelper
                         Runtime.InteropServices.Marshal.ReleaseComObject(dialogPlace)
                     End If
                 Catch ex2 As Exception
-                    FileAndHashHelpers.WriteLogEntry(E_Level.Info, String.Format(StringResolver.qn(-2098233544), ex2.Message))
+                    SettingsHelpers.mz(E_Level.Info, String.Format(StringResolver.qn(-2098233544), ex2.Message))
                 End Try
             End If
 
@@ -106,7 +106,7 @@ Partial Friend Module ShellDialogHelper
                 'Get path of item and add to list (SIGDN_FILESYSPATH)
                 Dim path As String = String.Empty
                 fileShellItem.GetDisplayName(&H80058000UI, path)
-                If Not FileAndHashHelpers.IsBlank(path) Then
+                If Not SettingsHelpers.yu(path) Then
                     filePaths.Add(path)
                 End If
                 ' Each item is released inside the loop, so the items are not held until the list
@@ -117,7 +117,7 @@ Partial Friend Module ShellDialogHelper
             Runtime.InteropServices.Marshal.ReleaseComObject(selectionResult)
 
         Catch ex As Exception
-            FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format(StringResolver.qn(-2098233346), ex.Message))
+            SettingsHelpers.mz(E_Level.Error, String.Format(StringResolver.qn(-2098233346), ex.Message))
         Finally
             If Not openfiledialognet Is Nothing Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(openfiledialognet)
@@ -202,20 +202,5 @@ Partial Friend Module ShellDialogHelper
         Sub GetAttributes(<[In]> sfgaoMask As UInteger, <Out> ByRef psfgaoAttribs As UInteger)
         Sub Compare(<[In], MarshalAs(UnmanagedType.Interface)> psi As IShellItemNode, <[In]> hint As UInteger, <Out> ByRef piOrder As Integer)
     End Interface
-
-    ''' <summary>The FILEOPENDIALOGOPTIONS flags that CollectSelectedPaths sets.</summary>
-    <Flags>
-    Private Enum FileDialSO As UInteger
-        FOS_PICKFOLDERS = &H20UI
-        FOS_FORCEFILESYSTEM = &H40UI
-        FOS_ALLOWMULTISELECT = &H200UI
-        FOS_DONTADDTORECENT = &H2000000UI
-    End Enum
-
-    ''' <summary>The shell's FileOpenDialog coclass, created through COM.</summary>
-    <ComImport>
-    <Guid("DC1C5A9C-E88A-4dde-A5A1-60F82A20AEF7")>
-    Private Class FileOpenDialogRCW
-    End Class
 
 End Module
