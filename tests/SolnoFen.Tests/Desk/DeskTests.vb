@@ -1,0 +1,54 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Windows.Forms
+Imports SolnoFen.Bridge
+Imports SolnoFen.Engine
+Imports Xunit
+
+''' <summary>The desktop program's jobs, in a fresh data folder: the headless licence check and a second start.</summary>
+Public Class DeskTests
+
+    Private ReadOnly m_root As String = Path.Combine(Path.GetTempPath(), "solnofen-tests", Guid.NewGuid().ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(m_root)
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(m_root, "config"))
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(m_root, "data"))
+    End Sub
+
+    <Fact>
+    Public Sub HeadlessCheckAnswersInvalidWhileTheRelayRefuses()
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Using relay As New Relay.C_RelayStandIn(port, m_root)
+            Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, relay.BaseUrl)
+            Environment.SetEnvironmentVariable(C_Pack.Trust_Setting, relay.PublicKey)
+            Dim broker As New ServiceBroker()
+            Assert.False(broker.zh())
+            M_DeskLauncher.s_runValidate()
+            Assert.Equal(0, M_HostRegistry.f_othersAlive(Nothing))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ASecondStartInTheSameProcessOpensNoSecondWindow()
+        ' The first start holds the instance; the second gets the information box (closed here) and returns.
+        Assert.True(MainForm.TryAcquireInstance())
+        Dim seen As New List(Of String)
+        Dim closer As New Timer With {.Interval = 300}
+        AddHandler closer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                        seen.Add(f.GetType().Name)
+                                        f.Close()
+                                    Next
+                                End Sub
+        closer.Start()
+        M_DeskLauncher.s_run()
+        closer.Stop()
+        Assert.Equal({"MessageBoxForm"}, seen.Distinct().ToArray())
+    End Sub
+
+End Class
