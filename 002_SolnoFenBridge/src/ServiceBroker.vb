@@ -57,7 +57,7 @@ Partial Friend NotInheritable Class ServiceBroker
         Next
     End Function
 
-    ''' <summary>Builds this seat's engine objects and recalls its last trusted relay response.</summary>
+    ''' <summary>Builds this seat's engine objects, recalls its last trusted relay response and publishes the relay's catalogue under the control centre's key.</summary>
     Friend Sub os()
         _pack = New SolnoFen.Engine.C_Pack()
         _device = New SolnoFen.Engine.C_Device()
@@ -65,6 +65,8 @@ Partial Friend NotInheritable Class ServiceBroker
         _store = New SolnoFen.Engine.C_Store(_pack, _device)
         _passport = New SolnoFen.Engine.C_Passport(_pack, _device)
         _relayResponse = _store.f_recall()
+        _catalogClient = New SolnoFen.Engine.C_CatalogClient(_courier)
+        Publish(StringTable.Lookup(1110161526), New Func(Of List(Of SolnoFen.[Global].C_CatalogItem))(AddressOf _catalogClient.f_list), Nothing)
     End Sub
 
     ''' <summary>True while this seat holds no trusted relay response, so the first-run welcome is due.</summary>
