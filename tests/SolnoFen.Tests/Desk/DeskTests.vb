@@ -36,6 +36,7 @@ Public Class DeskTests
     <Fact>
     Public Sub ASecondStartInTheSameProcessOpensNoSecondWindow()
         ' The first start holds the instance; the second gets the information box (closed here) and returns.
+        ' The instance is let go at the end, as the first start's window does when it closes.
         Assert.True(MainForm.TryAcquireInstance())
         Dim seen As New List(Of String)
         Dim closer As New Timer With {.Interval = 300}
@@ -46,8 +47,12 @@ Public Class DeskTests
                                     Next
                                 End Sub
         closer.Start()
-        M_DeskLauncher.s_run()
-        closer.Stop()
+        Try
+            M_DeskLauncher.s_run()
+        Finally
+            closer.Stop()
+            GetType(MainForm).GetMethod("ReleaseInstance", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+        End Try
         Assert.Equal({"MessageBoxForm"}, seen.Distinct().ToArray())
     End Sub
 
