@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.IO.Compression
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Windows.Forms
@@ -23,13 +24,16 @@ Public Class DeskTests
         l.Start()
         Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
         l.Stop()
+        Using zip = ZipFile.Open(Path.Combine(m_root, "ModA.zip"), ZipArchiveMode.Create), w As New StreamWriter(zip.CreateEntry("_manifest.id").Open())
+            w.Write("{""ModuleId"":""ModA"",""Runtime"":""net48"",""Version"":""1.0.0""}")
+        End Using
         Using relay As New Relay.C_RelayStandIn(port, m_root)
             Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, relay.BaseUrl)
             Environment.SetEnvironmentVariable(C_Pack.Trust_Setting, relay.PublicKey)
-            Dim broker As New ServiceBroker()
-            Assert.False(broker.zh())
             M_DeskLauncher.s_runValidate()
-            Assert.Equal(0, M_HostRegistry.f_othersAlive(Nothing))
+            ' The check asked the relay, which refused ModA; that refusal is its answer.
+            Assert.Equal("locked", New C_Store(New C_Pack(), New C_Device()).f_recall().Modules("ModA").State)
+            Assert.False(New ServiceBroker().zh())
         End Using
     End Sub
 
