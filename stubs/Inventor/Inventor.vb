@@ -30,6 +30,8 @@ Namespace Global.Inventor
             End Get
         End Property
         Protected Function ItemAt(index As Object) As Object
+            ' A Char travels as its 16-bit code, as COM hands it over.
+            If TypeOf index Is Char Then index = AscW(index)
             If TypeOf index Is String Then
                 For Each o In Items
                     For Each key In {"Name", "InternalName"}
@@ -44,7 +46,8 @@ Namespace Global.Inventor
             Return Items(CInt(index) - 1)
         End Function
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Items.GetEnumerator()
+            ' A copy, so that an item deleted while the collection is walked does not end the walk.
+            Return Items.ToArray().GetEnumerator()
         End Function
     End Class
 
@@ -219,13 +222,14 @@ Namespace Global.Inventor
     Public Class AssetsEnumerator
     End Class
     Public Class Attribute
+        Public Property Name As String
         Public Property Value As Object
         Public Property ValueType As [ValueTypeEnum]
     End Class
     Public Class AttributeSet
         Inherits ItemList
         Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing) As [Attribute]
-            Return Store(New Attribute)
+            Return Store(New Attribute With {.Name = a0, .ValueType = a1, .Value = a2})
         End Function
         Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [Attribute]
             Get
@@ -237,7 +241,7 @@ Namespace Global.Inventor
     Public Class AttributeSets
         Inherits ItemList
         Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [AttributeSet]
-            Return Store(New AttributeSet)
+            Return Store(New AttributeSet With {.Name = a0})
         End Function
         Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As [AttributeSet]
             Get
@@ -263,11 +267,9 @@ Namespace Global.Inventor
         Public Property ProjectionParallelAxis As Object
     End Class
     Public Class Balloon
+        Inherits ListMember
         Public Property Attached As Boolean
         Public Property BalloonValueSets As [BalloonValueSets] = New BalloonValueSets
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
         Public Property Leader As [Leader]
         Public Property ParentView As DrawingView
         Public Property PlacementDirection As [BalloonDirectionEnum]
@@ -449,8 +451,11 @@ Namespace Global.Inventor
         Public Property RangeBox As Box2d
     End Class
     Public Class BorderDefinition
+        ''' <summary>As TitleBlockDefinition.CopyTo.</summary>
         Public Function CopyTo(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [BorderDefinition]
-            Return Nothing
+            Dim defs As BorderDefinitions = a0.BorderDefinitions
+            If a1 Then defs.Items.RemoveAll(Function(d) d.Name = Name)
+            Return defs.Store(New BorderDefinition With {.Name = Name})
         End Function
         Public Property IsDefault As Boolean
         Public Property Name As String
@@ -480,8 +485,10 @@ Namespace Global.Inventor
         End Function
         Public Property AllowReorder As Boolean
         Public Property BrowserNode As [BrowserNode]
+        Public Property Name As String
+        Public ReadOnly Property [Type] As ObjectTypeEnum = ObjectTypeEnum.kBrowserFolderObject
         Public Function [Delete](Optional a0 As Object = Nothing) As Object
-            Return Nothing
+            Return BrowserNode.Delete()
         End Function
     End Class
     Public Class BrowserFoldersEnumerator
@@ -493,6 +500,8 @@ Namespace Global.Inventor
         End Property
     End Class
     Public Class BrowserNode
+        Inherits ListMember
+        Public ReadOnly Property [Type] As ObjectTypeEnum = ObjectTypeEnum.kBrowserNodeObject
         Public Property BrowserFolders As [BrowserFoldersEnumerator] = New BrowserFoldersEnumerator
         Public Property BrowserNodes As [BrowserNodesEnumerator] = New BrowserNodesEnumerator
         Public Property Expanded As Boolean
@@ -510,13 +519,32 @@ Namespace Global.Inventor
     End Class
     Public Class BrowserPane
         Inherits ItemList
+        ''' <summary>A folder named a0 takes the place of the first node of a1 and holds all of them.</summary>
         Public Function AddBrowserFolder(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [BrowserFolder]
-            Return Store(New BrowserFolder)
+            Dim first As BrowserNode = a1(1)
+            Dim parent As BrowserNode = first.Parent
+            Dim folder = Store(New BrowserFolder With {.Name = a0})
+            folder.BrowserNode = New BrowserNode With {.NativeObject = folder, .Parent = parent, .Owner = parent.BrowserNodes}
+            parent.BrowserNodes.Items.Insert(parent.BrowserNodes.Items.IndexOf(first), folder.BrowserNode)
+            parent.BrowserFolders.Store(folder)
+            For Each node As BrowserNode In a1
+                node.Delete()
+                node.Owner = Nothing
+                node.Parent = folder.BrowserNode
+                folder.BrowserNode.BrowserNodes.Store(node)
+            Next
+            Return folder
         End Function
         Public Function GetBrowserNodeFromObject(Optional a0 As Object = Nothing) As [BrowserNode]
             Return Nothing
         End Function
+        ''' <summary>Moves node a2 next to node a0, before it when a1 is True.</summary>
         Public Function Reorder(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing) As Object
+            Dim target As BrowserNode = a0, node As BrowserNode = a2
+            node.Delete()
+            node.Owner = target.Owner
+            node.Parent = target.Parent
+            target.Owner.Items.Insert(target.Owner.Items.IndexOf(target) + If(a1, 0, 1), node)
             Return Nothing
         End Function
         Public Property TopNode As [BrowserNode]
@@ -565,10 +593,8 @@ Namespace Global.Inventor
         Public Property ViewOrientationType As [ViewOrientationTypeEnum]
     End Class
     Public Class Centerline
+        Inherits ListMember
         Public Property Attached As Boolean
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
         Public Property EndPoint As Object
         Public Property FitPoints As [ObjectsEnumerator] = New ObjectsEnumerator
         Public Property GeometryType As Object
@@ -591,11 +617,9 @@ Namespace Global.Inventor
         End Function
     End Class
     Public Class Centermark
+        Inherits ListMember
         Public Property Attached As Boolean
         Public Property AttachedEntity As Object
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
         ''' <summary>As with the CAD program's interfaces, a collection converts to a mark only when it is Nothing.</summary>
         Public Shared Narrowing Operator CType(c As ObjectCollection) As Centermark
             If c Is Nothing Then Return Nothing
@@ -761,7 +785,9 @@ Namespace Global.Inventor
         End Property
     End Class
     Public Class ComponentOccurrence
+        Public Property [Type] As ObjectTypeEnum = ObjectTypeEnum.kComponentOccurrenceObject
         Public Property Adaptive As Boolean
+        Public Property BOMStructure As BOMStructureEnum
         Public Function CreateGeometryProxy(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Object
             Return Nothing
         End Function
@@ -782,11 +808,13 @@ Namespace Global.Inventor
         End Function
         Public Property SubOccurrences As [ComponentOccurrencesEnumerator] = New ComponentOccurrencesEnumerator
         Public Function Suppress(Optional a0 As Object = Nothing) As Object
+            Suppressed = True
             Return Nothing
         End Function
         Public Property Suppressed As Boolean
         Public Property Transformation As [Matrix]
         Public Function Unsuppress() As Object
+            Suppressed = False
             Return Nothing
         End Function
         Public Property Visible As Boolean
@@ -1200,9 +1228,7 @@ Namespace Global.Inventor
         Inherits ItemList
     End Class
     Public Class DrawingDimension
-        Public Function [Delete]() As Object
-            Return Nothing
-        End Function
+        Inherits ListMember
         Public Property DimensionLine As Object
         Public Property ModelValue As Double
         Public Property ModelValueOverridden As Object
@@ -1306,7 +1332,10 @@ Namespace Global.Inventor
         Public Property DisplayTangentEdges As Object
         Public Property DisplayThreadFeatures As Object
         Public Property DrawingCurves As [DrawingCurvesEnumerator] = New DrawingCurvesEnumerator
-        Public Function GetAutomatedCenterlineSettings(Optional a0 As Object = Nothing) As Object
+        Private _centerlineSettings As New AutomatedCenterlineSettings
+        ''' <summary>Hands out (in a0) the view's settings for automated centre lines.</summary>
+        Public Function GetAutomatedCenterlineSettings(Optional ByRef a0 As Object = Nothing) As Object
+            a0 = _centerlineSettings
             Return Nothing
         End Function
         Public Property Height As Double
@@ -1332,11 +1361,11 @@ Namespace Global.Inventor
             Return Nothing
         End Function
         Public Property Scale As Double
-        Public ReadOnly Property SetAutomatedCenterlineSettings(Optional a0 As Object = Nothing) As [ObjectsEnumerator]
-            Get
-                Return Nothing
-            End Get
-        End Property
+        ''' <summary>Keeps the settings; the centre lines they give come from the model's geometry, which only the CAD program has.</summary>
+        Public Function SetAutomatedCenterlineSettings(Optional a0 As Object = Nothing) As [ObjectsEnumerator]
+            _centerlineSettings = a0
+            Return Nothing
+        End Function
         Public Property ShowLabel As Boolean
         Public Property Sketches As DrawingSketches = New DrawingSketches
         Public Property Top As Double
@@ -1595,14 +1624,16 @@ Namespace Global.Inventor
     End Enum
     Public Class GeneralDimension
         Inherits DrawingDimension
+        Public Property IntentOne As GeometryIntent
+        Public Property IntentTwo As GeometryIntent
     End Class
     Public Class GeneralDimensions
         Inherits ItemList
         Public Function AddDiameter(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As Object
-            Return Nothing
+            Return Store(New GeneralDimension With {.IntentOne = a1})
         End Function
         Public Function AddLinear(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As [LinearGeneralDimension]
-            Return Store(New LinearGeneralDimension)
+            Return Store(New LinearGeneralDimension With {.IntentOne = a1, .IntentTwo = a2, .DimensionType = a3, .Attached = a1 IsNot Nothing AndAlso a2 IsNot Nothing})
         End Function
         Public ReadOnly Property GetRetrievableDimensions(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [ObjectCollection]
             Get
@@ -1785,6 +1816,7 @@ Namespace Global.Inventor
         Inherits GeneralDimension
         Public Property ArrowheadsInside As Object
         Public Property Attached As Boolean
+        Public Property DimensionType As DimensionTypeEnum
         Shadows Public Property DimensionLine As [LineSegment2d]
             Get
                 Return MyBase.DimensionLine
@@ -2244,8 +2276,9 @@ Namespace Global.Inventor
         Public Property Value As Object
     End Class
     Public Class PartsListColumn
+        Inherits ListMember
         Public Function Remove() As Object
-            Return Nothing
+            Return Delete()
         End Function
         Public Property Title As String
         Public Property Width As Double
@@ -2283,9 +2316,7 @@ Namespace Global.Inventor
         Public Function ReferencedFiles(Optional a0 As Object = Nothing) As Object
             Return Nothing
         End Function
-        Public Function ReferencedRows(Optional a0 As Object = Nothing) As [DrawingBOMRow]
-            Return Nothing
-        End Function
+        Public ReadOnly Property ReferencedRows As New ItemList
         Public Property Visible As Boolean
     End Class
     Public Class PartsListRows
@@ -2729,7 +2760,17 @@ Namespace Global.Inventor
         End Function
         ''' <summary>Arguments: the geometry and the intent.</summary>
         Public Function CreateGeometryIntent(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As GeometryIntent
-            Return New GeometryIntent With {.Geometry = a0, .Intent = a1}
+            Dim intent As New GeometryIntent With {.Geometry = a0, .Intent = a1}
+            ' The start, end or centre point of a drawing curve lies on the sheet where the curve keeps it; any
+            ' other point would have to be computed by the CAD program and stays Nothing.
+            If TypeOf a0 Is DrawingCurve AndAlso TypeOf a1 Is PointIntentEnum Then
+                Select Case a1
+                    Case PointIntentEnum.kStartPointIntent : intent.PointOnSheet = a0.StartPoint
+                    Case PointIntentEnum.kEndPointIntent : intent.PointOnSheet = a0.EndPoint
+                    Case PointIntentEnum.kCenterPointIntent : intent.PointOnSheet = a0.CenterPoint
+                End Select
+            End If
+            Return intent
         End Function
     End Class
     Public Class SheetFormat
@@ -2951,8 +2992,12 @@ Namespace Global.Inventor
         Public Property RangeBox As Box2d
     End Class
     Public Class TitleBlockDefinition
+        Public Property Name As String
+        ''' <summary>Stores a copy of this definition, under its name, in drawing a0; a1 True first takes out the one of that name there.</summary>
         Public Function CopyTo(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing) As [TitleBlockDefinition]
-            Return Nothing
+            Dim defs As TitleBlockDefinitions = a0.TitleBlockDefinitions
+            If a1 Then defs.Items.RemoveAll(Function(d) d.Name = Name)
+            Return defs.Store(New TitleBlockDefinition With {.Name = Name})
         End Function
     End Class
     Public Class TitleBlockDefinitions

@@ -1,0 +1,63 @@
+Imports System.IO
+Imports System.IO.Compression
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Windows.Forms
+Imports SolnoFen.Bridge
+Imports SolnoFen.Engine
+Imports Xunit
+
+''' <summary>The desktop program's jobs, in a fresh data folder: the headless licence check and a second start.</summary>
+Public Class DeskTests
+
+    Private ReadOnly m_root As String = Path.Combine(Path.GetTempPath(), "solnofen-tests", Guid.NewGuid().ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(m_root)
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(m_root, "config"))
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Path.Combine(m_root, "data"))
+    End Sub
+
+    <Fact>
+    Public Sub HeadlessCheckAnswersInvalidWhileTheRelayRefuses()
+        Dim l As New TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Using zip = ZipFile.Open(Path.Combine(m_root, "ModA.zip"), ZipArchiveMode.Create), w As New StreamWriter(zip.CreateEntry("_manifest.id").Open())
+            w.Write("{""ModuleId"":""ModA"",""Runtime"":""net48"",""Version"":""1.0.0""}")
+        End Using
+        Using relay As New Relay.C_RelayStandIn(port, m_root)
+            Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, relay.BaseUrl)
+            Environment.SetEnvironmentVariable(C_Pack.Trust_Setting, relay.PublicKey)
+            M_DeskLauncher.s_runValidate()
+            ' The check asked the relay, which refused ModA; that refusal is its answer.
+            Assert.Equal("locked", New C_Store(New C_Pack(), New C_Device()).f_recall().Modules("ModA").State)
+            Assert.False(New ServiceBroker().zh())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ASecondStartInTheSameProcessOpensNoSecondWindow()
+        ' The first start holds the instance; the second gets the information box (closed here) and returns.
+        ' The instance is let go at the end, as the first start's window does when it closes.
+        Assert.True(MainForm.TryAcquireInstance())
+        Dim seen As New List(Of String)
+        Dim closer As New Timer With {.Interval = 300}
+        AddHandler closer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                                        seen.Add(f.GetType().Name)
+                                        f.Close()
+                                    Next
+                                End Sub
+        closer.Start()
+        Try
+            M_DeskLauncher.s_run()
+        Finally
+            closer.Stop()
+            GetType(MainForm).GetMethod("ReleaseInstance", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+        End Try
+        Assert.Equal({"MessageBoxForm"}, seen.Distinct().ToArray())
+    End Sub
+
+End Class
