@@ -234,7 +234,7 @@ Partial Friend NotInheritable Class MainForm
     End Sub
 
     Private Sub OnDisableAllClick(sender As Object, e As EventArgs)
-        DisableModules(_moduleRows, False)
+        DisableModules(If(_moduleRows, New BindingList(Of ModuleRow)()), False)
     End Sub
 
     ' Uninstall, once confirmed: the module is disabled and marked PendingUninstall; the host's purge deletes its
