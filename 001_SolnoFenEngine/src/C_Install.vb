@@ -132,7 +132,7 @@ Friend Class C_Install
         Dim result As New C_InstallResult With {.Success = False, .Version = version, .ModuleId = moduleId, .Runtime = runtime}
 
         Try
-            ' Install root: Store/{mod}/{rt}/@{ver}_{utc} (default),
+            ' Install root: Modules/{mod}/{rt}/v{ver}_{utc} (default), where the host loads it,
             ' atau override (self-update LorlatoEngine → runners/LorlatoEngine.dll/@{ver}_{utc}).
 
             ' Staging buat extract + verify sebelum swap ke install root.
@@ -382,6 +382,7 @@ Friend Class C_Install
         Try
             Dim storeDir As String = IO.Path.Combine(f_appData(), "Store")
             If IO.Directory.Exists(storeDir) Then mSweepDirs(storeDir)
+            If IO.Directory.Exists(f_modulesRoot()) Then mSweepDirs(f_modulesRoot())
 
             Dim modulesDir As String = IO.Path.Combine(f_appData(), "runners")
             If IO.Directory.Exists(modulesDir) Then
@@ -523,8 +524,8 @@ Friend Class C_Install
         ' same version. The installRoot pre-cleanup only fires when two installs of one version
         ' land in the same second.
         Dim ts As String = DateTime.UtcNow.ToString("yyyyMMdd_HHmmss")
-        Return IO.Path.Combine(f_appData(), "Store",
-                       moduleId, runtime, $"@{version}_{ts}")
+        Return IO.Path.Combine(f_modulesRoot(),
+                       moduleId, runtime, $"v{version}_{ts}")
     End Function
 
     Private Shared Function mBuildOverrideStage(stageDir As String, version As String) As String
@@ -538,14 +539,14 @@ Friend Class C_Install
         Try
             If f_empty(moduleId) OrElse f_empty(runtime) Then Return String.Empty
 
-            Dim modDir As String = IO.Path.Combine(f_appData(), "Store", moduleId, runtime)
+            Dim modDir As String = IO.Path.Combine(f_modulesRoot(), moduleId, runtime)
             If Not IO.Directory.Exists(modDir) Then Return String.Empty
 
             Dim highest As String = String.Empty
-            ' The "@*" pattern also matches folders renamed to "@<ver>_<tag>.pending.<tag>", and
+            ' The "v*" pattern also matches folders renamed to "v<ver>_<tag>.pending.<tag>", and
             ' f_versionOfFolder maps them to the same version. Leftover pending folders therefore
             ' count here until they are swept.
-            For Each vDir In IO.Directory.GetDirectories(modDir, "@*")
+            For Each vDir In IO.Directory.GetDirectories(modDir, "v*")
                 Dim v As String = f_versionOfFolder(IO.Path.GetFileName(vDir))
                 If f_empty(v) Then Continue For
                 ' The first version found is kept unless f_below(highest, v) is true. Several
@@ -559,9 +560,9 @@ Friend Class C_Install
         End Try
     End Function
 
-    ' Parse "@1.0.0_20260422_142031" → "1.0.0".
+    ' Parse "v1.0.0_20260422_142031" → "1.0.0".
     Friend Shared Function f_versionOfFolder(folderName As String) As String
-        If f_empty(folderName) OrElse Not folderName.StartsWith("@", StringComparison.OrdinalIgnoreCase) Then Return String.Empty
+        If f_empty(folderName) OrElse Not folderName.StartsWith("v", StringComparison.OrdinalIgnoreCase) Then Return String.Empty
         Dim core As String = folderName.Substring(1)
         ' Potong di "_" pertama (timestamp dan suffix ".pending.*" ikut terbuang).
         Dim sepIdx As Integer = core.IndexOf("_"c)
