@@ -97,18 +97,18 @@ Partial Class CatalogForm
     'SelectAllButton
     '
     Me.SelectAllButton.Location = New Point(16, 44)
-    Me.SelectAllButton.Name = "Button_Refresh"
+    Me.SelectAllButton.Name = "Button_SelectAll"
     Me.SelectAllButton.Size = New Size(90, 28)
     Me.SelectAllButton.TabIndex = 3
-    Me.SelectAllButton.Text = "Actualiser"
+    Me.SelectAllButton.Text = "Tout sélectionner"
     '
     'RefreshButton
     '
     Me.RefreshButton.Location = New Point(112, 44)
-    Me.RefreshButton.Name = "Button_Remove"
+    Me.RefreshButton.Name = "Button_Refresh"
     Me.RefreshButton.Size = New Size(100, 28)
     Me.RefreshButton.TabIndex = 4
-    Me.RefreshButton.Text = "Supprimer"
+    Me.RefreshButton.Text = "Actualiser"
     '
     'CloseButton
     '

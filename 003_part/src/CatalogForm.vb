@@ -554,11 +554,11 @@ Partial Friend NotInheritable Class CatalogForm
       For Each version_Directory As String In Directory.GetDirectories(runtime_Directory)
         Dim version_Folder_Name As String = QuaneRia.oGF.f_FileNameWithExtension(version_Directory)
 
-        If Not String.IsNullOrEmpty(version_Folder_Name) AndAlso version_Folder_Name.StartsWith("V") Then
+        If Not String.IsNullOrEmpty(version_Folder_Name) AndAlso version_Folder_Name.StartsWith("V", StringComparison.OrdinalIgnoreCase) Then
           ' Folder layout is Modules\<id>\<runtime>\V<version>[_suffix]. "V1.4.2_beta" gives
-          ' "1.4.2". "V1.10.0" beats "V1.9.3" because Version compares numbers, not text. Names
-          ' starting with lowercase "v", one-part names like "V3" and names like "V_x" fail to
-          ' parse and are skipped.
+          ' "1.4.2", and "v1.4.2_20250101" too. "V1.10.0" beats "V1.9.3" because Version compares
+          ' numbers, not text. One-part names like "V3" and names like "V_x" fail to parse and are
+          ' skipped.
           Dim version_Candidate As String = version_Folder_Name.Substring(1)
           Dim underscore_Index As Integer = version_Candidate.IndexOf("_"c)
 
@@ -592,7 +592,7 @@ Partial Friend NotInheritable Class CatalogForm
     Try
       If Me.oBroker Is Nothing Then Return loaded_Ids
 
-      Dim loaded_Provider As Func(Of Dictionary(Of String, C_ModuleInfo)) = TryCast(Me.oBroker.Resolve(""), Func(Of Dictionary(Of String, C_ModuleInfo)))
+      Dim loaded_Provider As Func(Of Dictionary(Of String, C_ModuleInfo)) = TryCast(Me.oBroker.Resolve("Modules:InfoSnapshot"), Func(Of Dictionary(Of String, C_ModuleInfo)))
 
       If loaded_Provider Is Nothing Then Return loaded_Ids
 
@@ -925,7 +925,7 @@ Partial Friend NotInheritable Class CatalogForm
     Try
       For Each candidate As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
         If candidate IsNot Nothing AndAlso
-           String.Equals(candidate.GetName().Name, "SolnoFen.Bridge.BM_Shield", StringComparison.OrdinalIgnoreCase) Then
+           String.Equals(candidate.GetName().Name, GetType(CatalogForm).Assembly.GetName().Name, StringComparison.OrdinalIgnoreCase) Then
 
           Dim resourcesToTry As String() = {
                 "SolnoFen.Bridge.App_Icon_Placeholder_128.png",
@@ -1158,7 +1158,8 @@ Partial Friend NotInheritable Class CatalogForm
       ' failures never throw to the caller.
       If Me.oBroker Is Nothing Then Return "#Lst#Lst_Aucun_Lorlato_compatible#"
 
-      Dim Handler As Func(Of String, String) = TryCast(Me.oBroker.Resolve(""), Func(Of String, String))
+      ' The host's module loader (C_Host.PublishHandlers), published under the host's hidden id.
+      Dim Handler As Func(Of String, String) = TryCast(Me.oBroker.Resolve(StringTable.GetString(-1473256844)), Func(Of String, String))
 
       If Handler Is Nothing Then Return "#Lst#Lst_Aucun_Lorlato_compatible#"
 
@@ -1421,7 +1422,7 @@ Partial Friend NotInheritable Class CatalogForm
     Public Property Installed As Boolean
     Friend Property Runtime As String
     Friend Property BuiltAt As String
-    Friend Property InstalledVersion As String
+    Public Property InstalledVersion As String
     Friend Property IsLoaded As Boolean
     Friend Property AvailableVersions As List(Of String)
     Friend Property LatestRev As String

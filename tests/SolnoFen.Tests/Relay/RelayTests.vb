@@ -25,7 +25,7 @@ Public Class RelayFixture
     Private Shared Sub mPackage(zipPath As String, moduleId As String, version As String)
         Using zip = ZipFile.Open(zipPath, ZipArchiveMode.Create)
             Using w As New StreamWriter(zip.CreateEntry("_manifest.id").Open())
-                w.Write($"{{""ModuleId"":""{moduleId}"",""Runtime"":""net48"",""Version"":""{version}""}}")
+                w.Write($"{{""ModuleId"":""{moduleId}"",""Runtime"":""net48"",""Version"":""{version}"",""Description"":""{moduleId} tools""}}")
             End Using
             Using w As New StreamWriter(zip.CreateEntry(moduleId & ".txt").Open())
                 w.Write(moduleId)
