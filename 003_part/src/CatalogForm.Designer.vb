@@ -98,13 +98,13 @@ Partial Class CatalogForm
     '
     Me.SelectAllButton.Location = New Point(16, 44)
     Me.SelectAllButton.Name = "Button_SelectAll"
-    Me.SelectAllButton.Size = New Size(90, 28)
+    Me.SelectAllButton.Size = New Size(140, 28)
     Me.SelectAllButton.TabIndex = 3
     Me.SelectAllButton.Text = "Tout sélectionner"
     '
     'RefreshButton
     '
-    Me.RefreshButton.Location = New Point(112, 44)
+    Me.RefreshButton.Location = New Point(162, 44)
     Me.RefreshButton.Name = "Button_Refresh"
     Me.RefreshButton.Size = New Size(100, 28)
     Me.RefreshButton.TabIndex = 4
