@@ -41,6 +41,9 @@ Partial Friend NotInheritable Class CatalogForm
     Call Try_Set_Window_Position()
     Call Button_CHAMPIONS()
     Call Register_EventHandlers()
+    ' The background load answers through BeginInvoke, which needs the window's handle, also when the
+    ' catalogue comes back before the window is shown (no relay).
+    Call Me.CreateHandle()
     Call Load_Modules()
     Return
   End Sub

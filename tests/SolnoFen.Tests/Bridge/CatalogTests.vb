@@ -17,7 +17,7 @@ Public Class CatalogTests
     End Sub
 
     ''' <summary>The catalogue shown once it has listed the packages; then the host is deactivated.</summary>
-    Private Shared Sub s_catalog(body As Action(Of CatalogForm, I_Broker))
+    Private Shared Sub s_catalog(body As Action(Of CatalogForm, I_Broker), Optional listed As String = "2 modules")
         BridgeUi.s_run(Sub()
                            Dim host As New C_Host()
                            host.Activate(New Inventor.ApplicationAddInSite With {.Application = New Inventor.Application()}, True)
@@ -25,7 +25,7 @@ Public Class CatalogTests
                                Dim broker = CType(GetType(C_Host).GetField("_broker", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(host), I_Broker)
                                Dim frm As New CatalogForm(broker)
                                frm.Show()
-                               BridgeUi.s_until(Function() frm.StatusLabel.Text = "2 modules")
+                               BridgeUi.s_until(Function() frm.StatusLabel.Text = listed)
                                body(frm, broker)
                            Finally
                                host.Deactivate()
@@ -96,6 +96,13 @@ Public Class CatalogTests
                       Assert.Contains("Could not reach the relay.", f_install(frm, "ModB"))
                       Assert.Empty(Directory.GetFiles(Environment.GetEnvironmentVariable("XDG_CONFIG_HOME"), "ModB.txt", SearchOption.AllDirectories))
                   End Sub)
+    End Sub
+
+    ' The catalogue comes back at once (empty) and is shown before the window is: the window still takes it.
+    <Fact>
+    Public Sub WithoutTheRelayTheEmptyCatalogueIsShownAndTheButtonsWork()
+        Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, Nothing)
+        s_catalog(Sub(frm, broker) Assert.True(frm.Button_New.Enabled AndAlso frm.RefreshButton.Enabled), "0 modules")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
