@@ -538,11 +538,11 @@ Partial Friend NotInheritable Class MainForm
             For Each _sSub As String In {cc_FoldName, cc_FoldNameLeg}
                 Dim _sLevels As String = Path.Combine(sModFolder, _sSub)
                 If Not QuaneRia.oGF.f_Directory_exists(_sLevels) Then Continue For
-                Dim _sTop As String = FileAndHashHelpers.PickLatestVersionFile(Directory.GetDirectories(_sLevels).ToList())
+                Dim _sTop As String = LorlatoLib.f_latest(Directory.GetDirectories(_sLevels).ToList())
                 If FileAndHashHelpers.IsBlank(_sTop) Then Continue For
                 Dim sModDllBased As String = ReadFileVersion(_sTop, sModuleId)
                 If Not FileAndHashHelpers.IsBlank(sModDllBased) Then Return sModDllBased
-                Dim ver As Version = FileAndHashHelpers.ParseVersionFromFileName(_sTop)
+                Dim ver As Version = LorlatoLib.f_ver(_sTop)
                 ' Falls back from the dll's FileVersion to the version parsed from the subfolder
                 ' name, cut to three parts, and finally to the bare subfolder name.
                 Return If(ver IsNot Nothing, ver.ToString(3), Path.GetFileName(_sTop))

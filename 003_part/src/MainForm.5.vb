@@ -318,7 +318,7 @@ Partial Friend NotInheritable Class MainForm
 				End If
 
 				For Each folder As String In System.IO.Directory.GetDirectories(buildFolder)
-					Dim parsedVersion As Version = FileAndHashHelpers.ParseVersionFromFileName(folder)
+					Dim parsedVersion As Version = LorlatoLib.f_ver(folder)
 					' Folders whose name yields a version are listed as three-part text, others by
 					' their raw name; duplicates across both build folders are dropped.
 					Dim normalized As String = If(parsedVersion IsNot Nothing, parsedVersion.ToString(3), Path.GetFileName(folder))

@@ -31,7 +31,7 @@ Public Class ControlCentreTests
                            Dim frm As MainForm = BridgeUi.f_open(m_broker)
                            Dim row As MainForm.ModuleRow = BridgeUi.f_row(frm, "ModA")
                            Assert.Equal(New C_Device().f_id(), frm.searchBox.Text)
-                           Assert.Equal({"KEY-A", "v1.2.0_20250101", MainForm.AccessLabel(E_Access.Licensed)}, {row.LicenseKey, row.AvailableVersions.Last(), row.Status})
+                           Assert.Equal({"KEY-A", "1.2.0", MainForm.AccessLabel(E_Access.Licensed)}, {row.LicenseKey, row.AvailableVersions.Last(), row.Status})
                            Assert.True(frm.moduleGrid.Rows(0).Height >= frm.moduleGrid.Rows(0).MinimumHeight)
                            BridgeUi.s_until(Function() frm.supportLink.Text = "Alpha tools")
                            Assert.Equal(Localizer.f_supportedCultures().Count, frm.moduleFilter.Items.Count)

@@ -35,7 +35,7 @@ Public Class HostBridgeTests
                                ' The bridge's own folder is not listed; the host has no licence for ModA offline.
                                Assert.Equal(1, frm.moduleGrid.Rows.Count)
                                Assert.Equal("KEY-A", row.LicenseKey)
-                               Assert.Equal({"v1.2.0_20250101"}, row.AvailableVersions.Skip(1))
+                               Assert.Equal({"1.2.0"}, row.AvailableVersions)
                                Assert.Equal(QuaneRia.cc_NotAuthorized, row.Status)
                                frm.Close()
                            Finally
