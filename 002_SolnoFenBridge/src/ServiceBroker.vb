@@ -57,7 +57,11 @@ Partial Friend NotInheritable Class ServiceBroker
         Next
     End Function
 
-    ''' <summary>Builds this seat's engine objects, recalls its last trusted relay response and publishes the relay's catalogue under the control centre's key.</summary>
+    ''' <summary>
+    ''' Builds this seat's engine objects, recalls its last trusted relay response and publishes, under the keys the control
+    ''' centre and the catalogue read, what the desktop serves without the CAD program: the catalogue and its install, trial
+    ''' start, sign-in, the modules' access, its refresh and the refresh subscription. A change in the settings refreshes too.
+    ''' </summary>
     Friend Sub os()
         _pack = New SolnoFen.Engine.C_Pack()
         _device = New SolnoFen.Engine.C_Device()
@@ -66,7 +70,76 @@ Partial Friend NotInheritable Class ServiceBroker
         _passport = New SolnoFen.Engine.C_Passport(_pack, _device)
         _relayResponse = _store.f_recall()
         _catalogClient = New SolnoFen.Engine.C_CatalogClient(_courier)
-        Publish(StringTable.Lookup(1110161526), New Func(Of List(Of SolnoFen.[Global].C_CatalogItem))(AddressOf _catalogClient.f_list), Nothing)
+        _install = New SolnoFen.Engine.C_Install(_pack)
+        BuildAllAccess()
+        Dim catalog As New Func(Of List(Of SolnoFen.[Global].C_CatalogItem))(AddressOf _catalogClient.f_list)
+        Publish(StringTable.Lookup(1110161526), catalog, Nothing)
+        Publish("bridge_ia_dispo_git", catalog, Nothing)
+        Publish("install_GitHub_module", New Func(Of SolnoFen.[Global].C_CatalogItem, String)(Function(item) _catalogClient.f_install(item, _install)), Nothing)
+        Publish("Action:StartTrial", New Func(Of String, String, SolnoFen.[Global].C_TrialResult)(Function(moduleId, contact) SolnoFen.Engine.M_TrialFlow.f_start(_device.f_id(), moduleId, contact, _pack, _courier, NameOf(ServiceBroker))), Nothing)
+        Publish("Action:TrySignInBlocking", New Func(Of String, SolnoFen.[Global].E_SignInResult)(AddressOf TrySignInBlocking), Nothing)
+        Dim snapshot As New Func(Of Dictionary(Of String, SolnoFen.[Global].C_Access))(Function() _accessByModule)
+        Publish("Access:Snapshot", snapshot, Nothing)
+        Publish(StringTable.GetString(1110174622), snapshot, Nothing)
+        Publish(StringTable.Lookup(1110176800), New Action(Sub() Task.Run(AddressOf RefreshAccess)), Nothing)
+        Publish(StringTable.Lookup(1110154887), New Action(Of Action)(Sub(callback)
+                                                                          SyncLock _syncRoot
+                                                                              _refreshCallback = callback
+                                                                          End SyncLock
+                                                                      End Sub), Nothing)
+        Dim settingsFolder As String = Path.Combine(SolnoFen.[Global].LorlatoLib.f_appData(), "Settings")
+        SolnoFen.[Global].LorlatoLib.f_folder(settingsFolder)
+        _watcher = New FileSystemWatcher(settingsFolder) With {.IncludeSubdirectories = True}
+        AddHandler _watcher.Changed, AddressOf OnSettingsChanged
+        AddHandler _watcher.Created, AddressOf OnSettingsChanged
+        AddHandler _watcher.Deleted, AddressOf OnSettingsChanged
+        _watcher.EnableRaisingEvents = True
+    End Sub
+
+    ''' <summary>Syncs with the relay; a verified answer becomes this seat's, the access is built anew and the subscriber told.</summary>
+    Private Sub RefreshAccess()
+        Dim response As SolnoFen.Engine.C_RelayResponse = _courier.f_sync(_device, _store)
+        Dim callback As Action
+        SyncLock _syncRoot
+            If response IsNot Nothing Then _relayResponse = response
+            BuildAllAccess()
+            callback = _refreshCallback
+        End SyncLock
+        callback?.Invoke()
+    End Sub
+
+    ''' <summary>
+    ''' The access of every module listed here, from the relay's answer by the engine's rule (a module the relay marks
+    ''' active or trial is granted): any other module, or one the answer does not list, is locked.
+    ''' </summary>
+    Private Sub BuildAllAccess()
+        Dim accessById As New Dictionary(Of String, SolnoFen.[Global].C_Access)(StringComparer.OrdinalIgnoreCase)
+        For Each moduleId As String In GetModuleNames()
+            Dim relay As SolnoFen.Engine.C_ModRelay = Nothing
+            If _relayResponse?.Modules Is Nothing OrElse Not _relayResponse.Modules.TryGetValue(moduleId, relay) OrElse relay Is Nothing Then relay = New SolnoFen.Engine.C_ModRelay()
+            accessById(moduleId) = New SolnoFen.[Global].C_Access With {.ModuleId = moduleId, .Reason = relay.Reason, .KeyReason = relay.KeyReason, .Candidates = relay.Candidates,
+                .State = If(relay.State = "active", SolnoFen.[Global].E_Access.Active, If(relay.State = "trial", SolnoFen.[Global].E_Access.Trial, SolnoFen.[Global].E_Access.Locked)),
+                .Plan = New SolnoFen.[Global].C_Plan With {.Label = relay.PlanLabel, .Until = relay.GoodUntil, .Support = relay.SupportUntil},
+                .Trial = New SolnoFen.[Global].C_Trial With {.Active = relay.TrialDays > 0, .DaysLeft = relay.TrialDays},
+                .Rights = New SolnoFen.[Global].C_Rights With {.Items = If(relay.Capabilities, New List(Of String)), .Notice = relay.Notice}}
+        Next
+        _accessByModule = accessById
+    End Sub
+
+    ''' <summary>Signs in with the key; when the relay grants a module, the access is refreshed.</summary>
+    Private Function TrySignInBlocking(licenseKey As String) As SolnoFen.[Global].E_SignInResult
+        Dim result As SolnoFen.[Global].E_SignInResult = _courier.f_signIn(_device, _store, licenseKey)
+        If result = SolnoFen.[Global].E_SignInResult.Ok Then RefreshAccess()
+        Return result
+    End Function
+
+    ''' <summary>A settings change (here or in the CAD program) refreshes the access; a burst within 500 ms counts once.</summary>
+    Private Sub OnSettingsChanged(sender As Object, e As FileSystemEventArgs)
+        SyncLock _watcherLock
+            If (DateTime.UtcNow - _lastChange).TotalMilliseconds < 500 Then Return
+            _lastChange = DateTime.UtcNow
+        End SyncLock
+        Task.Run(AddressOf RefreshAccess)
     End Sub
 
     ''' <summary>True while this seat holds no trusted relay response, so the first-run welcome is due.</summary>

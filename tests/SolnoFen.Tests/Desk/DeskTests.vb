@@ -5,9 +5,10 @@ Imports System.Net.Sockets
 Imports System.Windows.Forms
 Imports SolnoFen.Bridge
 Imports SolnoFen.Engine
+Imports SolnoFen.Global
 Imports Xunit
 
-''' <summary>The desktop program's jobs, in a fresh data folder: the headless licence check and a second start.</summary>
+''' <summary>The desktop program's jobs, in a fresh data folder: the headless licence check, a second start and the services the desktop broker publishes.</summary>
 Public Class DeskTests
 
     Private ReadOnly m_root As String = Path.Combine(Path.GetTempPath(), "solnofen-tests", Guid.NewGuid().ToString("N"))
@@ -58,6 +59,35 @@ Public Class DeskTests
             GetType(MainForm).GetMethod("ReleaseInstance", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
         End Try
         Assert.Equal({"MessageBoxForm"}, seen.Distinct().ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub TheDesktopBrokerServesTheCatalogueAndItsInstallTheRelaysRefusalsAndTheAccessRefreshedOnRequestAndOnASettingsChange()
+        Using fixture As New RelayFixture()
+            Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, fixture.Relay.BaseUrl)
+            Environment.SetEnvironmentVariable(C_Pack.Trust_Setting, fixture.Relay.PublicKey)
+            M_Settings.s_write("ModA", New C_Settings())
+            Dim broker As New ServiceBroker()
+            broker.os()
+            ' Resolved and cast as the catalogue window and the control centre do.
+            Dim catalog As List(Of C_CatalogItem) = TryCast(broker.Resolve("bridge_ia_dispo_git"), Func(Of List(Of C_CatalogItem)))()
+            Assert.Equal({"ModA", "ModB"}, catalog.Select(Function(i) i.ModuleId).OrderBy(Function(id) id))
+            Assert.Equal("", TryCast(broker.Resolve("install_GitHub_module"), Func(Of C_CatalogItem, String))(catalog.Single(Function(i) i.ModuleId = "ModB")))
+            Assert.Equal(E_SignInResult.Refused, TryCast(broker.Resolve("Action:TrySignInBlocking"), Func(Of String, E_SignInResult))("KEY-A"))
+            Dim trial As C_TrialResult = TryCast(broker.Resolve("Action:StartTrial"), Func(Of String, String, C_TrialResult))("ModA", "user@example.org")
+            Assert.Equal("False trial_refused", $"{trial.Ok} {trial.Reason}")
+            Dim refreshed As New Threading.AutoResetEvent(False)
+            TryCast(broker.Resolve(Global.StringTable.Lookup(1110154887)), Action(Of Action))(Sub() refreshed.Set())
+            TryCast(broker.Resolve(Global.StringTable.Lookup(1110176800)), Action)()
+            Assert.True(refreshed.WaitOne(15000))
+            Dim snapshot = TryCast(broker.Resolve("Access:Snapshot"), Func(Of Dictionary(Of String, C_Access)))
+            Assert.Equal({CObj(E_Access.Locked), "refused"}, {CObj(snapshot()("ModA").State), snapshot()("ModA").Reason})
+            Threading.Thread.Sleep(600)
+            refreshed.Reset()
+            M_Settings.s_write("ModC", New C_Settings())
+            Assert.True(refreshed.WaitOne(15000))
+            Assert.Equal(E_Access.Locked, snapshot()("ModC").State)
+        End Using
     End Sub
 
 End Class
