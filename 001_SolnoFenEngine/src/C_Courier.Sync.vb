@@ -41,9 +41,13 @@ Partial Friend Class C_Courier
         If response Is Nothing Then
             Return If(C_Connectivity.f_read().ConsecutiveOffline > 0, E_SignInResult.Offline, E_SignInResult.Refused)
         End If
-        Dim granted As Boolean = response.Modules IsNot Nothing AndAlso
+        Return If(f_grants(response), E_SignInResult.Ok, E_SignInResult.Refused)
+    End Function
+
+    ''' <summary>True when the relay's answer grants a module (active or trial).</summary>
+    Friend Shared Function f_grants(response As C_RelayResponse) As Boolean
+        Return response IsNot Nothing AndAlso response.Modules IsNot Nothing AndAlso
             response.Modules.Values.Any(Function(m) m IsNot Nothing AndAlso (m.State = "active" OrElse m.State = "trial"))
-        Return If(granted, E_SignInResult.Ok, E_SignInResult.Refused)
     End Function
 
 End Class

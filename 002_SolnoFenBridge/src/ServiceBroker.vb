@@ -155,9 +155,7 @@ Partial Friend NotInheritable Class ServiceBroker
         os()
         If FileAndHashHelpers.IsBlank(_device.f_id()) Then Return False
         If SolnoFen.Engine.C_Passport.f_exists() AndAlso _passport.f_load(_relayResponse?.RevokedCerts).Ok Then Return True
-        Dim response As SolnoFen.Engine.C_RelayResponse = If(_courier.f_sync(_device, _store), _relayResponse)
-        Return response IsNot Nothing AndAlso response.Modules IsNot Nothing AndAlso
-            response.Modules.Values.Any(Function(m) m IsNot Nothing AndAlso (m.State = "active" OrElse m.State = "trial"))
+        Return SolnoFen.Engine.C_Courier.f_grants(If(_courier.f_sync(_device, _store), _relayResponse))
     End Function
 
     ''' <summary>The Bridge itself is never listed as a module.</summary>
