@@ -168,11 +168,23 @@ Partial Friend NotInheritable Class MainForm
         Task.Run(AddressOf runner.RunTrialChecks)
     End Sub
 
-    ' Called or wired by the first commit, never written, and what they did cannot be read from the code: they do nothing.
+    ' Called by the first commit, never written, and what it did cannot be read from the code: it does nothing.
     Private Sub RunDeferredChecks(force As Boolean)
     End Sub
 
+    ' The modules' report (WriteModuleReport) into the file the user picks; the status line shows the file, or why not.
     Private Sub OnExportModulesClick(sender As Object, e As EventArgs)
+        Using dialog As New SaveFileDialog()
+            If dialog.ShowDialog(Me) <> DialogResult.OK Then Return
+            Try
+                Using writer As New IO.StreamWriter(dialog.FileName, False, System.Text.Encoding.UTF8)
+                    WriteModuleReport(writer, _broker)
+                End Using
+                progressLabel.Text = dialog.FileName
+            Catch ex As Exception
+                progressLabel.Text = ex.Message
+            End Try
+        End Using
     End Sub
 
     ' The module's website, from the host's module infos, behind its description.

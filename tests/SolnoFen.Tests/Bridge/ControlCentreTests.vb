@@ -264,6 +264,23 @@ Public Class ControlCentreTests
                        End Sub)
     End Sub
 
+    ' The file is typed into the save dialog's name box and saved, as a user would.
+    <Fact>
+    Public Sub ExportWritesTheModulesReportIntoTheChosenFile()
+        BridgeUi.s_run(Sub()
+                           BridgeUi.s_install("ModA")
+                           Dim target As String = Path.Combine(Environment.GetEnvironmentVariable("XDG_CONFIG_HOME"), "modules.txt")
+                           Dim frm As MainForm = BridgeUi.f_open(m_broker)
+                           BridgeUi.s_answer(Sub(dialog)
+                                                 Dim owner As Object = dialog.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog)
+                                                 CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(owner), ComboBox).Text = target
+                                                 BridgeUi.f_find(Of Button)(dialog, "Save").PerformClick()
+                                             End Sub)
+                           frm.exportButton.PerformClick()
+                           Assert.Equal({Global.StringTable.GetString(1110174470), Global.StringTable.GetString(1110174296)}, File.ReadAllLines(target).Where(Function(l, i) i = 0 OrElse i = 3))
+                       End Sub)
+    End Sub
+
     <Fact>
     Public Sub TheWebsiteLinkIsFollowed()
         BridgeUi.s_run(Sub()
