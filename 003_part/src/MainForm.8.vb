@@ -168,8 +168,11 @@ Partial Friend NotInheritable Class MainForm
         Task.Run(AddressOf runner.RunTrialChecks)
     End Sub
 
-    ' Called by the first commit, never written, and what it did cannot be read from the code: it does nothing.
+    ' The host's deferred checks, when its broker holds them: the offline warning and the expiry notice.
     Private Sub RunDeferredChecks(force As Boolean)
+        For Each key As String In {"Action:NudgeIfOffline", "Action:NudgeIfExpiring"}
+            TryCast(_broker?.Resolve(key), Action)?.Invoke()
+        Next
     End Sub
 
     ' The modules' report (WriteModuleReport) into the file the user picks; the status line shows the file, or why not.
