@@ -39,7 +39,7 @@ Partial Friend NotInheritable Class ServiceBroker
     Private Iterator Function GetModuleNames() As IEnumerable(Of String)
         Dim oResult As HashSet(Of String) = New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         Try
-            Dim sBase As String = Path.Combine(FileAndHashHelpers.GetAppDataRoot(), StringResolver.Resolve(-2098214112))
+            Dim sBase As String = SolnoFen.[Global].LorlatoLib.f_modulesRoot()
             If QuaneRia.oGF.f_Directory_exists(sBase) Then
                 Dim dirs() As String = Directory.GetDirectories(sBase)
                 For Each dir As String In dirs

@@ -90,4 +90,16 @@ Public Class DeskTests
         End Using
     End Sub
 
+    ' A module folder that has no settings file yet, in the folder the host loads from: its row is locked, as the relay's answer is missing.
+    <Fact>
+    Public Sub AModuleFolderWithoutSettingsIsLockedInTheDesktopControlCentre()
+        BridgeUi.s_run(Sub()
+                           Directory.CreateDirectory(Path.Combine(LorlatoLib.f_modulesRoot(), "ModA", "Framework", "v1.2.0_20250101"))
+                           Dim broker As New ServiceBroker()
+                           broker.os()
+                           Dim frm As MainForm = BridgeUi.f_open(broker)
+                           Assert.Equal({CObj(E_Access.Locked), Global.StringTable.Lookup(1110176762)}, {CObj(BridgeUi.f_row(frm, "ModA").State), frm.retryLabel.Text})
+                       End Sub)
+    End Sub
+
 End Class
