@@ -176,7 +176,7 @@ Public Module M_DeskLauncher
             Dim idLc As String = devLc.f_id()
             If FileAndHashHelpers.IsBlank(idLc) Then Return
 
-            Dim stoLc As New C_Store(packLc, devLc, StringResolver.qn(-2098213902))
+            Dim stoLc As New C_Store(packLc, devLc)
             Dim relLc As C_RelayResponse = stoLc.f_recall()
             ' When nothing is recalled (Nothing), the notice is still sent. Only an explicit
             ' AutoLink = False stops it.

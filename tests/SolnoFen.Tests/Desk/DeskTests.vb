@@ -90,6 +90,20 @@ Public Class DeskTests
         End Using
     End Sub
 
+    ' The headless check saves the stand-in's refusal, which leaves AutoLink off: closing then sends the relay no notice.
+    <Fact>
+    Public Sub ClosingAfterTheRelaysSavedAnswerSendsNoNotice()
+        Using relay As Relay.C_RelayStandIn = HostTests.f_relay(m_root)
+            M_DeskLauncher.s_runValidate()
+        End Using
+        Dim closing As New TcpListener(IPAddress.Loopback, 0)
+        closing.Start()
+        Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, "http://127.0.0.1:" & CType(closing.LocalEndpoint, IPEndPoint).Port)
+        GetType(M_DeskLauncher).GetMethod("m_NotifyServerClosing", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Nothing)
+        Assert.False(closing.Pending())
+        closing.Stop()
+    End Sub
+
     ' A module folder that has no settings file yet, in the folder the host loads from: its row is locked, as the relay's answer is missing.
     <Fact>
     Public Sub AModuleFolderWithoutSettingsIsLockedInTheDesktopControlCentre()
