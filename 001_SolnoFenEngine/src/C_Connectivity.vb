@@ -11,8 +11,10 @@ Friend NotInheritable Class C_Connectivity
         Return IO.Path.Combine(f_statePath(), "connectivity.json")
     End Function
 
+    ''' <summary>The state kept; before the first check has written the file (the first start), a new one.</summary>
     Friend Shared Function f_read() As C_ConnectivityState
-        Return If(f_parse(Of C_ConnectivityState)(LorlatoLib.f_read(f_file())), New C_ConnectivityState())
+        Dim text As String = LorlatoLib.f_read(f_file())
+        Return If(If(text Is Nothing, Nothing, f_parse(Of C_ConnectivityState)(text)), New C_ConnectivityState())
     End Function
 
     Friend Shared Sub f_recordCheck(online As Boolean)

@@ -106,6 +106,13 @@ Public Class RelayTests
         Assert.Empty(New C_CatalogClient(New C_Courier(m_pack)).f_list())
     End Sub
 
+    ' Before the first check has written connectivity.json (the first start): a new state, and nothing logged.
+    <Fact>
+    Public Sub TheFirstStartsConnectivityIsNewAndLogsNoError()
+        Assert.Null(C_Connectivity.f_read().LastOnline)
+        Assert.False(File.Exists(Path.Combine(LorlatoLib.f_tracePath(), "Trace.log")))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, Nothing)
     End Sub
