@@ -300,7 +300,8 @@ Namespace Host
             Logger.Log(E_Level.Info, $"[C_Host] Catalogue: {GetCatalog().Count} module(s).")
         End Sub
 
-        ' The bridge's desk, device module and UI services: the bridge issue lines these up.
+        ' No desk here: IsDeskAvailable answers False, so the bridge's offline hand-off to it (OpenDesk) is not taken and
+        ' the control centre opens in the CAD program; CreateDeviceModule makes no device module, PublishUiServices adds no service.
         Private Sub PublishUiServices(hostAssembly As Reflection.Assembly)
         End Sub
 
