@@ -1412,6 +1412,7 @@ Namespace Global.Inventor
         Public Property Faces As [Faces] = New Faces
         Public Property Geometry As Object
         Public Property GeometryType As Object
+        Public Property TangentiallyConnectedEdges As [EdgeCollection] = New EdgeCollection
     End Class
     Public Class EdgeCollection
         Inherits ObjectCollection
@@ -1488,14 +1489,18 @@ Namespace Global.Inventor
         Public Property Parent As Object
         Public Property PointOnFace As [Point]
         Public Property SurfaceType As [SurfaceTypeEnum]
+        Public Property TangentFaces As [Faces] = New Faces
         Public Property TangentiallyConnectedFaces As [Faces] = New Faces
+        ''' <summary>The type code that the slot tool takes a face by (SlotMidAxisWorker.CheckSelectedObj).</summary>
+        Public ReadOnly Property [Type] As ObjectTypeEnum = CType(67119408, ObjectTypeEnum)
     End Class
     Public Class FaceCollection
         Inherits ItemList
         Public Function Add(Optional a0 As Object = Nothing) As Object
-            Return Nothing
+            Return Store(a0)
         End Function
         Public Function Clear() As Object
+            Items.Clear()
             Return Nothing
         End Function
     End Class
@@ -2696,6 +2701,7 @@ Namespace Global.Inventor
     Public Class SelectSet
         Inherits ItemList
         Public Function Clear() As Object
+            Items.Clear()
             Return Nothing
         End Function
         Default Public Shadows ReadOnly Property Item(a0 As Object, Optional a1 As Object = Nothing) As Object
@@ -2704,7 +2710,7 @@ Namespace Global.Inventor
             End Get
         End Property
         Public Function [Select](Optional a0 As Object = Nothing) As Object
-            Return Nothing
+            Return Store(a0)
         End Function
         Public Function SelectMultiple(Optional a0 As Object = Nothing) As Object
             Return Nothing
