@@ -2,7 +2,8 @@
 ' C_Courier. It refuses every licence, sign-in, sync, heartbeat and trial request, in the signed and
 ' device-sealed envelope the engine reads (C_RelayResponse, C_TrialReply), and never grants. It serves
 ' the module catalogue built from the package files (*.zip) of a folder, and those files, their
-' manifests signed with a key pair made at start. Start: Relay <port> <folder> [public-key file].
+' manifests signed with a key pair made at start, and the icon file a manifest names (Icon) as the
+' item's IconUrl. Start: Relay <port> <folder> [public-key file].
 Imports System.IO
 Imports System.IO.Compression
 Imports System.Net
@@ -18,6 +19,7 @@ Public Class C_RelayStandIn
         Public Manifest As JsonObject
         Public FileName As String
         Public Sha256 As String
+        Public IconFile As String
         Public Function f_get(name As String) As String
             Return Manifest(name)?.ToString()
         End Function
@@ -67,6 +69,12 @@ Public Class C_RelayStandIn
             End Using
             Dim pkg As New C_Package With {.Manifest = man, .FileName = Path.GetFileName(zipPath), .Sha256 = mHex(ms.ToArray())}
             m_files(pkg.FileName) = ms.ToArray()
+            ' The package's icon is served beside it, under the package's name and its own.
+            Dim icon = pkg.f_get("Icon")
+            If icon IsNot Nothing Then
+                pkg.IconFile = Path.GetFileNameWithoutExtension(zipPath) & "-" & Path.GetFileName(icon)
+                m_files(pkg.IconFile) = mRead(src.GetEntry(icon))
+            End If
             m_packages.Add(pkg)
         End Using
     End Sub
@@ -120,6 +128,7 @@ Public Class C_RelayStandIn
                 {"ModuleId", grp.Key}, {"Title", If(latest.f_get("Title"), grp.Key)},
                 {"Description", latest.f_get("Description")}, {"Runtime", latest.f_get("Runtime")},
                 {"LatestRev", latest.f_get("Version")}, {"BuiltAt", latest.f_get("BuiltAt")},
+                {"IconUrl", If(latest.IconFile Is Nothing, Nothing, BaseUrl & "files/" & Uri.EscapeDataString(latest.IconFile))},
                 {"AvailableVersions", versions}})
         Next
         Return items

@@ -61,11 +61,13 @@ Public Class CatalogTests
     End Function
 
     <Fact>
-    Public Sub BothPackagesAreListedWithVersionDescriptionAndABlankIcon()
+    Public Sub BothPackagesAreListedWithVersionDescriptionAndIcon()
         s_catalog(Sub(frm, broker)
                       Assert.Equal({"ModA 1.2.0 ModA tools", "ModB 2.0.1 ModB tools"}, frm.CatalogGrid.Rows.Cast(Of DataGridViewRow)().
                           Select(Function(r) $"{r.Cells("ModuleId").Value} {r.Cells("Version").Value} {r.Cells("Description").Value}").OrderBy(Function(t) t))
-                      Assert.All(frm.CatalogGrid.Rows.Cast(Of DataGridViewRow)(), Sub(r) Assert.IsAssignableFrom(Of Drawing.Image)(r.Cells("Icons").Value))
+                      Assert.IsAssignableFrom(Of Drawing.Image)(f_row(frm, "ModA").Cells("Icons").Value)
+                      ' ModB's own icon, downloaded from the stand-in's IconUrl.
+                      BridgeUi.s_until(Function() TryCast(f_row(frm, "ModB").Cells("Icons").Value, Drawing.Bitmap)?.GetPixel(8, 8).ToArgb() = Drawing.Color.Red.ToArgb())
                   End Sub)
     End Sub
 

@@ -7,7 +7,8 @@ Imports SolnoFen.Global
 Imports Xunit
 
 ''' <summary>
-''' One relay stand-in on a free loopback port, serving a folder of two module packages.
+''' One relay stand-in on a free loopback port, serving a folder of two module packages; ModB's carries
+''' its icon, red inside a white edge.
 ''' </summary>
 Public Class RelayFixture
     Implements IDisposable
@@ -18,15 +19,23 @@ Public Class RelayFixture
     Public Sub New()
         Directory.CreateDirectory(Root)
         mPackage(Path.Combine(Root, "ModA-1.2.0.zip"), "ModA", "1.2.0")
-        mPackage(Path.Combine(Root, "ModB-2.0.1.zip"), "ModB", "2.0.1")
+        mPackage(Path.Combine(Root, "ModB-2.0.1.zip"), "ModB", "2.0.1", "icon.png")
         Relay = New Relay.C_RelayStandIn(f_freePort(), Root)
     End Sub
 
-    Private Shared Sub mPackage(zipPath As String, moduleId As String, version As String)
+    Private Shared Sub mPackage(zipPath As String, moduleId As String, version As String, Optional icon As String = Nothing)
         Using zip = ZipFile.Open(zipPath, ZipArchiveMode.Create)
             Using w As New StreamWriter(zip.CreateEntry("_manifest.id").Open())
-                w.Write($"{{""ModuleId"":""{moduleId}"",""Runtime"":""net48"",""Version"":""{version}"",""Description"":""{moduleId} tools""}}")
+                w.Write($"{{""ModuleId"":""{moduleId}"",""Runtime"":""net48"",""Version"":""{version}"",""Description"":""{moduleId} tools""{If(icon Is Nothing, "", $",""Icon"":""{icon}""")}}}")
             End Using
+            If icon IsNot Nothing Then
+                Using bmp As New Drawing.Bitmap(16, 16), g = Drawing.Graphics.FromImage(bmp), ms As New MemoryStream(), s = zip.CreateEntry(icon).Open()
+                    g.Clear(Drawing.Color.White)
+                    g.FillRectangle(Drawing.Brushes.Red, 4, 4, 8, 8)
+                    bmp.Save(ms, Drawing.Imaging.ImageFormat.Png)
+                    ms.WriteTo(s)
+                End Using
+            End If
             Using w As New StreamWriter(zip.CreateEntry(moduleId & ".txt").Open())
                 w.Write(moduleId)
             End Using
