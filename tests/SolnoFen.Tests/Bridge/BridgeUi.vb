@@ -47,6 +47,19 @@ Friend Module BridgeUi
         Return frm
     End Function
 
+    ''' <summary>The body on the broker of a host activated as the CAD program does; then the host is deactivated.</summary>
+    Friend Sub s_onHost(body As Action(Of I_Broker))
+        Dim host As New SolnoFen.Host.C_Host()
+        host.Activate(New Inventor.ApplicationAddInSite With {.Application = New Inventor.Application()}, True)
+        Try
+            body(CType(GetType(SolnoFen.Host.C_Host).GetField("_broker", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(host), I_Broker))
+        Finally
+            host.Deactivate()
+            ' The hot loader keeps the first broker it is given for the process: the host's must not outlive the test.
+            GetType(SolnoFen.Common.M_HotLoader).GetField("m_broker", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        End Try
+    End Sub
+
     Friend Function f_row(frm As MainForm, moduleId As String) As MainForm.ModuleRow
         Return frm.moduleGrid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CType(r.DataBoundItem, MainForm.ModuleRow)).Single(Function(m) m.ModuleId = moduleId)
     End Function

@@ -4,7 +4,6 @@ Imports System.Windows.Forms
 Imports SolnoFen.Common
 Imports SolnoFen.Engine
 Imports SolnoFen.Global
-Imports SolnoFen.Host
 Imports Xunit
 
 ''' <summary>The module catalogue on the broker of an activated host, which reaches the relay stand-in's two packages.</summary>
@@ -18,20 +17,12 @@ Public Class CatalogTests
 
     ''' <summary>The catalogue shown once it has listed the packages; then the host is deactivated.</summary>
     Private Shared Sub s_catalog(body As Action(Of CatalogForm, I_Broker), Optional listed As String = "2 modules")
-        BridgeUi.s_run(Sub()
-                           Dim host As New C_Host()
-                           host.Activate(New Inventor.ApplicationAddInSite With {.Application = New Inventor.Application()}, True)
-                           Try
-                               Dim broker = CType(GetType(C_Host).GetField("_broker", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(host), I_Broker)
-                               Dim frm As New CatalogForm(broker)
-                               frm.Show()
-                               BridgeUi.s_until(Function() frm.StatusLabel.Text = listed)
-                               body(frm, broker)
-                           Finally
-                               host.Deactivate()
-                               GetType(M_HotLoader).GetField("m_broker", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
-                           End Try
-                       End Sub)
+        BridgeUi.s_run(Sub() BridgeUi.s_onHost(Sub(broker)
+                                                   Dim frm As New CatalogForm(broker)
+                                                   frm.Show()
+                                                   BridgeUi.s_until(Function() frm.StatusLabel.Text = listed)
+                                                   body(frm, broker)
+                                               End Sub))
     End Sub
 
     ''' <summary>Clicks the install button; the text of the report that follows, once the list is loaded again.</summary>

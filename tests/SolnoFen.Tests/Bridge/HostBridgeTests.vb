@@ -53,15 +53,10 @@ Public Class HostBridgeTests
     Public Sub TheControlCentresDeferredChecksRunTheHostsOfflineWarning()
         BridgeUi.s_run(Sub()
                            LorlatoLib.f_write(Path.Combine(LorlatoLib.f_statePath(), "connectivity.json"), LorlatoLib.f_json(New SolnoFen.Engine.C_ConnectivityState With {.LastOnline = Date.UtcNow.AddDays(-5)}))
-                           Dim host As New SolnoFen.Host.C_Host()
-                           host.Activate(New Inventor.ApplicationAddInSite With {.Application = New Inventor.Application()}, True)
-                           Try
-                               BridgeUi.f_open(CType(GetType(SolnoFen.Host.C_Host).GetField("_broker", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(host), I_Broker))
-                               BridgeUi.s_until(Function() File.ReadAllText(Path.Combine(LorlatoLib.f_tracePath(), "Trace.log")).Contains(Global.StringTable.GetString(-1473263232)))
-                           Finally
-                               host.Deactivate()
-                               GetType(M_HotLoader).GetField("m_broker", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
-                           End Try
+                           BridgeUi.s_onHost(Sub(broker)
+                                                 BridgeUi.f_open(broker)
+                                                 BridgeUi.s_until(Function() File.ReadAllText(Path.Combine(LorlatoLib.f_tracePath(), "Trace.log")).Contains(Global.StringTable.GetString(-1473263232)))
+                                             End Sub)
                        End Sub)
     End Sub
 
