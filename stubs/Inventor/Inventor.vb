@@ -3334,6 +3334,7 @@ Namespace Global.Inventor
         End Function
     End Class
     Public Class WorkAxis
+        Public Property Name As String
         Public Property Visible As Boolean
     End Class
     Public Enum WorkAxisDefinitionEnum

@@ -30,32 +30,37 @@ Public Class HotLoaderTests
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HotModule.dll"), dll)
         Dim broker As New C_Broker()
         M_HotLoader.s_init(broker)
-        Dim reason As String = Nothing
+        Try
+            Dim reason As String = Nothing
 
-        broker.Publish(ae.ed(-509941432), New Func(Of String, String, String)(Function(dir, file) "refused"), Nothing)
-        Assert.Null(M_HotLoader.f_load(dll, True, reason))
-        Assert.NotEmpty(reason)
-        Assert.Null(AppDomain.CurrentDomain.GetData("HotModule"))
+            broker.Publish(ae.ed(-509941432), New Func(Of String, String, String)(Function(dir, file) "refused"), Nothing)
+            Assert.Null(M_HotLoader.f_load(dll, True, reason))
+            Assert.NotEmpty(reason)
+            Assert.Null(AppDomain.CurrentDomain.GetData("HotModule"))
 
-        broker.Publish(ae.ed(-509941432), New Func(Of String, String, String)(Function(dir, file) String.Empty), Nothing)
-        Dim session As C_HotSession = M_HotLoader.f_load(dll, True, reason)
-        Assert.Equal("Attach Launch " & E_Access.Full.ToString(), AppDomain.CurrentDomain.GetData("HotModule"))
-        Assert.Equal({session}, M_HotLoader.f_sessions())
+            broker.Publish(ae.ed(-509941432), New Func(Of String, String, String)(Function(dir, file) String.Empty), Nothing)
+            Dim session As C_HotSession = M_HotLoader.f_load(dll, True, reason)
+            Assert.Equal("Attach Launch " & E_Access.Full.ToString(), AppDomain.CurrentDomain.GetData("HotModule"))
+            Assert.Equal({session}, M_HotLoader.f_sessions())
 
-        ' The module's button, placed on a ribbon panel under the session's client id.
-        QuaneRia.g_inventorApplication = New Inventor.Application()
-        Dim definitions As Inventor.ControlDefinitions = QuaneRia.g_inventorApplication.CommandManager.ControlDefinitions
-        Dim button As Inventor.ButtonDefinition = definitions.AddButtonDefinition("Run", "HotModule:Run", Nothing, session.ClientId)
-        Dim ribbon As Inventor.Ribbon = QuaneRia.g_inventorApplication.UserInterfaceManager.Ribbons.Store(New Inventor.Ribbon())
-        ribbon.RibbonTabs.Add("Hot", "HotTab").RibbonPanels.Add("Hot", "HotPanel").CommandControls.AddButton(button)
+            ' The module's button, placed on a ribbon panel under the session's client id.
+            QuaneRia.g_inventorApplication = New Inventor.Application()
+            Dim definitions As Inventor.ControlDefinitions = QuaneRia.g_inventorApplication.CommandManager.ControlDefinitions
+            Dim button As Inventor.ButtonDefinition = definitions.AddButtonDefinition("Run", "HotModule:Run", Nothing, session.ClientId)
+            Dim ribbon As Inventor.Ribbon = QuaneRia.g_inventorApplication.UserInterfaceManager.Ribbons.Store(New Inventor.Ribbon())
+            ribbon.RibbonTabs.Add("Hot", "HotTab").RibbonPanels.Add("Hot", "HotPanel").CommandControls.AddButton(button)
 
-        Dim shadow As String = Nothing
-        Assert.True(M_HotLoader.f_unload(session, reason, shadow))
-        Assert.EndsWith(" Retire", CStr(AppDomain.CurrentDomain.GetData("HotModule")))
-        Assert.Empty(M_HotLoader.f_sessions())
-        Assert.Equal(0, definitions.Count)
-        Assert.True(M_HotLoader.f_probeRelease(shadow))
-        Assert.False(File.Exists(shadow))
+            Dim shadow As String = Nothing
+            Assert.True(M_HotLoader.f_unload(session, reason, shadow))
+            Assert.EndsWith(" Retire", CStr(AppDomain.CurrentDomain.GetData("HotModule")))
+            Assert.Empty(M_HotLoader.f_sessions())
+            Assert.Equal(0, definitions.Count)
+            Assert.True(M_HotLoader.f_probeRelease(shadow))
+            Assert.False(File.Exists(shadow))
+        Finally
+            ' The loader keeps the first broker it is given for the process: this test's must not outlive it.
+            GetType(M_HotLoader).GetField("m_broker", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        End Try
     End Sub
 
 End Class

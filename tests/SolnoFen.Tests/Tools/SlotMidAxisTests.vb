@@ -25,6 +25,7 @@ Public Class SlotMidAxisTests
         Assert.True(GuiFactory.f_AI_Slot_CreateMidAxis())
 
         Assert.Equal({"DI_WP_Slot1", "DI_WP_Slot1"}, cdef.WorkPoints.Cast(Of WorkPoint)().Select(Function(w) w.Name))
+        Assert.Equal({"DI_WA_Slot1"}, cdef.WorkAxes.Cast(Of WorkAxis)().Select(Function(w) w.Name))
     End Sub
 
 End Class
