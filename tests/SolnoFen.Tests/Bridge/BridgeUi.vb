@@ -55,8 +55,7 @@ Friend Module BridgeUi
             body(CType(GetType(SolnoFen.Host.C_Host).GetField("_broker", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(host), I_Broker))
         Finally
             host.Deactivate()
-            ' The hot loader keeps the first broker it is given for the process: the host's must not outlive the test.
-            GetType(SolnoFen.Common.M_HotLoader).GetField("m_broker", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+            HotLoaderTests.s_forgetBroker()
         End Try
     End Sub
 

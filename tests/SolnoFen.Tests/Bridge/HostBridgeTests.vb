@@ -40,8 +40,7 @@ Public Class HostBridgeTests
                                frm.Close()
                            Finally
                                host.Deactivate()
-                               ' The hot loader keeps the first broker it is given for the process: the host's must not outlive the test.
-                               GetType(M_HotLoader).GetField("m_broker", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+                               HotLoaderTests.s_forgetBroker()
                            End Try
                            ' Retiring takes the button and its panel off the tab they were made on.
                            Assert.Equal(0, bridgePanels())

@@ -58,9 +58,13 @@ Public Class HotLoaderTests
             Assert.True(M_HotLoader.f_probeRelease(shadow))
             Assert.False(File.Exists(shadow))
         Finally
-            ' The loader keeps the first broker it is given for the process: this test's must not outlive it.
-            GetType(M_HotLoader).GetField("m_broker", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+            HotLoaderTests.s_forgetBroker()
         End Try
+    End Sub
+
+    ''' <summary>The loader keeps the first broker it is given for the process: a test's, or a test host's, must not outlive the test.</summary>
+    Friend Shared Sub s_forgetBroker()
+        GetType(M_HotLoader).GetField("m_broker", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
     End Sub
 
 End Class

@@ -72,8 +72,7 @@ Public Class HostTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         m_relay.Dispose()
-        ' The hot loader keeps the first broker it is given for the process: the host's must not outlive the test.
-        GetType(SolnoFen.Common.M_HotLoader).GetField("m_broker", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        HotLoaderTests.s_forgetBroker()
         Environment.SetEnvironmentVariable(C_Courier.Relay_Setting, Nothing)
     End Sub
 

@@ -41,8 +41,7 @@ Public Class ShimTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(m_hostRoot, True)
-        ' The hot loader keeps the first broker it is given for the process: the host's must not outlive the test.
-        GetType(SolnoFen.Common.M_HotLoader).GetField("m_broker", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
+        HotLoaderTests.s_forgetBroker()
     End Sub
 
 End Class
