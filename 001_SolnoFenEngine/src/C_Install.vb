@@ -283,6 +283,7 @@ Friend Class C_Install
             End If
             f_folder(installRoot)
 
+            Try
             For Each mf In manifest.Files
                 Dim installPath As String
                 ' Files with a Dest land under the app data root, not under installRoot. The
@@ -311,8 +312,8 @@ Friend Class C_Install
                 ' rename ke .pending.<utc> biar runner masih bisa load file lama.
                 If IO.File.Exists(installPath) Then
                     ' The order is delete, then rename to .pending.<tag>, then throw. A throw ends
-                    ' the loop through the outer Catch, and files moved earlier stay at their
-                    ' targets.
+                    ' the loop, the version folder is removed, and files moved earlier to Dest
+                    ' targets stay there.
                     Try
                         IO.File.Delete(installPath)
                     Catch ioEx As IO.IOException
@@ -337,6 +338,13 @@ Friend Class C_Install
                 ' Pindahin file dari staging ke final location.
                 IO.File.Move(stagingPath, installPath)
             Next
+            Catch
+                Try
+                    IO.Directory.Delete(installRoot, True)
+                Catch
+                End Try
+                Throw
+            End Try
 
             ' Tulis manifest (id + sig) ke install root.
             Try
