@@ -23,6 +23,7 @@ Namespace Global.SolnoFen.Global
         ''' process.
         ''' </summary>
         Private traceRetentionChecked As Boolean = False
+        <ThreadStatic> Private inLog As Boolean
 
         ''' <summary> Hashes a name to a 4-char uppercase hex prefix, so folder/file names in shared traces don't reveal the naming scheme. </summary>
         Friend Function f_hashName(ByVal s As String) As String
@@ -33,7 +34,9 @@ Namespace Global.SolnoFen.Global
                 ' Two bytes of the digest give "XX-XX", and removing the dash leaves 4 uppercase
                 ' hex characters. With only 65,536 possible values, different names can map to the
                 ' same prefix.
-                Return BitConverter.ToString(SHA256.Create().ComputeHash(d), 0, 2).Replace("-", String.Empty)
+                Using h As SHA256 = SHA256.Create()
+                    Return BitConverter.ToString(h.ComputeHash(d), 0, 2).Replace("-", String.Empty)
+                End Using
             Catch
                 Return s
             End Try
@@ -48,7 +51,7 @@ Namespace Global.SolnoFen.Global
                 Dim ex As Match = trace_extractor.Match(d)
                 If Not ex.Success Then Return d
                 Dim modName As String = ex.Groups(1).Value
-                Dim libName As String = ex.Groups(3).Value
+                Dim libName As String = ex.Groups("lib").Value
                 Dim hashed As String
                 If f_empty(libName) Then
                     hashed = $"{f_hashName(modName)}:"
@@ -69,6 +72,8 @@ Namespace Global.SolnoFen.Global
 
         ''' <summary> Logs a timestamped entry to the trace file in the Logs folder. </summary>
         Friend Sub s_log(ByVal level As E_Level, ByVal msg As String)
+            If inLog Then Exit Sub
+            inLog = True
             Try
                 Dim loggedMsg As String = f_hashTraceEntry(msg)
                 Dim file_path As String = f_tracePath() & "Trace.log"
@@ -84,6 +89,8 @@ Namespace Global.SolnoFen.Global
                 File.AppendAllText(file_path, line, Encoding.UTF8)
             Catch
                 ' logging must never throw
+            Finally
+                inLog = False
             End Try
         End Sub
 
@@ -152,7 +159,9 @@ Namespace Global.SolnoFen.Global
         Friend Function f_hash(ByVal text As String) As String
             Try
                 Dim b As Byte() = Encoding.UTF8.GetBytes(text)
-                Return f_hex(SHA256.Create().ComputeHash(b))
+                Using h As SHA256 = SHA256.Create()
+                    Return f_hex(h.ComputeHash(b))
+                End Using
             Catch ex As Exception
                 s_log(E_Level.Error, $"Hash: {ex.Message}")
                 Return Nothing
@@ -160,7 +169,9 @@ Namespace Global.SolnoFen.Global
         End Function
         Friend Function f_hash(ByVal data As Byte()) As String
             Try
-                Return f_hex(SHA256.Create().ComputeHash(data))
+                Using h As SHA256 = SHA256.Create()
+                    Return f_hex(h.ComputeHash(data))
+                End Using
             Catch ex As Exception
                 s_log(E_Level.Error, $"Hash(Bytes): {ex.Message}")
                 Return Nothing
@@ -172,7 +183,9 @@ Namespace Global.SolnoFen.Global
             Try
                 Dim kb As Byte() = Encoding.UTF8.GetBytes(key)
                 Dim data As Byte() = Encoding.UTF8.GetBytes(text)
-                Return f_hex(New HMACSHA256(kb).ComputeHash(data))
+                Using h As New HMACSHA256(kb)
+                    Return f_hex(h.ComputeHash(data))
+                End Using
             Catch ex As Exception
                 s_log(E_Level.Error, $"Hmac: {ex.Message}")
                 Return Nothing
