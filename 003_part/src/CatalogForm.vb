@@ -16,6 +16,7 @@ Partial Friend NotInheritable Class CatalogForm
   ''' Thumbnail_Placeholder then stays Nothing and callers must accept Nothing.
   ''' </summary>
   Private Shared Placeholder_Attempted As Boolean
+  Private Shared ReadOnly Placeholder_Lock As New Object()
   ''' <summary>
   ''' Shared by every instance and written from background download tasks, hence the concurrent
   ''' dictionary. Keys are icon URLs compared case-insensitively. This class only adds entries, so a
@@ -921,6 +922,7 @@ Partial Friend NotInheritable Class CatalogForm
   'Charge le placeholder la première fois seulement.
   '
   Private Shared Function Get_Placeholder() As Image
+    SyncLock Placeholder_Lock
     If Placeholder_Attempted Then Return Thumbnail_Placeholder
 
     Placeholder_Attempted = True
@@ -963,6 +965,7 @@ Partial Friend NotInheritable Class CatalogForm
     End Try
 
     Return Thumbnail_Placeholder
+    End SyncLock
   End Function
 
   'Applique l'icône à la première ligne du module.
@@ -1090,6 +1093,7 @@ Partial Friend NotInheritable Class CatalogForm
                  Try
                    install_Result = install_Handler.Invoke(Selected_Module_CatalogItem)
                  Catch ex As Exception
+                   install_Result = ex.GetType().Name & ": " & ex.Message
                    Call FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format("", ex.Message))
                  End Try
 
@@ -1295,6 +1299,7 @@ Partial Friend NotInheritable Class CatalogForm
                    Try
                      install_Result = install_Handler.Invoke(Row_CatalogItem)
                    Catch ex As Exception
+                     install_Result = ex.GetType().Name & ": " & ex.Message
                      Call FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format("", Row_To_Install.ModuleId, ex.Message))
                    End Try
 
