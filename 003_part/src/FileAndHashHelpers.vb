@@ -14,6 +14,10 @@ Friend Module FileAndHashHelpers
     ' See <see cref="PurgeOldLogs"/> for the sweep.
     Private purgeDone As Boolean = False
 
+    ' Set while the current thread is writing a log line, so helpers called from
+    ' <see cref="WriteLogEntry"/> do not write a nested line.
+    <ThreadStatic> Private isLogging As Boolean
+
     ' Synchronizes access to <see cref="directoryCache"/> below.
     Private ReadOnly cacheLock As New Object()
     ' Caches resolved folders so repeated lookups do not rescan the file system.
@@ -39,8 +43,10 @@ Friend Module FileAndHashHelpers
             Dim bytes = Text.Encoding.UTF8.GetBytes(value)
             ' Only 2 of the 32 digest bytes are kept, which allows 65,536 distinct tokens.
             ' Different identifiers can therefore share a token, so tokens are not unique keys.
-            Return BitConverter.ToString(Security.Cryptography.SHA256.Create().ComputeHash(bytes), 0, 2).
-                Replace(StringTable.tt(1110128338), String.Empty)
+            Using sha = Security.Cryptography.SHA256.Create()
+                Return BitConverter.ToString(sha.ComputeHash(bytes), 0, 2).
+                    Replace(StringTable.tt(1110128338), String.Empty)
+            End Using
         Catch
             Return value
         End Try
@@ -76,6 +82,8 @@ Friend Module FileAndHashHelpers
     ''' <param name="level">The level to stamp on the line.</param>
     ''' <param name="message">The free-form message body.</param>
     Friend Sub WriteLogEntry(ByVal level As SolnoFen.[Global].E_Level, ByVal message As String)
+        If isLogging Then Return
+        isLogging = True
         Try
             Dim maskedMessage As String = MaskIdentifier(message), logPath As String = GetConfigDirectory() & StringTable.tt(1110128365), stamp As String = DateTime.UtcNow.ToString(StringTable.tt(1110128285)),
             line As String = String.Format(StringTable.tt(1110128263), stamp, level, maskedMessage, System.Environment.NewLine)
@@ -84,6 +92,8 @@ Friend Module FileAndHashHelpers
             System.IO.File.AppendAllText(logPath, line, System.Text.Encoding.UTF8)
         Catch
             ' Silent on purpose - must not recurse back into logging.
+        Finally
+            isLogging = False
         End Try
     End Sub
 
@@ -144,8 +154,10 @@ Friend Module FileAndHashHelpers
     ' 64-char lowercase hex SHA-256 digest of a UTF-8 string.
     Friend Function ComputeSha256Hex(value As String) As String
         Try
-            Return ToLowerHex(Security.Cryptography.SHA256.Create().
-                ComputeHash(System.Text.Encoding.UTF8.GetBytes(value)))
+            Using sha = Security.Cryptography.SHA256.Create()
+                Return ToLowerHex(sha.
+                    ComputeHash(System.Text.Encoding.UTF8.GetBytes(value)))
+            End Using
         Catch ex As Exception
             ' A Nothing input reaches this catch through GetBytes, so it yields Nothing with an
             ' error line rather than a digest.
@@ -157,8 +169,10 @@ Friend Module FileAndHashHelpers
     ' 64-char lowercase hex SHA-256 digest of a raw byte array.
     Friend Function ComputeSha256HexFromBytes(data As Byte()) As String
         Try
-            Return ToLowerHex(Security.Cryptography.SHA256.Create().
-                ComputeHash(data))
+            Using sha = Security.Cryptography.SHA256.Create()
+                Return ToLowerHex(sha.
+                    ComputeHash(data))
+            End Using
         Catch ex As Exception
             WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110128077), ex.Message))
             Return Nothing
@@ -170,8 +184,10 @@ Friend Module FileAndHashHelpers
         Try
             ' Key and message may be any length. HMAC hashes a key longer than the 64-byte SHA-256
             ' block before use, so that key gives the same result as its digest.
-            Return ToLowerHex(New System.Security.Cryptography.HMACSHA256(System.Text.Encoding.UTF8.GetBytes(key)).
-                ComputeHash(System.Text.Encoding.UTF8.GetBytes(message)))
+            Using hmac As New System.Security.Cryptography.HMACSHA256(System.Text.Encoding.UTF8.GetBytes(key))
+                Return ToLowerHex(hmac.
+                    ComputeHash(System.Text.Encoding.UTF8.GetBytes(message)))
+            End Using
         Catch ex As Exception
             WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110128118), ex.Message))
             Return Nothing
