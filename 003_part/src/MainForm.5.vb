@@ -54,9 +54,9 @@ Partial Friend NotInheritable Class MainForm
 				End If
 
 				Dim versionFolders As List(Of String) = System.IO.Directory.GetDirectories(buildFolder).ToList()
-				' Descending ordinal order of folder names, compared character by character rather
-				' than numerically.
-				versionFolders.Sort(Function(x, y) [String].Compare(System.IO.Path.GetFileName(y), System.IO.Path.GetFileName(x), StringComparison.Ordinal))
+				' Descending order of folder names; runs of digits compare by number, so "v10" sorts
+				' ahead of "v9".
+				versionFolders = versionFolders.OrderByDescending(Function(x) System.Text.RegularExpressions.Regex.Replace(System.IO.Path.GetFileName(x), "\d+", Function(m) m.Value.PadLeft(10, "0"c)), StringComparer.Ordinal).ToList()
 
 				For Each versionFolder As String In versionFolders
 					Dim versionDll As String = System.IO.Path.Combine(versionFolder, Project & ".dll")
@@ -131,7 +131,7 @@ Partial Friend NotInheritable Class MainForm
 				End If
 
 				Dim versionFolders As List(Of String) = System.IO.Directory.GetDirectories(buildFolder).ToList()
-				versionFolders.Sort(Function(x, y) [String].Compare(System.IO.Path.GetFileName(y), System.IO.Path.GetFileName(x), StringComparison.Ordinal))
+				versionFolders = versionFolders.OrderByDescending(Function(x) System.Text.RegularExpressions.Regex.Replace(System.IO.Path.GetFileName(x), "\d+", Function(m) m.Value.PadLeft(10, "0"c)), StringComparer.Ordinal).ToList()
 
 				For Each versionFolder As String In versionFolders
 					Dim versionDll As String = System.IO.Path.Combine(versionFolder, Project & ".dll")
@@ -212,12 +212,15 @@ Partial Friend NotInheritable Class MainForm
 				' needs at least 62 of them before it is made transparent.
 				Dim edgePixelCount As Integer = (imageWidth + imageHeight) * 2 - 4
 				If dominantColor.Value * 2 >= edgePixelCount Then
-					' The key is a full ARGB value; rebuilding from red, green and blue alone
-					' gives an opaque colour to match.
+					' The key is a full ARGB value; only an opaque border colour is keyed out,
+					' since a border that already has transparency needs nothing more.
+					Dim alpha As Integer = (dominantColor.Key >> 24) And 255
 					Dim red As Integer = (dominantColor.Key >> 16) And 255
 					Dim green As Integer = (dominantColor.Key >> 8) And 255
 					Dim blue As Integer = dominantColor.Key And 255
-					result.MakeTransparent(Color.FromArgb(red, green, blue))
+					If alpha = 255 Then
+						result.MakeTransparent(Color.FromArgb(red, green, blue))
+					End If
 				End If
 			End If
 
@@ -498,7 +501,7 @@ Partial Friend NotInheritable Class MainForm
 
 		Dim normalized As String = branchText
 		If normalized.StartsWith("origin/", StringComparison.OrdinalIgnoreCase) Then
-			normalized = normalized.Substring(9)
+			normalized = normalized.Substring(7)
 		End If
 
 		Dim branchToken As String = normalized.ToLowerInvariant()
