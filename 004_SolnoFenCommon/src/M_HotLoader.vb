@@ -11,6 +11,8 @@ Friend Module M_HotLoader
     Private ReadOnly m_sessions As New List(Of C_HotSession)()
     Private ReadOnly m_sessionsLock As New Object()
 
+    Private ReadOnly m_resolveDirs As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+
     ''' <summary>
     ''' Simple names are compared case-insensitively, matching the lookup in
     ''' C_DebugLoadContext.Load.
@@ -161,7 +163,11 @@ Friend Module M_HotLoader
                     ' The release path uses the default context, which cannot be unloaded, so
                     ' Context stays Nothing. This handler only runs when default probing fails,
                     ' and it then looks in the plug-in's own folder.
-                    AddHandler AssemblyLoadContext.Default.Resolving, Function(loadCtx, name) f_resolveFromDirectory(loadCtx, name, probeDir)
+                    SyncLock m_resolveDirs
+                        If m_resolveDirs.Add(probeDir) Then
+                            AddHandler AssemblyLoadContext.Default.Resolving, Function(loadCtx, name) f_resolveFromDirectory(loadCtx, name, probeDir)
+                        End If
+                    End SyncLock
                     asm = Assembly.LoadFrom(dllPath)
 
                 Catch ex As Exception
