@@ -222,6 +222,8 @@ Public Class fPropertyComposer
         'compose the template
         Me.p_ComposeTemplate()
 
+        Return Me._SelectedTemplateSegments
+
     End Function
 
     Private Function p_PropertyComposer_SetRtbTemplate(oC_RichTextBox_ResolvedTemplateSegment As List(Of GF.C_RichTextBox_ResolvedTemplateSegment)) As Boolean
@@ -404,9 +406,10 @@ Public Class fPropertyComposer
     ''' <remarks></remarks>
     Private Sub btnAddCustom_Click(sender As Object, e As EventArgs) Handles btnAddCustom.Click
 
-        ' oAllProperties must already exist from a previous load. The custom entry is created
+        ' oAllProperties is created here if no load filled it. The custom entry is created
         ' under the current template type name.
         Dim oEnumType As GF.Enum_PropertySource = Me.p_GetPropertySetType
+        If Me.oAllProperties Is Nothing Then Me.oAllProperties = New List(Of Object)
 
         'is Iproperty
         If oEnumType = GF.Enum_PropertySource.iProperty Then
@@ -734,6 +737,8 @@ Public Class fPropertyComposer
                 ' The pick uses a leaf-occurrence filter, so it is offered only when the active
                 ' document is an assembly.
                 Me.btnSelOpendDocs.Enabled = True
+            Else
+                Me.btnSelOpendDocs.Enabled = False
             End If
 
             ' In this mode the template type follows the chosen open document, not the user.
