@@ -594,8 +594,16 @@ Friend Class BNodeRearrangeWorker
                 Dim i As Integer
                 Dim oLastChildNode = GuiFactory.f_AI_Browser_LastChildNode(GuiFactory.f_AI_Browser_FolderNode(oNewFL))
 
+                ' An empty folder first takes the first node, which then serves as its last child.
+                Dim oLowIndex As Integer = 1
+                If (oLastChildNode Is Nothing) Then
+                    oNewFL.Add(CType(nodes(1), BrowserNode))
+                    oLastChildNode = CType(nodes(1), BrowserNode)
+                    oLowIndex = 2
+                End If
+
                 ' Nodes are taken from last to first, each placed against the folder's last child.
-                For i = nodes.Count To 1 Step -1
+                For i = nodes.Count To oLowIndex Step -1
                     GuiFactory.S_App_UserInterfaceManager_DoEvents()
                     Try
                         oSPBN = CType(nodes(i), BrowserNode)
