@@ -54,6 +54,7 @@ Friend Class C_AutoDim
             If Not f_TDView_DrawingCurves(oTDrawView, oFiltered_DCurves_List, oDCurves_List, oFiltered_Holes_DCurves_List, oSkipHidden) Then Return Nothing
             oGeoIntentList = f_DimSets_CreateGeoIntent_internal(oTShitSheet, oFiltered_DCurves_List, oDCurves_List, oFiltered_Holes_DCurves_List)
         Else
+            m_ListOf_ViewCurves = f_Sheet_VIEW_DrawCurves(oTDrawView)
             oGeoIntentList = f_DimSets_CreateGeoIntent_internal(oTShitSheet, Nothing, oSelectedDrawingCurves, Nothing)
         End If
 
@@ -654,10 +655,10 @@ Friend Class C_AutoDim
 
         Dim oSorted_IntentList As New List(Of GeometryIntent)
 
-        ' Sides 1 and 4 order by Y, ascending in modes 1 and 2. Sides 2 and 3 order by X,
+        ' Sides 1 and 4 order by Y, ascending in modes 1 and 3. Sides 2 and 3 order by X,
         ' ascending in modes 1 and 3. All other cases sort descending.
         If oISide = 1 Or oISide = 4 Then
-            If iSideMode = 1 Or iSideMode = 2 Then
+            If iSideMode = 1 Or iSideMode = 3 Then
                 oSorted_IntentList = oBaseGeoIntentList_temp.OrderBy(Function(oGeoIntent) oGeoIntent.PointOnSheet.Y).ToList
             Else
                 oSorted_IntentList = oBaseGeoIntentList_temp.OrderByDescending(Function(oGeoIntent) oGeoIntent.PointOnSheet.Y).ToList
@@ -867,8 +868,8 @@ Friend Class C_AutoDim
             oPointCurves.Remove(oCurve)
         Next
 
-        ' With no curve at the point, the Item(0) read below throws, and the caller's catch ends
-        ' that pass.
+        ' With no curve at the point, it is not a dimension point.
+        If oPointCurves.Count < 1 Then Return False
         If oPointCurves.Count > 2 Or oPointCurves.Count = 1 Then Return True
 
         ' oFirstCurve is the intent's own curve when it is at index 0.
@@ -1259,7 +1260,7 @@ Friend Class C_AutoDim
             oChain_List.Add(oNextCurve)
             Return f_Sheet_DrawCurves_Chain_Select(oTShitSheet, oChain_List)
         Else
-            oNextCurve = oFoundCurves.OrderBy(Function(s) s.Evaluator2D.RangeBox.MaxPoint).ToList.Item(0)
+            oNextCurve = oFoundCurves.OrderBy(Function(s) s.Evaluator2D.RangeBox.MaxPoint.X).ThenBy(Function(s) s.Evaluator2D.RangeBox.MaxPoint.Y).ToList.Item(0)
             m_SelectSet.Select(oNextCurve.Segments.Item(1))
             oChain_List.Add(oNextCurve)
             Return f_Sheet_DrawCurves_Chain_Select(oTShitSheet, oChain_List)
@@ -1288,7 +1289,7 @@ Friend Class C_AutoDim
 
     Private Function f_Sheet_FindCurveSegments(oTShitSheet As Sheet, oPoint2d As Point2d, oMaxTolerance As Double) As ObjectsEnumerator
 
-        Dim iTolerance As Integer = 0
+        Dim iTolerance As Double = 0
 
         While True
             Dim oFoundObjects As ObjectsEnumerator = f_Sheet_FindUsingPoint(oTShitSheet, oPoint2d, iTolerance)
@@ -1296,8 +1297,8 @@ Friend Class C_AutoDim
                 If TypeOf oObj Is DrawingCurveSegment Then Return oFoundObjects
             Next
 
-            If iTolerance = oMaxTolerance Then Return oFoundObjects
-            iTolerance += 1
+            If iTolerance >= oMaxTolerance Then Return oFoundObjects
+            iTolerance = System.Math.Min(iTolerance + 1, oMaxTolerance)
         End While
 
         Return Nothing
