@@ -39,7 +39,10 @@ Friend NotInheritable Class C_ModuleLanguage
                                   ' The code carried by the event is ignored, and the language
                                   ' is resolved again through the global, Inventor and
                                   ' last-used order.
-                                  s_applyActiveLanguage()
+                                  Try
+                                      s_applyActiveLanguage()
+                                  Catch
+                                  End Try
                                   ' An exception from the ribbon refresh is swallowed so it
                                   ' does not escape the change handler.
                                   Try
@@ -103,6 +106,7 @@ Friend NotInheritable Class C_ModuleLanguage
 
 
         Catch
+            Throw
         End Try
 
     End Sub
