@@ -173,7 +173,7 @@ Friend Class EnvironmentMaintenance
       If Not File.Exists(Path.Combine(subDirectory, VersionInfoFileName)) Then Continue For
 
       Dim filePath As String = Path.Combine(subDirectory, fileName)
-      If File.Exists(filePath) Then fileInfos.Add(New FileInfo(filePath))
+      If File.Exists(filePath) AndAlso (Not fileName.EndsWith(C_AddIn_GUID.Ribbon_PlugIn_Project_VendorName, StringComparison.OrdinalIgnoreCase) OrElse DirectoryContainsExtraFiles(subDirectory)) Then fileInfos.Add(New FileInfo(filePath))
     Next
     Return fileInfos.OrderByDescending(Function(f) GetFileVersion(f.FullName)).FirstOrDefault
   End Function
@@ -227,7 +227,13 @@ Friend Class EnvironmentMaintenance
       End If
 
       File.Move(destinationFile, bakFile)
-      GuiFactory.f_AI_File_CopyOverwrite(sourceFile, destinationFile)
+      Try
+        GuiFactory.f_AI_File_CopyOverwrite(sourceFile, destinationFile)
+      Catch
+        If File.Exists(destinationFile) Then File.Delete(destinationFile)
+        File.Move(bakFile, destinationFile)
+        Throw
+      End Try
       GuiFactory.f_File_SetAttributes(destinationFile, FileAttributes.Normal)
     Catch
       ' Ignore any exceptions
