@@ -341,7 +341,7 @@ Partial Friend Class InventorHelpers
                                                        ByVal oPlacementPoint As Inventor.Point2d,
                                                        ByVal oDimensionTypeEnum As Inventor.DimensionTypeEnum,
                                                       Optional ByVal oDimensionStyle As Object = Nothing,
-                                                      Optional ByVal oLayer As Object = Nothing) As Inventor.OrdinateDimensionSet
+                                                      Optional ByVal oLayer As Object = Nothing) As Inventor.BaselineDimensionSet
         Try
 
             Return oTSheet.DrawingDimensions.BaselineDimensionSets.Add(
@@ -398,7 +398,7 @@ Partial Friend Class InventorHelpers
                                                        ByVal oPlacementPoint As Inventor.Point2d,
                                                        ByVal oDimensionTypeEnum As Inventor.DimensionTypeEnum,
                                                       Optional ByVal oDimensionStyle As Object = Nothing,
-                                                      Optional ByVal oLayer As Object = Nothing) As Inventor.OrdinateDimensionSet
+                                                      Optional ByVal oLayer As Object = Nothing) As Inventor.ChainDimensionSet
         Try
 
             Return oTSheet.DrawingDimensions.ChainDimensionSets.Add(

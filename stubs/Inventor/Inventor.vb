@@ -341,8 +341,8 @@ Namespace Global.Inventor
     End Class
     Public Class BaselineDimensionSets
         Inherits ItemList
-        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As [OrdinateDimensionSet]
-            Return Store(New OrdinateDimensionSet)
+        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As [BaselineDimensionSet]
+            Return Store(New BaselineDimensionSet)
         End Function
     End Class
     Public Class BendDefinition
@@ -654,8 +654,8 @@ Namespace Global.Inventor
     End Class
     Public Class ChainDimensionSets
         Inherits ItemList
-        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As [OrdinateDimensionSet]
-            Return Store(New OrdinateDimensionSet)
+        Public Function Add(Optional a0 As Object = Nothing, Optional a1 As Object = Nothing, Optional a2 As Object = Nothing, Optional a3 As Object = Nothing, Optional a4 As Object = Nothing) As [ChainDimensionSet]
+            Return Store(New ChainDimensionSet)
         End Function
     End Class
     Public Class ChamferNote
