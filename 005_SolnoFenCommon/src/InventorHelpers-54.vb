@@ -590,12 +590,14 @@ Partial Friend Class InventorHelpers
    Friend Function f_AI_File_MoveOverwrite(ByVal oSourceFileName As String, ByVal oDestFileName As String) As Boolean
       Try
          If f_File_exists(oDestFileName) Then
-            ' File.Move in .NET Framework 4.8 cannot overwrite, so any existing destination is
-            ' deleted first. If the move then fails, the deleted destination stays gone and the
-            ' result is False.
-            System.IO.File.Delete(oDestFileName)
+            ' File.Move in .NET Framework 4.8 cannot overwrite, so an existing destination is
+            ' overwritten by a copy and the source is deleted afterwards. If the copy fails, the
+            ' existing destination stays in place and the result is False.
+            System.IO.File.Copy(oSourceFileName, oDestFileName, True)
+            System.IO.File.Delete(oSourceFileName)
+         Else
+            System.IO.File.Move(oSourceFileName, oDestFileName)
          End If
-         System.IO.File.Move(oSourceFileName, oDestFileName)
          Return f_File_exists(oDestFileName)
       Catch
          Err.Clear()
