@@ -91,7 +91,7 @@ Partial Friend Class InventorHelpers
                 Err.Clear()
             End Try
         Next
-        Return Nothing
+        Return output
     End Function
 
     Friend Function f_BNodes_Is_Node_EndOfFeatures(oBNode As BrowserNode) As Boolean
