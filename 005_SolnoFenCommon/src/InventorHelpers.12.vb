@@ -192,9 +192,10 @@ Partial Friend Class InventorHelpers
             If TypeOf oObject Is Inventor.Document Then
                 ' Every item is cast to Document, so a collection holding any other type throws
                 ' here and the function returns False.
-                For Each oDoc As Inventor.Document In oBJColl
+                For i As Integer = oBJColl.Count To 1 Step -1
+                    Dim oDoc As Inventor.Document = CType(oBJColl.Item(i), Inventor.Document)
                     If f_is_the_Same_Doc(oDoc, oObject) Then
-                        oBJColl.RemoveByObject(oDoc)
+                        oBJColl.Remove(i)
                     End If
                 Next
                 ' True means the object was a Document, not that anything was removed.
