@@ -787,7 +787,7 @@ Partial Friend Class InventorHelpers
     Friend Function f_CMDMgr_GeomToDXFCommand() As Inventor.ControlDefinition
 
         Try
-            Return f_CMDMgr_ControlDefinitions_Item("SaveCopyAsInventor:1")
+            Return f_CMDMgr_ControlDefinitions_Item("GeomToDXFCommand")
         Catch
             Err.Clear()
         End Try
