@@ -358,9 +358,9 @@ Partial Friend Class InventorHelpers
                 If isTHeRightType = False Then Return False
 
             End If
-            ' Without the active-document check, the result is True only when a type list was
-            ' given and the type matched. With no list, isTHeRightType stays False.
-            If Not oCheckActiveDOc Then Return isTHeRightType
+            ' Without the active-document check, the result is True once the timing matched and
+            ' either no type list was given or the type matched.
+            If Not oCheckActiveDOc Then Return True
             Dim oActiveDOc As Document = f_Document_ActiveDocument()
             If f_is_the_Same_Doc(DocumentObject, oActiveDOc) = True Then Return True
         Catch
