@@ -301,9 +301,9 @@ Partial Friend Class InventorHelpers
             Dim oNeedsUpdate As Boolean
 
             oNeedsUpdate = GuiFactory.f_Document_NeedsUpdate(oTDrawDoc)
-            ' The drawing's own update runs only when oForceUpdate is False and the drawing
+            ' The drawing's own update runs when oForceUpdate is True or the drawing
             ' reports that it needs one.
-            If Not (oForceUpdate) And (oNeedsUpdate) Then
+            If (oForceUpdate) Or (oNeedsUpdate) Then
 
                 If oUseUpdate2 Then
                     f_Document_Update2Document(oTDrawDoc, True)
@@ -415,7 +415,7 @@ Partial Friend Class InventorHelpers
             ' oKeepTempOpend is set, and Nothing is still returned.
             If oNewSheet Is Nothing And oTDocWasOpen Then Return Nothing
 
-            If Not oKeepTempOpend Then f_close_Doc(oTemplateDrawDoc, True)
+            If Not oKeepTempOpend AndAlso Not oTDocWasOpen Then f_close_Doc(oTemplateDrawDoc, True)
 
             Return oNewSheet
         Catch
