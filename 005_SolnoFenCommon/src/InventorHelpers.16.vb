@@ -565,6 +565,7 @@ Friend Function f_Sheet_Views_BendDrawCurves(Optional oDrawViews As ObjectCollec
 
     'Hint it is needed for the "Bend Front or Side"
     Dim oTDrawCurves_Bends As ObjectCollection = f_OBJColl_Create_New_OBJColl()
+    If oDrawViews Is Nothing Then oDrawViews = f_OBJColl_Create_New_OBJColl()
 
     For Each oDView As DrawingView In oDrawViews
 
