@@ -207,13 +207,14 @@ Partial Friend Class InventorHelpers
             Dim tCbo As String() = f_Sheets_Balloons_GetBalloonValSetsValues(tBalloon)
             If tCbo Is Nothing Then Continue For
 
-            ' The inner loop does not stop after a match, so a balloon whose values match twice is
-            ' added twice.
+            ' The inner loop stops after the first match, so a balloon whose values match twice is
+            ' added once.
             For Each str As String In tCbo
                 If Not f_String_IsNotEmptyAndNotNothing(str) Then Continue For
 
                 If f_String_Compare_2Value(str, oBalloonValue, False) Then
                     tOBJColl.Add(tBalloon)
+                    Exit For
                 End If
             Next
         Next
