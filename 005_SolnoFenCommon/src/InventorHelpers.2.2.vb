@@ -369,7 +369,7 @@ Partial Friend Class InventorHelpers
         End Try
 
         ' Without oCreateIfMissing, the lookup result is returned even when it is Nothing.
-        If Not oCreateIfMissing Then Return oTC
+        If Not oCreateIfMissing OrElse oTC IsNot Nothing Then Return oTC
 
         Try
             oTC = oTPl.PartsListColumns.Add(oPropertyType, oPropertySetId, oPropIdentifier, oTargetIndex, oInsertBefore)
