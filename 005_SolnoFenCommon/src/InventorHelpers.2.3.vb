@@ -208,22 +208,25 @@ Partial Friend Class InventorHelpers
     End Function
 
     ''' <summary>
-    ''' Produces a grouping key, not an angle. It is tanh(|Y|/|X|) rounded to 7 places. Example:
-    ''' direction (0.7071, 0.7071) gives tanh(1) = 0.7615942. Because only absolute values are used,
-    ''' slopes +m and -m share a key. A vertical direction divides by zero and yields tanh(Infinity)
-    ''' = 1.
+    ''' Produces a grouping key: the line angle in radians in [0, PI), rounded to 7 places. Example:
+    ''' direction (0.7071, 0.7071) gives 0.7853982. Opposite directions share a key, while slopes
+    ''' +m and -m do not. A vertical direction yields 1.5707963.
     ''' </summary>
     Public Function Vector2Angle(vector As UnitVector2d) As Double
 
-        Dim angleValue As Double
+        Dim angleValue As Double = Math.Atan2(vector.Y, vector.X)
 
-        If vector.Y <= 0 And vector.X <= 0 Then
-            angleValue = Math.Abs(vector.Y) / Math.Abs(vector.X)
-        Else
-            angleValue = Math.Abs(vector.Y) / Math.Abs(vector.X)
+        If angleValue < 0 Then
+            angleValue += Math.PI
         End If
 
-        Return Math.Abs(Math.Round(Math.Tanh(angleValue), 7))
+        angleValue = Math.Round(angleValue, 7)
+
+        If angleValue >= Math.Round(Math.PI, 7) Then
+            angleValue = 0
+        End If
+
+        Return angleValue
 
     End Function
 
