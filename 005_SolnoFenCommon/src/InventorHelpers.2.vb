@@ -322,7 +322,7 @@ Partial Friend Class InventorHelpers
 
     Friend Function f_Document_Check_Drawing_exits_in_the_same_Path(oTDoc As Document, ByRef oDrawFullName As String) As Boolean
 
-        If f_Is_Doc_Saved(oTDoc) Then Return False
+        If Not f_Is_Doc_Saved(oTDoc) Then Return False
 
         Dim oDocFullFileName As String = oTDoc.FullFileName
         Dim oDocExtension As String = f_File_extension(oDocFullFileName)
