@@ -162,7 +162,17 @@ Partial Friend Class InventorHelpers
     End Function
 
     Friend Function f_SM_ThicknessFromFace(oTDoc As Document, Optional oTFace As Face = Nothing) As Double
-        Return f_SM_ThicknessFromFace(oTDoc, oTFace)
+        Try
+            If oTFace IsNot Nothing Then
+                Dim oDistances As New List(Of Double)
+                If CollectParallelPlaneDistances(oTFace, oDistances) Then Return oDistances.Min()
+            End If
+            Dim oSMDef As SheetMetalComponentDefinition = CType(oTDoc, PartDocument).ComponentDefinition
+            Return oSMDef.Thickness.Value
+        Catch
+            Err.Clear()
+        End Try
+        Return 0
     End Function
 
     ''' <summary>
