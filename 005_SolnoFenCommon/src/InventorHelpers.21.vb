@@ -381,7 +381,7 @@ Partial Friend Class InventorHelpers
                     ' Each candidate is only compared with curr, so grouping is not transitive.
                     ' Dimensions must share a rounded value, have parallel lines and sit at
                     ' matching positions along curr's line.
-                    If AreParallel(curr, dim2) AndAlso AreAlignedWithinTolerance(curr, dim2, 0.001) Then
+                    If curr.Parent Is dim2.Parent AndAlso AreParallel(curr, dim2) AndAlso AreAlignedWithinTolerance(curr, dim2, 0.001) Then
                         valGroup.Add(dim2)
                     End If
                 Next

@@ -1233,6 +1233,7 @@ Namespace Global.Inventor
         Public Property ModelValue As Double
         Public Property ModelValueOverridden As Object
         Public Property OverrideModelValue As Object
+        Public Property Parent As [Sheet]
         Public Property [Text] As [DimensionText]
     End Class
     Public Class DrawingDimensions
