@@ -468,13 +468,14 @@ Partial Friend Class InventorHelpers
                     If bValidationFailed = False AndAlso oLinesAndMarksIntentTuples_LST.Count = oFaceIslands.Count Then
 
                         ' All faces validated: add entities for every face
+                        Dim bAllCreated As Boolean = True
                         For Each param_Tuple As Tuple(Of List(Of Object), String, List(Of Object)) In oLinesAndMarksIntentTuples_LST
                             ' The stored sheet points are passed alongside the intents, so each
                             ' new centerline runs over its own span only.
-                            CreateCenterlineFromSpec(oSheet, param_Tuple, param_Tuple.Item3)
+                            If CreateCenterlineFromSpec(oSheet, param_Tuple, param_Tuple.Item3) Is Nothing Then bAllCreated = False
                         Next
                         LogMessage("f_CenterLinesAndMarks", String.Format("5 - [CL={0}] ADD CL between {1} Sheet Points", i_line_idx, oFaceIslands.Count))
-                        oCenterLinesToDelete.Add(x_oSheetCenterLine)
+                        If bAllCreated Then oCenterLinesToDelete.Add(x_oSheetCenterLine)
 
                     Else
                         LogMessage("f_CenterLinesAndMarks", String.Format("5 - [CL={0}] VALIDATION FAILURE: Found LF/Total-Faces={1}/{2}: NO GEOMETRY ADDED", i_line_idx, oLinesAndMarksIntentTuples_LST.Count, oFaceIslands.Count))
