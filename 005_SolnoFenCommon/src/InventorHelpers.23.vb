@@ -208,10 +208,11 @@ Partial Friend Class InventorHelpers
                 End If
             Next
         Catch ex As Exception
+            Return False
         End Try
 
-        ' True is returned even when an exception stopped the work part way. Only Nothing or empty
-        ' input gives False.
+        ' False is returned for Nothing or empty input, or when an exception stopped the work part
+        ' way.
         Return True
 
     End Function
