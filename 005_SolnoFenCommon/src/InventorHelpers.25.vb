@@ -20,13 +20,13 @@ Partial Friend Class InventorHelpers
         If Not f_String_IsNotEmptyAndNotNothing(oExportDocFullName) Then Return False
 
         f_StatusBar("Export file to : " & oExportDocFullName)
-        ' The format string is an ini-style block: a "[DXF]" header, then one key=value line per
-        ' option, each ended with vbCrLf.
-        Dim oIni As String = "[DXF]" & vbCrLf
+        ' The format string is a flat-pattern format name followed by query-style options:
+        ' "FLAT PATTERN DXF?" then key=value pairs joined with "&".
+        Dim oIni As String = "FLAT PATTERN DXF?"
         If oShowBend Then
-            oIni = oIni & "MfgReadableGeometry.ShowBends=Yes" & vbCrLf  ' Add  "Yes" to show Bends              
+            oIni = oIni & "MfgReadableGeometry.ShowBends=Yes"  ' Add  "Yes" to show Bends              
         Else
-            oIni = oIni & "MfgReadableGeometry.ShowBends=No" & vbCrLf    ' Add  "No" to Don´t show Bends                  
+            oIni = oIni & "MfgReadableGeometry.ShowBends=No"    ' Add  "No" to Don´t show Bends                  
         End If
 
         Dim oCDEF As SheetMetalComponentDefinition = f_Document_CDEF(oTDoc)
