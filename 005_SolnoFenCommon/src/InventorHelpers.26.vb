@@ -640,7 +640,7 @@ Partial Friend Class InventorHelpers
             nCol = f_Application_TransientObjects_CreateColor(cr.Red, cr.Green, cr.Blue, 1)
 
             'set color source type
-            f_Application_TransientObjects_ColorSourceTypeEnum(nCol, ColorSourceTypeEnum.kByLayerColor)
+            f_Application_TransientObjects_ColorSourceTypeEnum(nCol, ColorSourceTypeEnum.kOverrideColor)
 
             f_Sheet_DrawingNotes_GeneralNote_Color(oGN, nCol)
 

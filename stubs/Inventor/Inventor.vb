@@ -701,6 +701,7 @@ Namespace Global.Inventor
     End Class
     Public Enum ColorSourceTypeEnum
         kByLayerColor = 1
+        kOverrideColor = 2
     End Enum
     Public Class CommandControl
         Inherits ListMember
