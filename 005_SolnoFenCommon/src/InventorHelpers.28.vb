@@ -337,9 +337,10 @@ Partial Friend Class InventorHelpers
 
                 End If
 
-                ' This is an exact Double comparison. A centre at 10.0 and a jog at 10.0000001
-                ' count as different, so that dimension is deleted.
-                If oPosition(0) <> oPosition(1) Then
+                ' The values are compared within the point tolerance of the geometry, so a centre
+                ' and a jog that differ only by rounding count as equal.
+                If f_Points_CreatePoint2D(oPosition(0), 0).IsEqualTo(
+                        f_Points_CreatePoint2D(oPosition(1), 0)) = False Then
 
                     oDim.Delete()
 
@@ -352,7 +353,7 @@ Partial Friend Class InventorHelpers
 
             ' Only the first member seen with a given ModelValue survives. Values 5, 5, 8 keep the
             ' first 5 and the 8 and delete the second 5.
-            If oList.Contains(oDim.ModelValue) = False Then
+            If ListHasEqualValue(oList, oDim.ModelValue) = False Then
                 oList.Add(oDim.ModelValue)
             Else
                 oDim.Delete()
@@ -365,6 +366,11 @@ Partial Friend Class InventorHelpers
         ShiftOrdinateTextOrigins(oOrdinateSet, oHZ)
 
     End Sub
+
+    Private Function ListHasEqualValue(oList As List(Of Double), oValue As Double) As Boolean
+        Dim oPoint As Inventor.Point2d = f_Points_CreatePoint2D(oValue, 0)
+        Return oList.Exists(Function(v As Double) f_Points_CreatePoint2D(v, 0).IsEqualTo(oPoint))
+    End Function
     ''' <summary>
     ''' For oHZ True the text goes to (JogPointOne.X, JogPointTwo.Y), and for False to
     ''' (JogPointTwo.X, JogPointOne.Y). A member that fails is skipped, and the rest are still
