@@ -465,11 +465,11 @@ Partial Friend Class InventorHelpers
         Return Nothing
     End Function
     ''' <summary>
-    ''' A suppressed feature gives Nothing, so callers treat it like a feature with no faces.
+    ''' With oSkipSuppressed set, a suppressed feature gives Nothing, so callers treat it like a feature with no faces.
     ''' </summary>
     Friend Function f_PartFeature_Faces(ByVal oPartFeature As Object, Optional ByVal oSkipSuppressed As Boolean = True) As ObjectCollection
         Try
-            If oPartFeature.Suppressed Then Return Nothing
+            If oSkipSuppressed AndAlso oPartFeature.Suppressed Then Return Nothing
             Return f_OBJColl_CopyValuesFromOBJEnumsToObJColl(oPartFeature.Faces)
         Catch
         End Try
