@@ -218,8 +218,8 @@ Partial Friend Class InventorHelpers
         If f_List_CheckListIsNothingOrEmpty(oFacesByKey) Then Return Nothing
 
         For Each oView As DrawingView In oDViews
-            Try
-                For Each oPair As KeyValuePair(Of Object, List(Of Object)) In oFacesByKey
+            For Each oPair As KeyValuePair(Of Object, List(Of Object)) In oFacesByKey
+                Try
                     Dim oFeatureKey As Object = oPair.Key
                     Dim oFaces As List(Of Object) = oPair.Value
                     Dim oFacesCurves As ObjectCollection = f_Sheet_VIEW_DrawCurves_OfObjects(oView, oFaces)
@@ -249,9 +249,10 @@ Partial Friend Class InventorHelpers
                             f_List_Dictionary_Add(Of Object, List(Of Object))(oCurvesByKey, oFeatureKey, oCurveList)
                         End If
                     End If
-                Next
-            Catch
-            End Try
+                Catch ex As Exception
+                    WriteLog(ex.ToString())
+                End Try
+            Next
         Next
 
         If f_List_CheckListIsNothingOrEmpty(oCurvesByKey) Then Return Nothing
