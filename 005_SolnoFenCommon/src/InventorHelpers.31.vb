@@ -447,6 +447,19 @@ Partial Friend Class InventorHelpers
                         oNew = ReuseOrCreateNote(oTSheet, oDC, oCells, dBestAng, dBestOff)
                     End If
 
+                    If oNew Is Nothing Then
+                        dBestAng = oInfo.Direction
+                        dBestOff = oInfo.Distance
+                        Try
+                            oNew = CreateHoleNote(oTSheet, oDC, dBestAng, dBestOff)
+                        Catch
+                        End Try
+                    End If
+
+                    ' The deleted note leaves the returned collection; a replacement, if any,
+                    ' takes its place.
+                    RemoveObjectFromCollection(oColl, oHTN)
+
                     If oNew IsNot Nothing Then
                         oNBox = GetNoteTextBox(oNew)
                         oNLeader = GetLeaderEndpoints(oNew)
@@ -454,9 +467,6 @@ Partial Friend Class InventorHelpers
 
                         StoreNotePlacement(oNew, oNBox, oNLeader, oNPoint, dBestAng, dBestOff, oDC, oBoxes, oLeaders, oInfos)
 
-                        ' The replacement takes the deleted note's place in the returned
-                        ' collection.
-                        RemoveObjectFromCollection(oColl, oHTN)
                         S_OBJColl_add_OBJ(oColl, oNew)
                     End If
                 End If
