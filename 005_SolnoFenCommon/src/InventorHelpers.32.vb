@@ -233,7 +233,7 @@ Partial Friend Class InventorHelpers
                                                        ) As Inventor.HoleThreadNote ' Return Values
         Try
             Dim oPoint As Inventor.Point2d
-            If oDCurve.StartPoint = CType(82689, Inventor.DrawingEdgeTypeEnum) Then
+            If oDCurve.EdgeType = CType(82689, Inventor.DrawingEdgeTypeEnum) Then
                 oPoint = oDCurve.CenterPoint
             Else
                 oPoint = QuaneRia.GuiFactory.f_Sheet_GeometryIntent_CreateGeometryIntent(oTsheet, oDCurve, CType(57863, Inventor.PointIntentEnum)).PointOnSheet
@@ -266,6 +266,7 @@ Partial Friend Class InventorHelpers
             }
             Dim oOrigin As Inventor.Point2d = FindBestTextOrigin(oHTNote, Origin0, oOffsetAngleList, oTSheet)
             oHTNote.Text.Origin = oOrigin
+            Return oOrigin
         Catch
             Err.Clear()
         End Try
@@ -583,14 +584,16 @@ Partial Friend Class InventorHelpers
                 Else
                     'Gather Compare curves
                     Dim oDrawingCurve2 As Inventor.DrawingCurve
-                    For Each oDrawingCurve2 In oDCurves
+                    Dim oMarkAdded As Boolean = False
+                    For Each oDrawingCurve2 In oDCurves.Cast(Of Inventor.DrawingCurve).ToList
 
                         'Get CenterPair
                         Dim oPair As Inventor.ObjectCollection = f_OBJColl_CopyValuesFromOBJEnumsToObJColl(New Inventor.DrawingCurve() {oDrawingCurve, oDrawingCurve2})
 
                         'Check
                         If f_DrawCurves_CircleArcOrCurve_HasTheSameCenterPoint(oPair) Then
-                            S_OBJColl_add_OBJ(oCenterMarks, oCenterMark)
+                            If Not oMarkAdded Then S_OBJColl_add_OBJ(oCenterMarks, oCenterMark)
+                            oMarkAdded = True
                             If oRemoveExistingCurves Then
                                 RemoveObjectFromCollection(oDCurves, oDrawingCurve2)
                             End If
