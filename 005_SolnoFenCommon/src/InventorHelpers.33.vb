@@ -273,7 +273,7 @@ errhand:
 			Next
 			Return Nothing
 	  End Function
-	  Friend Function f_Drawing_Sheets_Borders_Border_INfo(ByVal oTSheet As Inventor.Sheet, ByRef oBOffsetX As Double, ByVal oBOffsetY As Double, _
+	  Friend Function f_Drawing_Sheets_Borders_Border_INfo(ByVal oTSheet As Inventor.Sheet, ByRef oBOffsetX As Double, ByRef oBOffsetY As Double, _
 				Optional ByVal oMinOffsetX As Double = 1, _
 				Optional ByVal oMinOffsetY As Double = 1) As Inventor.Border
 
@@ -282,9 +282,9 @@ errhand:
 			Try
 				oBoader = f_Draw_Sheets_Active_Border(oTSheet)
 				If oBoader Is Nothing Then
-					' Without a border, X falls back to oMinOffsetX and Nothing is returned.
+					' Without a border, X and Y fall back to oMinOffsetX and oMinOffsetY and Nothing is returned.
 					oBOffsetX = oMinOffsetX
-					oBOffsetY = oBOffsetY
+					oBOffsetY = oMinOffsetY
 
 					Return Nothing
 				End If
@@ -381,9 +381,9 @@ errhand:
 					For Each oTFile In oFileType_Array
 						oTDraw_FFName_AP = oTModelDocFFNwithoutEx & oTFile
 						If Not f_File_exists(oTDraw_FFName_AP) Then Continue For
-						' A file with the second extension is kept only when
+						' A file with the first extension is kept only when
 						' f_FileManager_IsInventorDWG returns True.
-						If oTFile = oFileType_Array(1) Then
+						If oTFile = oFileType_Array(0) Then
 							If f_FileManager_IsInventorDWG(oTDraw_FFName_AP) <> True Then Continue For
 						End If
 						oTFiles.Add(oTDraw_FFName_AP)
@@ -542,10 +542,13 @@ errhand:
 			For Each oTemp In oDrawPaths
 				oTDwgFP = f_File_Path(oTemp, False)
 				If Not f_Directory_exists(oTDwgFP) Then Continue For
-				' The exact-folder test and the containment test run on the same path before
-				' moving on. An earlier path that only contains the model folder therefore wins
-				' over a later path in that exact folder.
+				' The exact-folder test runs over all paths before the containment test, so a
+				' path in that exact folder wins over an earlier path that only contains it.
 				If f_String_Compare_2Value(oTDwgFP, oTModelDocFP, False) Then : Return oTemp : End If
+			Next
+			For Each oTemp In oDrawPaths
+				oTDwgFP = f_File_Path(oTemp, False)
+				If Not f_Directory_exists(oTDwgFP) Then Continue For
 				If f_String_Contains(oTDwgFP, oTModelDocFP, True) Then : Return oTemp : End If
 
 			Next
@@ -624,8 +627,8 @@ errhand:
 			End If
 			If Not f_File_exists(oFullFileName) Then Return False
 			Dim oTFileEX As String = f_File_extension(oFullFileName)
-			' Files with the .dwg extension return True without being opened.
-			If f_String_Compare_2Value(".dwg", oTFileEX, False) Then Return True
+			' Files with the .idw extension return True without being opened.
+			If f_String_Compare_2Value(".idw", oTFileEX, False) Then Return True
 			Dim oIsInventorFile As Object = f_FileManager_IsInventorDWG(oFullFileName)
 			' When the file manager gives an answer, no document is opened.
 			If Not oIsInventorFile Is Nothing Then Return CBool(oIsInventorFile)
