@@ -363,6 +363,14 @@ Partial Friend Class InventorHelpers
 
         Catch
             Err.Clear()
+            If oODrawingSketch IsNot Nothing Then
+                Try
+                    f_Sheet_View_Sketch_EditOrExitEdit(oODrawingSketch, False)
+                    f_Sheet_DrawingSketch_Delete(oODrawingSketch)
+                Catch
+                    Err.Clear()
+                End Try
+            End If
 
         End Try
 
