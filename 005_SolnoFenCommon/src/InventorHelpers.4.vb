@@ -239,7 +239,7 @@ Partial Friend Class InventorHelpers
         End If
 
         For Index As Integer = 1 To oMax
-            oOK = f_Object_RenameWithoutIteration(Obj, oNewName & " (" & Index.ToString)
+            oOK = f_Object_RenameWithoutIteration(Obj, oNewName & " (" & Index.ToString & ")")
             If oOK Then Exit For
 
         Next
