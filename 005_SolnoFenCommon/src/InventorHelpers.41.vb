@@ -476,10 +476,10 @@ Partial Friend Class InventorHelpers
                 If f_AI_Feat_GetEdgeGeometryType(m_Edge) = Inventor.CurveTypeEnum.kCircularArcCurve And Not m_Edge Is oEdge Then
                     Dim tmpPointArc1 = f_Geometry_Center(CType(f_Edge_Geometry(m_Edge), Inventor.Arc3d))
                     Dim tmpPointArc2 = f_Geometry_Center(oArc)
-                    ' Each coordinate is rounded to two decimals, in the API's internal length
-                    ' units, before comparing. So 1.234 and 1.2349 match as 1.23, but 1.234 and
-                    ' 1.236 do not (1.23 against 1.24), although they are only 0.002 apart.
-                    If Math.Round(tmpPointArc1.X, 2) = Math.Round(tmpPointArc2.X, 2) And Math.Round(tmpPointArc1.Y, 2) = Math.Round(tmpPointArc2.Y, 2) And Math.Round(tmpPointArc1.Z, 2) = Math.Round(tmpPointArc2.Z, 2) Then
+                    ' Each coordinate pair matches when it differs by less than 0.01, in the API's
+                    ' internal length units. So 1.234 and 1.2349 match, and 1.234 and 1.236 match
+                    ' too, as they are only 0.002 apart.
+                    If Math.Abs(tmpPointArc1.X - tmpPointArc2.X) < 0.01 And Math.Abs(tmpPointArc1.Y - tmpPointArc2.Y) < 0.01 And Math.Abs(tmpPointArc1.Z - tmpPointArc2.Z) < 0.01 Then
                         Return m_Edge
                     End If
                 End If
