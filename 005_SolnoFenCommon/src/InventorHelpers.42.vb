@@ -120,9 +120,14 @@ Partial Class InventorHelpers
             Dim oDataColumn As System.Data.DataColumn = Nothing
             If oColumnOrName IsNot Nothing Then
                 If oType Is Nothing Then
-                    ' Without a type, the Object argument is bound at run time, so it can be
-                    ' either a name or a DataColumn.
-                    oDataColumn = oDT.Columns.Add(oColumnOrName)
+                    ' Without a type, a DataColumn is added as it is, and any other value is
+                    ' taken as the new column's name.
+                    If TypeOf oColumnOrName Is System.Data.DataColumn Then
+                        oDataColumn = DirectCast(oColumnOrName, System.Data.DataColumn)
+                        oDT.Columns.Add(oDataColumn)
+                    Else
+                        oDataColumn = oDT.Columns.Add(oColumnOrName)
+                    End If
                 Else
                     If f_String_IsNotEmptyAndNotNothing(oExpression) Then
                         ' A non-empty expression makes this a computed column.
@@ -314,7 +319,7 @@ Partial Class InventorHelpers
 
                 Return oRow.Item(oColumnOrNameOrIndex)
             Else
-                If oNewValue IsNot Nothing Then oRow.Item(oColumnOrNameOrIndex, oVersion) = oNewValue
+                If oNewValue IsNot Nothing Then oRow.Item(oColumnOrNameOrIndex) = oNewValue
 
                 Return oRow.Item(oColumnOrNameOrIndex, oVersion)
             End If
@@ -474,6 +479,7 @@ Partial Class InventorHelpers
     Friend Function f_DGView_Refresh(ByRef oDGV As W.DataGridView) As Boolean
         Try
             oDGV.Refresh()
+            Return True
         Catch
             Err.Clear()
         End Try
