@@ -315,7 +315,7 @@ Partial Friend Class InventorHelpers
                     ' Escape makes regex metacharacters in oOldChars literal; a "$" in oNewChars
                     ' still acts as a substitution token here.
                     Dim OldString As String = System.Text.RegularExpressions.Regex.Escape(oOldChars)
-                    oReturnedString = System.Text.RegularExpressions.Regex.Replace(oInputStr, OldString, oNewChars, Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    oReturnedString = System.Text.RegularExpressions.Regex.Replace(oInputStr, OldString, If(oNewChars, String.Empty), Text.RegularExpressions.RegexOptions.IgnoreCase)
                 End If
 
                 Return True
@@ -734,7 +734,11 @@ Partial Friend Class InventorHelpers
         If Not oCheckPing Then
             ' Only status 204 counts as online; a page answering 200 instead, such as a login
             ' portal, gives False.
-            Return (Await New Net.Http.HttpClient().GetAsync("http://google.com/generate_204")).StatusCode = 204
+            Using aClient As New Net.Http.HttpClient()
+                Using aResponse = Await aClient.GetAsync("http://google.com/generate_204")
+                    Return aResponse.StatusCode = 204
+                End Using
+            End Using
         Else
             Return f_Connection_Ping_Check()
         End If
@@ -751,13 +755,14 @@ Partial Friend Class InventorHelpers
 
         For Each hostname In hostnames
             Try
-                Dim ping As New Ping()
+                Using ping As New Ping()
                 Dim reply As PingReply = ping.Send(hostname, 5000)
 
                 If reply.Status = IPStatus.Success Then
                     ' (Ping was successful to hostname)
                     Return True
                 End If
+                End Using
 
             Catch
                 Err.Clear()
