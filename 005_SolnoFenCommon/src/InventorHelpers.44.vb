@@ -87,16 +87,18 @@ Partial Class InventorHelpers
             ' The ids are stored in the same order as the input array.
             Dim procids(0 To oProcesses.Length - 1) As Integer
             Dim j = 0
+            Dim failedIds As New List(Of Integer)
 
             For Each p In oProcesses
                 procids(j) = p.Id
-                f_Process_Kill(p)
+                If Not f_Process_Kill(p) Then failedIds.Add(p.Id)
                 j += 1
             Next
-            ' Blocks until none of the recorded ids is still listed under oPName. The ids are
+            ' Blocks until none of the recorded ids is still listed under oPName, unless a process
+            ' that could not be killed is still listed, which gives False. The ids are
             ' captured before Kill so the check does not depend on the killed Process objects.
             Do Until AreProcessesGone(procids, oPName)
-
+                If failedIds.Count > 0 AndAlso Not AreProcessesGone(failedIds.ToArray(), oPName) Then Return False
             Loop
 
             Return True
