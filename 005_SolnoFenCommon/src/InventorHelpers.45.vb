@@ -150,7 +150,7 @@ Partial Friend Class InventorHelpers
 
             If f_List_CheckListIsNothingOrEmpty(oResList) Then Return Nothing
             Dim oExtList() As String = {".bmp", ".png", ".ico"}
-            Dim oPicResNames As List(Of String) = f_List_Where(oResList, Function(x) oExtList.Any(Function(y) Regex.Match(x, y).Success))
+            Dim oPicResNames As List(Of String) = f_List_Where(oResList, Function(x) oExtList.Any(Function(y) Regex.Match(x, y, RegexOptions.IgnoreCase).Success))
             If f_List_CheckListIsNothingOrEmpty(oPicResNames) Then Return Nothing
 
             Dim oDict As New Dictionary(Of String, Image)
@@ -312,7 +312,9 @@ Partial Friend Class InventorHelpers
             Using ms As New MemoryStream(imageBytes)
                 ' Image.FromStream needs its stream for as long as the image lives. Copying it
                 ' into a new Bitmap detaches it, so the MemoryStream can be closed.
-                Return New Bitmap(Image.FromStream(ms))
+                Using oTmpImage As Image = Image.FromStream(ms)
+                    Return New Bitmap(oTmpImage)
+                End Using
             End Using
 
         Catch
@@ -383,7 +385,9 @@ Partial Friend Class InventorHelpers
             ' The output chain is JSON, then UTF-8 bytes, then gzip, then Base64.
             ' f_Json_DeSerializeObject reverses this chain, and its oDeCompress must match the
             ' oCompress used here.
-            Dim oJsonString As String = f_Json_JsonConvert_SerializeObject(oTList)
+            Dim oSettings As JsonSerializerSettings = f_Json_JsonSerializerSettings()
+            If oSettings IsNot Nothing Then oSettings.TypeNameHandling = oTypeNameHandling
+            Dim oJsonString As String = f_Json_JsonConvert_SerializeObject(oTList, oSettings)
 
             If oCompress = False Then
                 Return oJsonString
