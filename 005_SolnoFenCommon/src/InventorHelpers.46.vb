@@ -386,7 +386,7 @@ Partial Friend Class InventorHelpers
 
         Catch
             Err.Clear()
-            Return False
+            Return Nothing
 
         End Try
 
