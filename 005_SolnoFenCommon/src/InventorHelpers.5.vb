@@ -95,8 +95,8 @@ Partial Friend Class InventorHelpers
       Dim oPoint1 As Inventor.Point
       Dim oPoint2 As Inventor.Point
 
-      oPoint1 = oGeom1.pointgeometry
-      oPoint2 = oGeom2.pointgeometry
+      oPoint1 = oGeom1
+      oPoint2 = oGeom2
 
       Return f_Points_2PointsAreTheSame(oPoint1, oPoint2, 6)
 
@@ -509,15 +509,15 @@ TryAgain:
 
       Try
 
-        Dim oPtMid0 As Inventor.Point = GetFaceGeometry(oFaceP).pointgeometry
+        Dim oPtMid0 As Inventor.Point = GetFaceGeometry(oFaceP)
 
         For Each oFaceX In oTangentFaces
 
           If oFaceX Is oFaceP Then Continue For
 
-          Dim oPtMid1 As Inventor.Point = GetFaceGeometry(oFaceX).pointgeometry
+          Dim oPtMid1 As Inventor.Point = GetFaceGeometry(oFaceX)
 
-          If f_Points_2PointsAreTheSame(oPtMid0, oPtMid1, 6) Then
+          If oPtMid1 IsNot Nothing AndAlso f_Points_2PointsAreTheSame(oPtMid0, oPtMid1, 6) Then
 
             S_OBJColl_add_OBJ(oAllFaces, oFaceP)
             S_OBJColl_add_OBJ(oAllFaces, oFaceX)
