@@ -303,14 +303,14 @@ together:
 
             If QuaneRia.GuiFactory.f_OBJColl_IsNothingOrEmpty(mObjC) Then Return Nothing
 
-            ' With one root it is returned directly. With several, the first root whose .edges
+            ' With one root it is returned directly. With several, the first root whose .Faces
             ' item has an evaluator area within 0.0001 of this face's area wins. Items without an
             ' evaluator are skipped.
             If mObjC.Count = 1 Then
                 Return mObjC.Item(1)
             Else
                 For Each sObj As Object In mObjC
-                    For Each eObj As Object In sObj.edges
+                    For Each eObj As Object In sObj.Faces
                         mFaceEvaluator1 = f_Face_Evaluator(oTFace)
                         mFaceEvaluator2 = f_Face_Evaluator(eObj)
 
