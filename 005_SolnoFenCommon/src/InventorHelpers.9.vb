@@ -443,7 +443,7 @@ Partial Friend Class InventorHelpers
     Friend Function f_BOM_ChildsRow(oBOMRow As Inventor.BOMRow) As Inventor.BOMRow
 
         Try
-            Return DirectCast(oBOMRow.ChildRows, Inventor.BOMRow)
+            Return oBOMRow.ChildRows.Item(1)
         Catch
         End Try
         Return Nothing
@@ -487,12 +487,18 @@ Partial Friend Class InventorHelpers
         Dim oTList As New List(Of Tuple(Of String, Inventor.BOMRow, Inventor.Document, Object, Object))
 
         Dim oTBOMView As BOMView = f_BOM_View_Activation(oTAssembly, oTLevel)
-        If oTBOMView Is Nothing Then Return Nothing
+        If oTBOMView Is Nothing Then
+            If oKeepNewStatus = False Then S_Transaction_Abort(oTran)
+            Return Nothing
+        End If
 
         ' Suppressed components are shown so that their rows are collected as well.
         f_BOM_HideSuppressedComponentsInBOM(oTBOM, False, False)
 
-        If f_BOM_BOMRowsOfBOMView(oTBOMView) Is Nothing Then Return Nothing
+        If f_BOM_BOMRowsOfBOMView(oTBOMView) Is Nothing Then
+            If oKeepNewStatus = False Then S_Transaction_Abort(oTran)
+            Return Nothing
+        End If
 
         AddAllBomRows(oTBOMView.BOMRows, oTList, oTAssCount)
 
