@@ -408,6 +408,7 @@ Partial Friend Class InventorHelpers
             ' Flat pattern views are added here before the ISO check, so oSkipIso never removes
             ' them when oOlyFP is set.
             If oOlyFP And bisFP Then S_OBJColl_add_OBJ(tBaseObject, oDrawView) : Continue For
+            If oOlyFP Then Continue For
             If oSkipFP And bisFP Then Continue For
             If oSkipIso AndAlso f_Sheet_View_IsISO(oDrawView) Then Continue For
             S_OBJColl_add_OBJ(tBaseObject, oDrawView)
