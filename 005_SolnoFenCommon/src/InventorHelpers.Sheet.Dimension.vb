@@ -48,9 +48,9 @@ Partial Friend Class InventorHelpers
                 If f_Object_ItemExists(oRefView, oCurve) Then
                     nDimSet = f_List_Dictionary_TryGetValue(oReturnDict, oCurve)
                     If nDimSet IsNot Nothing Then
-                        f_Object_AddValuesToColl(nDimSet, oCurve, True)
+                        S_OBJColl_Move_Items_to_source(nDimSet, DimSetbyDCurve(oCurve))
                     Else
-                        nDimSet = f_OBJColl_Create_New_OBJColl_AndAddItem(oCurve)
+                        nDimSet = DimSetbyDCurve(oCurve)
                         f_List_Dictionary_Add(oReturnDict, oCurve, nDimSet)
                     End If
                 End If
