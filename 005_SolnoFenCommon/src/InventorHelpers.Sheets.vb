@@ -339,7 +339,7 @@ Partial Friend Class InventorHelpers
         Try
             ' Finde alle Slot-Flächen und sortiere sie nach zylindrischen Flächen
             Dim oAllSlotFaces As List(Of Object) = oListOfAllRoundedFaces.Where(Function(i) f_Faces_TangentiallyConnectedFaces_Count(i) = 3).ToList()
-            If Not f_List_CheckListIsNothingOrEmpty(oAllSlotFaces) Then Return Nothing
+            If f_List_CheckListIsNothingOrEmpty(oAllSlotFaces) Then Return Nothing
             ' Vorbereitung für das Sammeln der tangential verbundenen Flächen
             Dim oAllGroupedTangentialFaces_List As New List(Of List(Of Object))
 
@@ -370,12 +370,12 @@ Partial Friend Class InventorHelpers
             End If
 
             ' Hole die Kanten der ersten Fläche als Ausgangspunkt
-            Dim commonEdges As IEnumerable(Of Object) = oFaces(0).Edges.Cast(Of Object)()
+            Dim commonEdges As IEnumerable(Of Object) = CType(oFaces(0).Edges, System.Collections.IEnumerable).Cast(Of Object)()
 
             ' Iteriere durch alle folgenden Flächen und bilde die Schnittmenge der Kanten
             For i As Integer = 1 To oFaces.Count - 1
                 ' Intersect uses default object equality and yields each shared edge once.
-                commonEdges = commonEdges.Intersect(oFaces(i).Edges.Cast(Of Object)())
+                commonEdges = commonEdges.Intersect(CType(oFaces(i).Edges, System.Collections.IEnumerable).Cast(Of Object)())
             Next
 
             ' Rückgabe der gemeinsamen Kanten als Liste von EDGE-Objekten
