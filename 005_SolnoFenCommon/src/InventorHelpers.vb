@@ -249,8 +249,8 @@ Partial Friend Class InventorHelpers
     End Function
 
     ''' <summary>
-    ''' Maps a type name back to its SubType string. Presentation and unrecognised names give
-    ''' String.Empty.
+    ''' Maps a type name back to its SubType string. Drawing, presentation and unrecognised names
+    ''' give String.Empty.
     ''' </summary>
     Friend Function f_Document_TypeNames_SubType(ByVal om_Document_TypeNames As String) As String
         Select Case om_Document_TypeNames
@@ -267,7 +267,7 @@ Partial Friend Class InventorHelpers
                 Return "VPE_WELDED_ASSEMBLY"
 
             Case m_Document_TypeNames(4)
-                Return "VPE_WELDED_ASSEMBLY"
+                Return String.Empty
 
             Case Else
                 Return String.Empty
@@ -651,6 +651,7 @@ Partial Friend Class InventorHelpers
                 S_App_NameValueMap_Add(oTO, C_oTO_FileVersionOption, oFileVersionOption)
                 S_App_NameValueMap_Add(oTO, C_oTO_Password, oPassword)
                 S_App_NameValueMap_Add(oTO, C_oTO_SkipAllUnresolvedFiles, oSkipAllUnresolvedFiles)
+                S_App_NameValueMap_Add(oTO, "DeferFlatPatternUpdate", oDeferFlatPatternUpdate)
             ElseIf f_String_Compare_2Value(m_Doc_Extension, C_fl_Extension_Doc_IAM, False) Then
                 'Assembly
                 S_App_NameValueMap_Add(oTO, C_oTO_DesignViewRepresentation, oDesignViewRepresentation)
