@@ -20,6 +20,7 @@ Partial Friend Class InventorHelpers
                 End If
             Else
                 oTList.Add(oItem)
+                Return True
             End If
         Catch
             Err.Clear()
@@ -434,7 +435,7 @@ Partial Friend Class InventorHelpers
                     Err.Clear()
                 End Try
             Next
-
+            Return True
 
         Catch
             Err.Clear()
