@@ -79,10 +79,10 @@ Partial Friend Class InventorHelpers
 
     Friend Function f_Apprentice() As ApprenticeServerComponent
         Try
-            ' Without a cached instance, every call builds a new component that is not stored in
+            ' Without a cached instance, a new component is built once and stored in
             ' g_apprentice.
-            If g_apprentice IsNot Nothing Then Return g_apprentice
-            Return New ApprenticeServerComponent
+            If g_apprentice Is Nothing Then g_apprentice = New ApprenticeServerComponent
+            Return g_apprentice
         Catch ex As Exception : Err.Clear() : End Try
         Return Nothing
     End Function
@@ -122,7 +122,7 @@ Partial Friend Class InventorHelpers
     Friend Function f_Apprentice_Open(ByVal oFullFileName As String, Optional ByVal oApprentice As ApprenticeServerComponent = Nothing) As ApprenticeServerDocument
         Try
             If oApprentice Is Nothing Then
-                ' With no component supplied, f_Apprentice may create a fresh one for this call.
+                ' With no component supplied, f_Apprentice supplies the shared one, creating it once.
                 Return f_Apprentice().Open(oFullFileName)
             Else
                 Return oApprentice.Open(oFullFileName)
@@ -163,14 +163,14 @@ Partial Friend Class InventorHelpers
                     Console.WriteLine(StringLookup.eh(-703979854) & oAppDrawDoc.Sheets.Count)
                 End If
 
-                ' The document is closed before the Finally closes the component.
+                ' The document is closed here; the shared component stays open.
                 oApprenticeDoc.Close()
 
             Catch ex As Exception
                 Console.WriteLine(StringLookup.eh(-703979682) + ex.Message)
             Finally
-                ' When g_apprentice is set, this closes that shared component.
-                oAppServerComp.Close()
+                ' The shared component in g_apprentice is left open for later use.
+                If oAppServerComp IsNot g_apprentice Then oAppServerComp.Close()
             End Try
         End If
     End Sub
