@@ -30,9 +30,9 @@ Partial Friend Class InventorHelpers
             oTDoc.SaveAsInventorDWG(oFullFileName, oSaveCopyAs)
         Catch
             Err.Clear()
-
+            Return False
         End Try
-        ' Save errors are cleared, so success is judged only by whether a file exists at the path
+        ' A failed save returns False. Otherwise success is judged by whether a file exists at the path
         ' afterwards. A file that was already at that path also counts as success.
         Return f_File_exists(oFullFileName)
     End Function
