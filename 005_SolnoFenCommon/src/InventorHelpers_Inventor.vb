@@ -135,7 +135,7 @@ Partial Friend Class InventorHelpers
             ' A 2D sketch returns a copy of its SketchEntities, so later changes to the sketch do
             ' not alter the result.
             If f_Sketch_IsSketch(oSK) = True Then Return f_OBJColl_CopyValuesFromOBJEnumsToObJColl(oSK.SketchEntities)
-            If f_Sketch_IsSketch3D(oSK) = True Then Return f_OBJColl_CopyValuesFromOBJEnumsToObJColl(oSK.SketchSymbols)
+            If f_Sketch_IsSketch3D(oSK) = True Then Return f_OBJColl_CopyValuesFromOBJEnumsToObJColl(oSK.SketchEntities3D)
         Catch
             Err.Clear()
         End Try
@@ -192,7 +192,7 @@ Partial Friend Class InventorHelpers
         If f_String_IsNotEmptyAndNotNothing(oFont) OrElse oFontSize > 0 OrElse oBold IsNot Nothing OrElse oUnderLine IsNot Nothing Then oisFormattedText = True
         Dim oRealText As String = String.Empty
         If oisFormattedText Then oRealText = oRealText & "<StyleOverride"
-        Dim oGT As String = ">"
+        Dim oGT As String = Chr(34)
         If f_String_IsNotEmptyAndNotNothing(oFont) Then oRealText = oRealText & " FaceName=" & Chr(34) & oFont & oGT
         If oFontSize > 0 Then oRealText = oRealText & " CharacterHeight=" & Chr(34) & oFontSize.ToString & oGT
         If oBold IsNot Nothing Then oRealText = oRealText & " Bold=" & Chr(34) & oBold.ToString & oGT
@@ -216,7 +216,7 @@ Partial Friend Class InventorHelpers
 
     Friend Function f_SurfaceBody_InternalOrExternalEdges(ByVal oSBody As Inventor.SurfaceBody, ByVal oInternal As Boolean) As Inventor.EdgeCollection
         Try
-            Dim oEdgeColl As Inventor.ObjectCollection
+            Dim oEdgeColl As Inventor.EdgeCollection
             If oInternal Then
                 ' Internal means concave edges and external means convex edges; faces are then
                 ' derived from these edges.
@@ -224,7 +224,7 @@ Partial Friend Class InventorHelpers
             Else
                 oEdgeColl = oSBody.ConvexEdges
             End If
-            S_OBJColl_UpdateIfEmpty(oEdgeColl)
+            If f_OBJColl_IsNothingOrEmpty(oEdgeColl) Then oEdgeColl = Nothing
             Return oEdgeColl
         Catch
             Err.Clear()
@@ -262,7 +262,7 @@ Partial Friend Class InventorHelpers
                 S_OBJColl_UpdateIfEmpty(oFaces)
                 Return oFaces
             End If
-            Dim oEdgeCollection As Inventor.ObjectCollection = f_SurfaceBody_InternalOrExternalEdges(oSBody, oInternal)
+            Dim oEdgeCollection As Inventor.EdgeCollection = f_SurfaceBody_InternalOrExternalEdges(oSBody, oInternal)
             If oEdgeCollection Is Nothing Then Return Nothing
             For Each oEdge As Object In oEdgeCollection
                 Dim oResult As Inventor.ObjectCollection() = GetEdgeLoopGroups(oEdge)

@@ -2921,8 +2921,8 @@ Namespace Global.Inventor
         Inherits ItemList
     End Class
     Public Class SurfaceBody
-        Public Property ConcaveEdges As [ObjectCollection] = New ObjectCollection
-        Public Property ConvexEdges As [ObjectCollection] = New ObjectCollection
+        Public Property ConcaveEdges As [EdgeCollection] = New EdgeCollection
+        Public Property ConvexEdges As [EdgeCollection] = New EdgeCollection
         Public Property Edges As [Edges] = New Edges
         Public Property Faces As [Faces] = New Faces
         Public Property IsSolid As Boolean
