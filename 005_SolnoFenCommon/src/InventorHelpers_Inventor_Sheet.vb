@@ -250,14 +250,14 @@ Partial Friend Class InventorHelpers
             ' already-formatted path never leaves one behind.
             StartDocumentTransaction(oTR, f_Document_ActiveDocument(), "HoleThreadNote Add QTY")
 
-            ' The compact "<qty>x " form is widened to the spaced form before the prefix is
+            ' The compact "<qty>x " form is widened to the spaced form; otherwise the prefix is
             ' prepended.
-            If f_String_Contains(sText, sQty_non_breaking, True) Then sText = f_String_Replace(sText, sQty_non_breaking, "<qty>   x ")
+            If f_String_Contains(sText, sQty_non_breaking, True) Then sText = f_String_Replace(sText, sQty_non_breaking, "<qty>   x ") Else sText = sQty & sText
 
-            oHoleThreadNote.FormattedHoleThreadNote = sQty & sText
+            oHoleThreadNote.FormattedHoleThreadNote = sText
             ' If the note's displayed text equals the format string just written, the change is
             ' rolled back and False is returned, even though the format was assigned.
-            If f_String_Compare_2Value(oHoleThreadNote.Text.Text, (sQty & sText), False) Then
+            If f_String_Compare_2Value(oHoleThreadNote.Text.Text, sText, False) Then
                 S_Transaction_Abort(oTR)
                 Return False
             End If
