@@ -244,7 +244,7 @@ Partial Friend Class InventorHelpers
                 Return {"Inventor Summary Information", "Inventor Document Summary Information"}.ToList()
 
             Case 3
-                Return {"Inventor Document Summary Information", "Document Summary Information"}.ToList()
+                Return {"Inventor Document Summary Information", "Design Tracking Properties"}.ToList()
 
             Case 4
                 Return {"Users", "Inventor User Defined Properties"}.ToList()
