@@ -89,7 +89,7 @@ Partial Friend Class InventorHelpers
             Dim oFileAssoc As Object
             For Each oFileAssoc In oFileAssocs
                 Dim oParFile As Object = f_VLT_FileAssoc_ParFile(oFileAssoc)
-                Dim fileExtension As String = f_File_extension(f_VLT_File_Name(oFileAssoc))
+                Dim fileExtension As String = f_File_extension(f_VLT_File_Name(oParFile))
                 ' The double negation reads as "extension is idw or dwg"; the comparison is
                 ' case-insensitive.
                 If Not (Not f_String_Compare_2Value(fileExtension, "idw", False) And Not f_String_Compare_2Value(fileExtension, "dwg", False)) Then
@@ -139,7 +139,7 @@ Partial Friend Class InventorHelpers
                         Dim fileExtension As String = f_File_extension(f_VLT_File_Name(File_Child))
                         If Not (Not f_String_Compare_2Value(fileExtension, "idw", False) And Not f_String_Compare_2Value(fileExtension, "dwg", False)) Then
                             If f_String_Compare_2Value(fileExtension, "dwg", False) Then
-                                If Not (File_Child.RefType <> 2) Then
+                                If Not (Assoc_Child.RefType <> 2) Then
                                     f_VLT_DownloadFiles(Of Object)(New Object() {File_Child})
                                 End If
                             Else
@@ -273,9 +273,10 @@ Partial Friend Class InventorHelpers
             Dim oParFiles As New List(Of Object)
             Dim ParFile As Object
             For Each ParFile In ParFiles
-                ' The iteration is built only as a check; the original file is what gets added.
-                If f_VLT_VDF_FileIteration(ParFile) Is Nothing Then Continue For
-                f_List_Add(oParFiles, ParFile, True)
+                ' The iteration built from the file is what gets added.
+                Dim oFileIter As Object = f_VLT_VDF_FileIteration(ParFile)
+                If oFileIter Is Nothing Then Continue For
+                f_List_Add(oParFiles, oFileIter, True)
             Next
 
             ' When no file yields an iteration, nothing is acquired and Nothing is returned.
@@ -287,7 +288,7 @@ Partial Friend Class InventorHelpers
             f_VLT_VDF_Settings_AcquireFilesSettings_DefaultAcquisitionOption(oAcquireFilesSettings, 1)
             f_VLT_VDF_Settings_AcquireFilesSettings_OrganizeFilesRelativeToCommonVaultRoot(oAcquireFilesSettings, True)
             ' The settings must be complete before AcquireFiles runs, since it reads them once.
-            f_VLT_VDF_Settings_AcquireFilesSettings_AddEntityToAcquire(oAcquireFilesSettings, oParFiles.ToArray)
+            If Not f_VLT_VDF_Settings_AcquireFilesSettings_AddEntityToAcquire(oAcquireFilesSettings, oParFiles.ToArray) Then Return Nothing
             Dim oAcquisitionResults As Object = f_VLT_Connection_FileManager_AcquireFiles(oAcquireFilesSettings)
             Return f_OBJColl_ConvertToList(Of T)(oAcquisitionResults.FileResults)
 
