@@ -166,6 +166,13 @@ Partial Friend Module Localizer
 
             Dim strSrc = GetModuleId(Assembly.GetCallingAssembly())
 
+            AddHandler cmb.Disposed,
+                Sub(s As Object, e As EventArgs)
+                    SyncLock g_syncLock
+                        _localizedComboBoxes.Remove(cmb)
+                    End SyncLock
+                End Sub
+
             cmb.DrawMode = DrawMode.OwnerDrawFixed
             AddHandler cmb.DrawItem,
                 Sub(s As Object, e As DrawItemEventArgs)
@@ -222,6 +229,13 @@ Partial Friend Module Localizer
             End SyncLock
 
             Dim strSrc = GetModuleId(Assembly.GetCallingAssembly())
+
+            AddHandler grid.Disposed,
+                Sub(s As Object, e As EventArgs)
+                    SyncLock g_syncLock
+                        _localizedDgvComboCols.Remove(column)
+                    End SyncLock
+                End Sub
 
             AddHandler grid.CellFormatting,
                 Sub(s As Object, e As DataGridViewCellFormattingEventArgs)
