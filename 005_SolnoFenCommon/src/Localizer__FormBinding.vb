@@ -267,8 +267,8 @@ Partial Friend Module Localizer
             Catch
             End Try
 
-            If autoSizeActive Then
-                Dim szLoc As Tuple(Of Integer) = Nothing
+            Dim szLoc As Tuple(Of Integer) = Nothing
+            If autoSizeActive OrElse buf_sizeLocDer.TryGetValue(ctl, szLoc) Then
                 If Not buf_sizeLocDer.TryGetValue(ctl, szLoc) Then
                     szLoc = Tuple.Create(ctl.Width)
                     buf_sizeLocDer.Add(ctl, szLoc)
@@ -312,7 +312,12 @@ Partial Friend Module Localizer
             Dim szTxtSource = fnt.Size - 1.0F
             Dim szAllOfFont = fnt
             If szTxtSource >= 7.0F AndAlso szTxtSource < fnt.Size Then
-                Dim tmpFont = New Font(fnt.FontFamily, szTxtSource, fnt.Style)
+                ' The shrunk font is made once per control and reused by later passes.
+                Dim tmpFont As Font = Nothing
+                If Not buf_fntLocShrunk.TryGetValue(ctl, tmpFont) Then
+                    tmpFont = New Font(fnt.FontFamily, szTxtSource, fnt.Style)
+                    buf_fntLocShrunk.Add(ctl, tmpFont)
+                End If
                 szAllOfFont = tmpFont
                 ctl.Font = tmpFont
             End If
@@ -456,6 +461,9 @@ Partial Friend Module Localizer
 
     ''' <summary>Speichert die urspruengliche Schriftart eines Controls.</summary>
     Private ReadOnly buf_fntLocSource As New System.Runtime.CompilerServices.ConditionalWeakTable(Of Control, Font)()
+
+    ''' <summary>Speichert die einmal angelegte verkleinerte Schriftart eines Controls.</summary>
+    Private ReadOnly buf_fntLocShrunk As New System.Runtime.CompilerServices.ConditionalWeakTable(Of Control, Font)()
 
     ''' <summary>Speichert die urspruengliche Breite eines AutoSize-Controls.</summary>
     Private ReadOnly buf_sizeLocDer As New System.Runtime.CompilerServices.ConditionalWeakTable(Of Control, Tuple(Of Integer))()
