@@ -1453,6 +1453,7 @@ Module M_Draw_Balloons
                     oBalloon.Position = oPositions(1)
                     oOtherBalloon.Position = oPositions(0)
                     oColTest = True
+                    oLines(0) = m_TG.CreateLineSegment2d(oBalloon.Position, oBalloon.Leader.AllLeafNodes(1).Position)
                 End If
 
             End If
