@@ -97,16 +97,16 @@ Module M_Draw_Dims_Overall_Dimensions
             Dim fyx As Integer = 2
             If fliptop = False Then fyx = 3
             Dim obs = oAutoDim.f_GetfilteredIntentsofSimilarIntent(lisT, obInte, fyx)
-            obs.OrderBy(Function(s) s.PointOnSheet.Y)
+            Dim obsSorted = obs.OrderBy(Function(s) s.PointOnSheet.Y)
             If fliptop = True Then
-                _GFilter_from_Keypoint = obs.First
+                _GFilter_from_Keypoint = obsSorted.First
             Else
-                _GFilter_from_Keypoint = obs.Last
+                _GFilter_from_Keypoint = obsSorted.Last
             End If
         Else
             Dim obs = oAutoDim.f_GetfilteredIntentsofSimilarIntent(lisT, obInte, 1)
-            obs.OrderBy(Function(s) s.PointOnSheet.X)
-            _GFilter_from_Keypoint = obs.First
+            Dim obsSorted = obs.OrderBy(Function(s) s.PointOnSheet.X)
+            _GFilter_from_Keypoint = obsSorted.First
         End If
 
         'ha nem mukodik az autokereso, akkor az intent visszaejtese
