@@ -105,7 +105,10 @@ Retry:
             For Each candidate As Tuple(Of Assembly, String) In candidates
                 Using K_stream As Stream = candidate.Item1.GetManifestResourceStream(candidate.Item2)
                     If K_stream IsNot Nothing Then
-                        Dim loaded As New Bitmap(K_stream)
+                        Dim k_mem As New MemoryStream()
+                        K_stream.CopyTo(k_mem)
+                        k_mem.Position = 0
+                        Dim loaded As New Bitmap(k_mem)
                         Dim pic As IPictureDisp = M_PictureInterop.f_bitmapToIPictureDisp(loaded)
                         bmp = loaded
                         SyncLock mLock_icons
