@@ -33,7 +33,7 @@ Friend Module M_PictureInterop
 
                 ' The HBITMAP is a separate GDI object, so disposing canvas at End Using does not
                 ' affect it.
-                Dim hBmp As IntPtr = canvas.GetHbitmap()
+                Dim hBmp As IntPtr = canvas.GetHbitmap(Color.FromArgb(0, 0, 0, 0))
 
                 Dim iid As Guid
                 Dim desc As PictureDesc
