@@ -129,6 +129,10 @@ Friend Class ReplaceTitleBlockWorker
 
             'close the procedure in case no title block and no border block
             If oBorderDefs.Count < 1 And oTitleBlockDefs.Count < 1 Then
+                If bDocOpen = False Then
+                    QuaneRia.GuiFactory.f_close_Doc(bm_oDrawing, True)
+                End If
+                QuaneRia.GuiFactory.Deactive_Silent_IV(True)
                 Exit Sub
             End If
 
@@ -170,8 +174,8 @@ Friend Class ReplaceTitleBlockWorker
                             'load doc derived doc title fragments
                             DrawingDocx = QuaneRia.GuiFactory.f_Get_Doc_also_if_not_saved(DrawingDocx, QuaneRia.GuiFactory.f_Document_FullFileName(DrawingDocx), False)
 
-                            ' An exception in one drawing is shown on the status bar, and the
-                            ' drawing is still passed to SaveAndCloseDrawing before the next one.
+                            ' An exception in one drawing is shown on the status bar and logged,
+                            ' and the drawing is not saved; one loaded in the background is closed.
                             Try
                                 'Copy title block fragment in remained doc
                                 If PrepareDrawing(DrawingDocx, QuaneRia.GuiFactory.f_Document_FullFileName(DrawingDocx), i, iCountReferencedDocs, oTitleBlockDefs, oBorderDefs) = False Then
@@ -184,7 +188,10 @@ Friend Class ReplaceTitleBlockWorker
                                 CopyDefinitions(DrawingDocx, oTitleBlockDefs, oBorderDefs)
                             Catch ex As Exception
                                 QuaneRia.GuiFactory.f_StatusBar(ex.Message)
+                                LogError(DrawingDocx, QuaneRia.GuiFactory.f_Document_FullFileName(DrawingDocx), ex.Message)
                                 Err.Clear()
+                                QuaneRia.GuiFactory.S_Temp_File_Check_to_close_if_loaded_in_BG(DrawingDocx, True)
+                                Continue For
                             End Try
                             'save if was open, close if was closed
                             SaveAndCloseDrawing(DrawingDocx, bm_Derived_Doc_Update_LogOpen)
@@ -232,11 +239,19 @@ Friend Class ReplaceTitleBlockWorker
                                         CopyDefinitions(oDoc, oTitleBlockDefs, oBorderDefs)
                                     Catch ex As Exception
                                         QuaneRia.GuiFactory.f_StatusBar(ex.Message)
+                                        LogError(oDoc, rProjecName, ex.Message)
                                         Err.Clear()
+                                        QuaneRia.GuiFactory.S_Temp_File_Check_to_close_if_loaded_in_BG(oDoc, True)
+                                        Continue For
                                     End Try
                                     'save if was open, close if was closed
                                     SaveAndCloseDrawing(oDoc, bm_Derived_Doc_Update_LogOpen)
 
+                                ElseIf oDoc IsNot Nothing AndAlso QuaneRia.GuiFactory.f_Is_Doc_a_Drawing(oDoc) = False Then
+                                    LogError(oDoc, rProjecName, Name(1))
+                                    If QuaneRia.GuiFactory.f_Is_Document_Opened(oDoc, String.Empty) = False Then
+                                        QuaneRia.GuiFactory.f_close_Doc(oDoc, True)
+                                    End If
                                 End If
                             End If
                         End If
@@ -599,8 +614,7 @@ Friend Class ReplaceTitleBlockWorker
 
 
     ''' <summary>
-    ''' Follows the title block rules, but after adding a missing border it still runs the replace
-    ''' step for it.
+    ''' Follows the title block rules.
     ''' </summary>
     Private Sub CopyBorderDefs(ByRef oDoc As Inventor.DrawingDocument, ByVal oBorderDefs As List(Of Inventor.BorderDefinition))
 
@@ -609,19 +623,17 @@ Friend Class ReplaceTitleBlockWorker
             If Not QuaneRia.GuiFactory.f_AI_Dwg_BorderDef_IsDefault(oBorderDef) Then
 
                 If bm_CopyTitleBlockFragment OrElse Not HasFragmentAttribute(oDoc, QuaneRia.GuiFactory.f_AI_Dwg_BorderDef_GetName(oBorderDef), False, False) Then
-                    ' Unlike the title block path, this runs before the existence check, so it
-                    ' also runs for a border skipped just below.
-                    HasFragmentAttribute(oDoc, QuaneRia.GuiFactory.f_AI_Dwg_BorderDef_GetName(oBorderDef), True, True)
-
                     If BorderDefExists(oDoc, QuaneRia.GuiFactory.f_AI_Dwg_BorderDef_GetName(oBorderDef)) = False Then
 
                         If bm_UpdateTitleBlockFragment = False Then
                             Continue For
                         Else
                             CopyNewBorderDef(oDoc, oBorderDef)
-
+                            Continue For
                         End If
                     End If
+
+                    HasFragmentAttribute(oDoc, QuaneRia.GuiFactory.f_AI_Dwg_BorderDef_GetName(oBorderDef), True, True)
 
                     ' Searches the master list, so this returns the first master border with this
                     ' name.
@@ -651,6 +663,7 @@ Friend Class ReplaceTitleBlockWorker
     Private Sub CopyNewBorderDef(ByRef oDoc As Inventor.DrawingDocument, ByVal oBorderDef As Inventor.BorderDefinition)
         Try
             Dim oBorderDefName As Inventor.BorderDefinition = QuaneRia.GuiFactory.f_AI_Dwg_BorderDef_CopyTo(oBorderDef, oDoc, False)
+            HasFragmentAttribute(oDoc, QuaneRia.GuiFactory.f_AI_Dwg_BorderDef_GetName(oBorderDef), True, True)
             If QuaneRia.GuiFactory.f_AI_Dwg_BorderDef_GetName(oBorderDefName) = QuaneRia.GuiFactory.f_AI_Dwg_BorderDef_GetName(oBorderDef) Then
                 Exit Sub
             End If
