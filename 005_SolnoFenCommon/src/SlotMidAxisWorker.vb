@@ -130,9 +130,9 @@ Friend Class SlotMidAxisWorker
     Private Sub CheckSelectedObj(ByVal oObj As Object)
 
         Try
-            ' Only objects of this type code are passed on. The Catch keeps one bad selection from
+            ' Only objects of these type codes are passed on. The Catch keeps one bad selection from
             ' stopping the loop in SetWorker.
-            If GuiFactory.f_AI_Obj_GetType(oObj) = 67119408 Then
+            If GuiFactory.f_AI_Obj_GetType(oObj) = 67119408 Or GuiFactory.f_AI_Obj_GetType(oObj) = 67119520 Then
                 Dim oTmp = oObj
                 SetWorker(oTmp)
             End If
@@ -363,6 +363,8 @@ Friend Class SlotMidAxisWorker
                     AddFaceAndTangentsToColl(oFace, oTangentColl)
                     sFirstFaceName = m_sGetNameFromImpFace(oFeature)
                 Catch
+                    oFeature = Nothing
+                    Exit For
                 End Try
 
                 ' cWPs, cWAx and cWPl are emptied before each creation attempt. That way
@@ -542,10 +544,11 @@ Friend Class SlotMidAxisWorker
                         bnLastNode = oNode
                     Next
 
-                    CloseTransaction(oTrans)
                 End If
             End If
         End If
+
+        CloseTransaction(oTrans)
 
     End Sub
 
@@ -988,7 +991,7 @@ Friend Class SlotMidAxisWorker
 
         Next
 
-        If oEge Is Nothing Then
+        If oObje Is Nothing Then
             create_2WorkPointsAtVertexByFirstFaceName_1Edge = False
         ElseIf CreateAxisOnSketchArcs(oEge, oFeature, oObje) Then
             create_2WorkPointsAtVertexByFirstFaceName_1Edge = True
@@ -1019,6 +1022,8 @@ Friend Class SlotMidAxisWorker
             End If
 
         Next
+
+        If aPoints.Count < 2 Then Return Nothing
 
         ' This needs at least two qualifying arc edges, since aPoints(1) is read directly. oLS1
         ' stays set for sizing in Create_WP_WA_ConstructionForUserAxis.
