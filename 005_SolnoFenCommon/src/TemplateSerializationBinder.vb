@@ -7,7 +7,7 @@ Friend Class TemplateSerializationBinder
         ' binding.
         Dim requestedType As Type = System.Reflection.Assembly.GetExecutingAssembly().GetType(typeName)
         If requestedType Is Nothing Then
-            Return MyBase.BindToType(Nothing, typeName)
+            Return MyBase.BindToType(assemblyName, typeName)
         Else
             Return requestedType
         End If
