@@ -162,10 +162,10 @@ Friend Class VisualityWorker
             workingWorkerEnd()
 
         Catch
-
+            Throw
         End Try
 
-        ' This line is also reached after the empty Catch. The early Returns above skip it and
+        ' The rethrow in the Catch and the early Returns above skip this line and
         ' leave the UI restore to Run.
         GuiFactory.f_StatusBar(StringLookup.eh(-703964483))
         workingWorkerUIActive()
@@ -600,6 +600,8 @@ Friend Class VisualityWorker
                     MsgBox(StringLookup.eh(-703965151), MsgBoxStyle.Information, StringLookup.eh(-703965022))
                     Return False
                 End Try
+                bDesignvView = True
+                Return True
             End If
         Else
             Return True
