@@ -130,7 +130,7 @@ Public Class fPropertyComposer
         Call Me.fPropertyComposer_Load()
         Call Me.f_Form_SetSelectedProperty()
         Call Me.f_PropertyComposer_Get_TextTemplate()
-
+        Return Me._SelectedTemplateSegments
 
     End Function
     Private Function f_PropertyComposer_CloseBTN_Click(_SelectedDescriptor As List(Of InventorHelpers.C_RichTextBox_ResolvedTemplateSegment)) As Boolean
@@ -273,6 +273,7 @@ Public Class fPropertyComposer
         Dim oEnumType As InventorHelpers.Enum_PropertySource = Me.f_Form_get_PropTypeCmb()
         Select Case oEnumType
             Case InventorHelpers.Enum_PropertySource.Custom
+                If Me._oAllPropsList Is Nothing Then Me._oAllPropsList = New List(Of Object)
                 Call Me._oAllPropsList.Add(GuiFactory.f_iPropertyDescriptor_Iproperty_Create_Custom(Me.cmbTemplateDocuments.Text, Me.txtAddCustom.Text))
         End Select
         Call Me.f_Form_ButtonCommandChange_cmbPropertySet()
@@ -500,6 +501,8 @@ Public Class fPropertyComposer
             ' the active document is an assembly.
             If QuaneRia.GuiFactory.f_Is_Doc_an_Assembly(QuaneRia.GuiFactory.f_Document_ActiveDocument()) = True Then
                 btnSelOpendDocs.Enabled = True
+            Else
+                btnSelOpendDocs.Enabled = False
             End If
 
             ' In this mode the document type follows the chosen document (see
