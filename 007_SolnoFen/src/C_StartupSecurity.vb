@@ -82,6 +82,7 @@ Friend NotInheritable Class TrustVerifier
         Try
             Dim actionId As Guid = ActionGuid
             Dim result As Integer = WinVerifyTrust(IntPtr.Zero, actionId, dataPtr)
+            data = CType(Marshal.PtrToStructure(dataPtr, GetType(WintrustData)), WintrustData)
             data.StateAction = 2UI
             Marshal.StructureToPtr(data, dataPtr, False)
             WinVerifyTrust(IntPtr.Zero, actionId, dataPtr)
