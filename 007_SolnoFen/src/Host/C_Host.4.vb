@@ -282,10 +282,9 @@ Namespace Host
                 If versionFolders Is Nothing OrElse versionFolders.Length = 0 Then
                     Return String.Empty
                 End If
-                ' Folder names are sorted in descending ordinal order, so the first folder that
-                ' holds the module file wins. The comparison is by character, not by number: "1.9"
-                ' sorts ahead of "1.10".
-                Array.Sort(versionFolders, Function(left As String, right As String) String.Compare(IO.Path.GetFileName(right), IO.Path.GetFileName(left), StringComparison.Ordinal))
+                ' Folder names are sorted in descending order, so the first folder that holds the
+                ' module file wins. Runs of digits compare by number: "1.10" sorts ahead of "1.9".
+                Array.Sort(versionFolders, Function(left As String, right As String) CompareVersionNames(IO.Path.GetFileName(right), IO.Path.GetFileName(left)))
                 For Each versionFolder As String In versionFolders
                     Dim candidate As String = IO.Path.Combine(versionFolder, moduleName & StringTable.GetString(-1473268316))
                     If IO.File.Exists(candidate) Then
@@ -297,6 +296,39 @@ Namespace Host
                 Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473255915), moduleName, ex.Message))
                 Return String.Empty
             End Try
+        End Function
+
+        Private Shared Function CompareVersionNames(left As String, right As String) As Integer
+            Dim i As Integer = 0
+            Dim j As Integer = 0
+            While i < left.Length AndAlso j < right.Length
+                If left(i) >= "0"c AndAlso left(i) <= "9"c AndAlso right(j) >= "0"c AndAlso right(j) <= "9"c Then
+                    Dim startLeft As Integer = i
+                    Dim startRight As Integer = j
+                    While i < left.Length AndAlso left(i) >= "0"c AndAlso left(i) <= "9"c
+                        i += 1
+                    End While
+                    While j < right.Length AndAlso right(j) >= "0"c AndAlso right(j) <= "9"c
+                        j += 1
+                    End While
+                    Dim leftRun As String = left.Substring(startLeft, i - startLeft).TrimStart("0"c)
+                    Dim rightRun As String = right.Substring(startRight, j - startRight).TrimStart("0"c)
+                    Dim runResult As Integer = leftRun.Length.CompareTo(rightRun.Length)
+                    If runResult = 0 Then
+                        runResult = String.CompareOrdinal(leftRun, rightRun)
+                    End If
+                    If runResult <> 0 Then
+                        Return runResult
+                    End If
+                Else
+                    If left(i) <> right(j) Then
+                        Return left(i).CompareTo(right(j))
+                    End If
+                    i += 1
+                    j += 1
+                End If
+            End While
+            Return (left.Length - i).CompareTo(right.Length - j)
         End Function
 
         Private Function CheckTrustLevel(folder As String, filePath As String) As String
