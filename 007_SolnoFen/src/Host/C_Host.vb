@@ -458,7 +458,7 @@ Partial Public Class C_Host
                     If Not Logger.tx(grandParentDir) Then
                         Dim sharedDir = Logger.dq(grandParentDir)
                         If IO.Directory.Exists(sharedDir) Then
-                            Dim indexed = LoadIndexedAssembly(sharedDir, simpleName)
+                            Dim indexed = LoadIndexedAssembly(sharedDir, args.Name)
                             If indexed IsNot Nothing Then
                                 Return indexed
                             End If
