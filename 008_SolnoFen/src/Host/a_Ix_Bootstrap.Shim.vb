@@ -471,6 +471,11 @@ Namespace Host
                 If Version.TryParse(parsePart, parsedVersion) AndAlso Not parsedVersion Is Nothing Then
                     Return parsedVersion
                 End If
+
+                Dim majorOnly As Integer
+                If Integer.TryParse(parsePart, majorOnly) AndAlso majorOnly >= 0 Then
+                    Return New Version(majorOnly, 0, 0)
+                End If
             Catch
             End Try
 
