@@ -34,7 +34,9 @@ Module LorlatoLib
 
             Dim b As Byte() = Encoding.UTF8.GetBytes(s)
             ' BitConverter gives "AB-CD" for two bytes; removing the dash leaves four hex digits.
-            Return BitConverter.ToString(SHA256.Create.ComputeHash(b), 0, 2).Replace("-", String.Empty)
+            Using h As SHA256 = SHA256.Create
+                Return BitConverter.ToString(h.ComputeHash(b), 0, 2).Replace("-", String.Empty)
+            End Using
         Catch
             Return s
         End Try
@@ -52,7 +54,7 @@ Module LorlatoLib
 
             Dim m As Match = AnonRe.Match(msg)
             If m.Success = False Then Return msg
-            Dim name As String = m.Groups(1).Value
+            Dim name As String = m.Groups(2).Value
             Dim suffix As String = m.Groups(3).Value
             Dim rep As String
             ' With nothing after the user segment the replacement has one tag; otherwise a second
@@ -108,8 +110,8 @@ Module LorlatoLib
             Dim fi As New IO.FileInfo(p)
             If fi.Length < 5 * 1024 * 1024 Then Return
             Dim all As String() = IO.File.ReadAllLines(p, Encoding.UTF8)
-            Dim kept As String() = all.Where(Function(l) l.Contains(" [Alert] ")).ToArray()
-            ' keep alert lines only
+            Dim kept As String() = all.Where(Function(l) l.Contains("][" & E_Level.Alert.ToString() & "] ")).ToArray()
+            ' keep alert lines only, under the name that s_log writes for their level
             Dim arch As String = p & ".2"
             ' File.Move on .NET Standard 2.0 cannot overwrite, so the old archive is deleted
             ' first. Only one archive generation exists.
@@ -174,7 +176,9 @@ Module LorlatoLib
         Try
 
             Dim b As Byte() = Encoding.UTF8.GetBytes(text)
-            Return f_hex(SHA256.Create.ComputeHash(b))
+            Using h As SHA256 = SHA256.Create
+                Return f_hex(h.ComputeHash(b))
+            End Using
         Catch ex As Exception
             s_log(E_Level.Fault, $"Hash failed: {ex.Message}")
             Return Nothing
@@ -185,7 +189,9 @@ Module LorlatoLib
 
         Try
 
-            Return f_hex(SHA256.Create.ComputeHash(data))
+            Using h As SHA256 = SHA256.Create
+                Return f_hex(h.ComputeHash(data))
+            End Using
         Catch ex As Exception
             s_log(E_Level.Fault, $"Hash failed: {ex.Message}")
             Return Nothing
@@ -202,7 +208,9 @@ Module LorlatoLib
 
             Dim k As Byte() = Encoding.UTF8.GetBytes(key)
             Dim m As Byte() = Encoding.UTF8.GetBytes(text)
-            Return f_hex(New HMACSHA256(k).ComputeHash(m))
+            Using h As New HMACSHA256(k)
+                Return f_hex(h.ComputeHash(m))
+            End Using
         Catch ex As Exception
             s_log(E_Level.Fault, $"Hmac failed: {ex.Message}")
             Return Nothing
@@ -434,6 +442,8 @@ Module LorlatoLib
         End Try
     End Function
 
+    <ThreadStatic> Private s_folderLogging As Boolean
+
     Friend Function f_folder(path As String) As Boolean
 
         Try
@@ -441,7 +451,14 @@ Module LorlatoLib
             If IO.Directory.Exists(path) = False Then IO.Directory.CreateDirectory(path)
             Return True
         Catch ex As Exception
-            s_log(E_Level.Fault, $"Folder failed: {ex.Message}")
+            ' The log call resolves the trace folder through here, so a nested failure is not logged again.
+            If s_folderLogging = True Then Return False
+            s_folderLogging = True
+            Try
+                s_log(E_Level.Fault, $"Folder failed: {ex.Message}")
+            Finally
+                s_folderLogging = False
+            End Try
             Return False
         End Try
     End Function
