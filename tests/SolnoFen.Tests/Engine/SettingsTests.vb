@@ -18,6 +18,17 @@ Public Class SettingsTests
         Assert.Equal({"modA"}, M_Settings.f_moduleIds())
     End Sub
 
+    ' A data folder that cannot be made (here the config folder is a file) fails the job, and the process lives on.
+    <Fact>
+    Public Sub AnUncreatableDataFolderFailsTheJobWithoutEndingTheProcess()
+        EngineHome.s_fresh()
+        Dim config As String = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
+        Directory.CreateDirectory(Path.GetDirectoryName(config))
+        File.WriteAllText(config, "")
+        Assert.Empty(M_Settings.f_moduleIds())
+        Assert.ThrowsAny(Of IOException)(Function() M_Settings.f_get("modA"))
+    End Sub
+
     <Fact>
     Public Sub LoadedSeatAndKeyRecordsKeepCaseInsensitiveKeys()
         Dim seat = SolnoFen.Global.LorlatoLib.f_parse(Of C_SeatRecord)("{""modules"":{""ModA"":true},""trialOverride"":{""ModA"":true}}")
