@@ -113,6 +113,20 @@ Public Class HostRunTimeTests
     End Sub
 
     <Fact>
+    Public Sub AHotLoadTakesTheVersionFolderOfTheHighestNumber()
+        Dim v1 As String = HostTests.mInstall("HostModule")
+        Dim host As C_Host = mActivate()
+        For Each v In {v1.Replace("v1.0.0_test", "v9.0.0_test"), v1.Replace("v1.0.0_test", "v10.0.0_test")}
+            Directory.CreateDirectory(v)
+            File.Copy(Path.Combine(v1, "HostModule.dll"), Path.Combine(v, "HostModule-1473268316"))
+        Next
+        Assert.Empty(f_service(Of Func(Of String, String))("-1473256916")("HostModule"))
+        Assert.StartsWith(v1.Replace("v1.0.0_test", "v10.0.0_test"), SolnoFen.Common.M_HotLoader.f_sessions().Single().DllPath)
+        Assert.Empty(f_service(Of Func(Of String, String))("-1473256945")("HostModule"))
+        host.Deactivate()
+    End Sub
+
+    <Fact>
     Public Sub OneHostRunsTheSessionAndAnotherTakesItOverOnItsPeriodicCheck()
         HostTests.mInstall("Alpha")
         Dim free As Func(Of Boolean) = Function()
