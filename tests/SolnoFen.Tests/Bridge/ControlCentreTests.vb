@@ -290,4 +290,13 @@ Public Class ControlCentreTests
                        End Sub)
     End Sub
 
+    ' A module icon whose border is already transparent, as most are: its black pixels stay.
+    <Fact>
+    Public Sub AnIconWithATransparentBorderKeepsItsBlackPixels()
+        Using icon As New Drawing.Bitmap(32, 32)
+            icon.SetPixel(16, 16, Drawing.Color.Black)
+            Assert.Equal(Drawing.Color.Black.ToArgb(), CType(MainForm.MakeEdgeColorTransparent(icon), Drawing.Bitmap).GetPixel(16, 16).ToArgb())
+        End Using
+    End Sub
+
 End Class
