@@ -116,4 +116,11 @@ Public Class DeskTests
                        End Sub)
     End Sub
 
+    ' The data folder cannot be made, as a file stands in its place: the check still ends.
+    <Fact>
+    Public Sub TheHeadlessCheckEndsWhenItsDataFolderCannotBeMade()
+        File.WriteAllText(Path.Combine(m_root, "config"), String.Empty)
+        M_DeskLauncher.s_runValidate()
+    End Sub
+
 End Class
