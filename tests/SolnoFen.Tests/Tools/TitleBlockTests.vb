@@ -31,4 +31,31 @@ Public Class TitleBlockTests
         Assert.Empty(errs)
     End Sub
 
+    <Fact>
+    Public Sub ALoggedBorderMissingFromTheTargetIsCopiedOnce()
+        g_inventorApplication = New Application
+        Dim master As New DrawingDocument With {.DocumentType = DocumentTypeEnum.kDrawingDocumentObject, .FullFileName = "/m.idw"}
+        Dim target As New DrawingDocument With {.DocumentType = DocumentTypeEnum.kDrawingDocumentObject, .FullFileName = "/t.idw"}
+        g_inventorApplication.Documents.VisibleDocuments.Store(target)
+        master.BorderDefinitions.Store(New BorderDefinition With {.Name = "D"})
+        Dim rules As New Dictionary(Of String, Object) From {
+            {"bm_oDrawing", master}, {"bm_oSketchedDoc", New List(Of DrawingDocument) From {target}}, {"bm_UpdateTitleBlockFragment", True},
+            {"bm_Titleblock_Border_To_Update_Log", New List(Of Tuple(Of String, String, String, String)) From {Tuple.Create("D", "x", "", "")}}}
+
+        Call New ReplaceTitleBlockWorker(rules).Run()
+
+        Assert.Equal({"D"}, target.BorderDefinitions.Items.Cast(Of BorderDefinition)().Select(Function(d) d.Name))
+    End Sub
+
+    <Fact>
+    Public Sub WithNothingLoggedToCopyTheSilentModeEnds()
+        g_inventorApplication = New Application
+        Dim master As New DrawingDocument With {.DocumentType = DocumentTypeEnum.kDrawingDocumentObject, .FullFileName = "/m.idw"}
+        master.TitleBlockDefinitions.Store(New TitleBlockDefinition With {.Name = "A"})
+
+        Call New ReplaceTitleBlockWorker(New Dictionary(Of String, Object) From {{"bm_oDrawing", master}}).Run()
+
+        Assert.False(g_inventorApplication.SilentOperation)
+    End Sub
+
 End Class
