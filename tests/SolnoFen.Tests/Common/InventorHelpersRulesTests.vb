@@ -61,6 +61,20 @@ Public Class InventorHelpersPathRulesTests
         Assert.Equal("", helpers.f_File_extension("readme"))
         Assert.Equal("dir/b.part", helpers.f_File_FullFileNameWithoutExtension("dir/b.part.ipt"))
     End Sub
+
+    <Fact>
+    Public Sub A_move_over_a_file_replaces_it_and_a_failed_move_keeps_it()
+        Dim dir = IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())).FullName
+        Dim source = IO.Path.Combine(dir, "a.ipt"), dest = IO.Path.Combine(dir, "b.ipt")
+        IO.File.WriteAllText(dest, "old")
+        Assert.False(helpers.f_AI_File_MoveOverwrite(source, dest))
+        Assert.Equal("old", IO.File.ReadAllText(dest))
+        IO.File.WriteAllText(source, "new")
+        Assert.True(helpers.f_AI_File_MoveOverwrite(source, dest))
+        Assert.Equal("new", IO.File.ReadAllText(dest))
+        Assert.False(IO.File.Exists(source))
+        IO.Directory.Delete(dir, True)
+    End Sub
 End Class
 
 ''' <summary>Rules that map names to property sets, sides and view orientations.</summary>
