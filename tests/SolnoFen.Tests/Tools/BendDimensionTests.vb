@@ -44,4 +44,11 @@ Public Class BendDimensionTests
         Assert.Equal(0, sheet.DrawingDimensions.OrdinateDimensionSets.Count + sheet.DrawingDimensions.BaselineDimensionSets.Count)
     End Sub
 
+    <Fact>
+    Public Sub BendLinesOfMirroredSlopesAreNotGroupedAsOneDirection()
+        Dim rising = GuiFactory.Vector2Angle(New UnitVector2d With {.X = 0.6, .Y = 0.8})
+        Assert.NotEqual(rising, GuiFactory.Vector2Angle(New UnitVector2d With {.X = 0.6, .Y = -0.8}))
+        Assert.Equal(rising, GuiFactory.Vector2Angle(New UnitVector2d With {.X = -0.6, .Y = -0.8}))
+    End Sub
+
 End Class
