@@ -521,16 +521,13 @@ Partial Friend Class InventorHelpers
     Friend Function f_AI_Geo_Arc3dSameStartPoint(ByVal oArc3d As Inventor.Arc3d, ByVal oFound_ARC3d As Inventor.Arc3d) As Boolean
         Try
 
-            ' Each coordinate is rounded to 2 decimals in internal units before comparing, so
-            ' points in the same rounding bucket match. For example, 0.111 and 0.119 both become
-            ' 0.11 and are equal. Points straddling a bucket edge do not match even when very
-            ' close: 0.124 and 0.126 are 0.002 apart but become 0.12 and 0.13. Math.Round here
-            ' uses the default midpoint-to-even rule. Because And does not short-circuit, all six
-            ' start-point lookups run. If either curve yields Nothing, reading .X throws and the
-            ' Catch returns False.
-            If Math.Round(f_AI_Geo_CurveStartPoint(oArc3d).X, 2) = Math.Round(f_AI_Geo_CurveStartPoint(oFound_ARC3d).X, 2) _
-                And Math.Round(f_AI_Geo_CurveStartPoint(oArc3d).Y, 2) = Math.Round(f_AI_Geo_CurveStartPoint(oFound_ARC3d).Y, 2) _
-                And Math.Round(f_AI_Geo_CurveStartPoint(oArc3d).Z, 2) = Math.Round(f_AI_Geo_CurveStartPoint(oFound_ARC3d).Z, 2) Then
+            ' Each coordinate pair matches when it differs by less than 0.01 in internal units,
+            ' so 0.124 and 0.126, only 0.002 apart, match. Because And does not short-circuit,
+            ' all six start-point lookups run. If either curve yields Nothing, reading .X throws
+            ' and the Catch returns False.
+            If Math.Abs(f_AI_Geo_CurveStartPoint(oArc3d).X - f_AI_Geo_CurveStartPoint(oFound_ARC3d).X) < 0.01 _
+                And Math.Abs(f_AI_Geo_CurveStartPoint(oArc3d).Y - f_AI_Geo_CurveStartPoint(oFound_ARC3d).Y) < 0.01 _
+                And Math.Abs(f_AI_Geo_CurveStartPoint(oArc3d).Z - f_AI_Geo_CurveStartPoint(oFound_ARC3d).Z) < 0.01 Then
                 Return True
             Else
                 Return False
