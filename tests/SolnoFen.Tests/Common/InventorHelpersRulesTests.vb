@@ -75,6 +75,19 @@ Public Class InventorHelpersPathRulesTests
         Assert.False(IO.File.Exists(source))
         IO.Directory.Delete(dir, True)
     End Sub
+
+    <Fact>
+    Public Sub The_most_relevant_drawing_lies_in_the_model_folder_before_one_in_a_subfolder()
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), IO.Path.GetRandomFileName())
+        Dim model As String = IO.Path.Combine(dir, "p.ipt"), inSub As String = IO.Path.Combine(dir, "sub", "p.idw"), beside As String = IO.Path.Combine(dir, "p.idw")
+        IO.Directory.CreateDirectory(IO.Path.Combine(dir, "sub"))
+        For Each f In {model, inSub, beside}
+            IO.File.WriteAllText(f, "")
+        Next
+        Dim doc As New Document With {.FullFileName = model}
+        Assert.Equal(beside, helpers.f_Drawing_Get_theMostrelevantDrawingPathOFMoreDrawings(doc, {inSub, beside}))
+        IO.Directory.Delete(dir, True)
+    End Sub
 End Class
 
 ''' <summary>Rules that map names to property sets, sides and view orientations.</summary>
@@ -109,6 +122,27 @@ Public Class InventorHelpersNameRulesTests
         Assert.Equal(CType(10768, ViewOrientationTypeEnum), helpers.f_Camera_FP_ViewOrientationTypeEnum("TopLeft"))
         Assert.Equal(ViewOrientationTypeEnum.kFrontViewOrientation, helpers.f_Camera_FP_ViewOrientationTypeEnum("nowhere"))
     End Sub
+
+    Public Class Named
+        Public Taken As New List(Of String) From {"Axis"}
+        Private _name As String
+        Public Property Name As String
+            Get
+                Return _name
+            End Get
+            Set(value As String)
+                If Taken.Contains(value) Then Throw New ArgumentException(value)
+                _name = value
+            End Set
+        End Property
+    End Class
+
+    <Fact>
+    Public Sub A_taken_name_gets_the_first_free_index_in_brackets()
+        Dim obj As Object = New Named
+        Assert.True(helpers.f_Object_Rename(obj, "Axis"))
+        Assert.Equal("Axis (1)", obj.Name)
+    End Sub
 End Class
 
 ''' <summary>Rules for the sides of a view that dimensions are placed on.</summary>
@@ -128,5 +162,19 @@ Public Class InventorHelpersSideRulesTests
         Assert.Equal({intents(0), intents(1)}, helpers.f_Sheet_GeometryIntent_GetAllPointsOnSide(intents, Enum_Side.Left))
         Assert.Equal({intents(1)}, helpers.f_Sheet_GeometryIntent_GetAllPointsOnSide(intents, Enum_Side.Top))
         Assert.Null(helpers.f_Sheet_GeometryIntent_GetAllPointsOnSide(New List(Of GeometryIntent) From {New GeometryIntent}, Enum_Side.Right))
+    End Sub
+End Class
+
+''' <summary>Rules for notes placed on drawing curves.</summary>
+Public Class InventorHelpersNoteRulesTests
+    Private ReadOnly helpers As New InventorHelpers
+
+    <Fact>
+    Public Sub A_hole_note_is_added_at_the_centre_of_a_circular_edge()
+        Dim sheet As New Sheet
+        Dim circle As New Curve(0, 0, 0, 0) With {.EdgeType = CType(82689, DrawingEdgeTypeEnum), .CenterPoint = New Point2d With {.X = 5, .Y = 5}}
+        Dim note As HoleThreadNote = helpers.f_HoleAndThreadNotes_HoleThreadNote(sheet, circle)
+        Assert.NotNull(note)
+        Assert.Equal({note}, sheet.DrawingNotes.HoleThreadNotes.Items)
     End Sub
 End Class
