@@ -427,7 +427,7 @@ Partial Friend Class InventorHelpers
             ' documents use SaveAs, where a True oSaveCopyAs writes a copy and leaves the open
             ' document tied to its original file.
             If f_String_Compare_2Value(oExt, c_Inventor_Drawing_Ext, False) Then
-                f_Drawing_SaveAsInventorDWG(oTDoc, oFilePathAndName, oSaveCopyAs)
+                If Not f_Drawing_SaveAsInventorDWG(oTDoc, oFilePathAndName, oSaveCopyAs) Then Return Nothing
             Else
                 oTDoc.SaveAs(oFilePathAndName, oSaveCopyAs)
             End If
