@@ -88,6 +88,13 @@ Public Class InventorHelpersPathRulesTests
         Assert.Equal(beside, helpers.f_Drawing_Get_theMostrelevantDrawingPathOFMoreDrawings(doc, {inSub, beside}))
         IO.Directory.Delete(dir, True)
     End Sub
+
+    <Fact>
+    Public Sub A_hole_note_in_the_compact_quantity_form_shows_the_quantity_once()
+        Dim note As New HoleThreadNote With {.FormattedHoleThreadNote = "<qty>x <HDIA>", .Text = New DimensionText With {.Text = "2 x 8"}}
+        Assert.True(helpers.f_Sheet_DrawingNotes_HoleThreadNote_AddQTY(note))
+        Assert.Equal("<qty>   x <HDIA>", note.FormattedHoleThreadNote)
+    End Sub
 End Class
 
 ''' <summary>Rules that map names to property sets, sides and view orientations.</summary>
@@ -108,6 +115,13 @@ Public Class InventorHelpersNameRulesTests
         Dim made As [Property] = helpers.f_PropertySet_Custom_Property(doc, "Material", "Steel")
         Assert.Equal("Steel", made.Value)
         Assert.Same(made, helpers.f_PropertySet_Custom_Property(doc, "Material"))
+    End Sub
+
+    <Fact>
+    Public Sub The_part_number_is_read_from_set_three_the_design_tracking_properties()
+        Dim doc As New Document
+        doc.PropertySets.Add("Design Tracking Properties").Add("P-100", "Part Number")
+        Assert.Equal("P-100", helpers.f_Doc_PropSet_StandardIV_IProp(doc).Value)
     End Sub
 
     <Fact>
