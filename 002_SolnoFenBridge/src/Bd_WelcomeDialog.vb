@@ -10,7 +10,7 @@ Friend NotInheritable Class Bd_WelcomeDialog
         Controls.Add(New Label With {.Text = BuildInfo.GetVersionLabel(), .Dock = DockStyle.Fill, .TextAlign = Drawing.ContentAlignment.MiddleCenter})
         Controls.Add(okButton)
         AcceptButton = okButton
-        Text = StringResolver.qn(-2098237022)
+        Text = StringResolver.Resolve(-2098237022)
         StartPosition = FormStartPosition.CenterScreen
         FormBorderStyle = FormBorderStyle.FixedDialog
     End Sub

@@ -39,10 +39,10 @@ Partial Friend NotInheritable Class CandidateDialog
                 ' The match ignores case, so every key equal to activeKey except for case is
                 ' highlighted.
                 Dim isActive As Boolean = String.Equals(candidate.Key, activeKey, StringComparison.OrdinalIgnoreCase)
-                Dim planText As String = If(String.IsNullOrEmpty(candidate.PlanLabel), StringResolver.qn(-2098233343), candidate.PlanLabel)
+                Dim planText As String = If(String.IsNullOrEmpty(candidate.PlanLabel), StringResolver.Resolve(-2098233343), candidate.PlanLabel)
                 Dim statusText As String = formatStatus(candidate.State, candidate.GoodUntil, isActive)
                 ' The values must follow the column order: plan, key, status, activate, remove.
-                Dim rowIndex As Integer = m_gridCandidates.Rows.Add(planText, maskKey(candidate.Key), statusText, StringResolver.qn(-2098238493), StringResolver.qn(-2098232904))
+                Dim rowIndex As Integer = m_gridCandidates.Rows.Add(planText, maskKey(candidate.Key), statusText, StringResolver.Resolve(-2098238493), StringResolver.Resolve(-2098232904))
                 m_gridCandidates.Rows(rowIndex).Tag = candidate.Key
                 If isActive Then
                     m_gridCandidates.Rows(rowIndex).DefaultCellStyle.Font = New System.Drawing.Font(m_gridCandidates.Font, System.Drawing.FontStyle.Bold)

@@ -35,8 +35,8 @@ Public Module M_DeskLauncher
                 ' center or server notice follows.
                 If Not MainForm.ActivateRunningInstance() Then
                     MessageBox.Show(
-                        StringResolver.qn(-2098235413),
-                        StringResolver.qn(-2098237302),
+                        StringResolver.Resolve(-2098235413),
+                        StringResolver.Resolve(-2098237302),
                         MessageBoxButtons.OK,
                         MessageBoxIcon.Information)
                 End If
@@ -72,8 +72,8 @@ Public Module M_DeskLauncher
             If firstRun AndAlso appSettings.ot() Then
                 Dim wantDocs As Boolean =
                     MessageBox.Show(
-                        StringResolver.qn(-2098237290) & Environment.NewLine & Environment.NewLine & StringResolver.qn(-2098237090),
-                        StringResolver.qn(-2098237022),
+                        StringResolver.Resolve(-2098237290) & Environment.NewLine & Environment.NewLine & StringResolver.Resolve(-2098237090),
+                        StringResolver.Resolve(-2098237022),
                         MessageBoxButtons.YesNo,
                         MessageBoxIcon.Question) = DialogResult.Yes
                 Using welcome As New Bd_WelcomeDialog(appSettings, wantDocs)
@@ -84,7 +84,7 @@ Public Module M_DeskLauncher
             ' If registration fails, the control center still opens and deregistration still
             ' runs in the Finally below.
             Try
-                M_HostRegistry.s_register(StringResolver.qn(-2098236841))
+                M_HostRegistry.s_register(StringResolver.Resolve(-2098236841))
             Catch
             End Try
             ' Application.Run blocks until the control center closes. The Finally runs even if
@@ -108,11 +108,11 @@ Public Module M_DeskLauncher
             ' Show actual error so startup failures are visible without a debugger
             MessageBox.Show(
                 String.Format(
-                    StringResolver.qn(-2098236820),
+                    StringResolver.Resolve(-2098236820),
                     Environment.NewLine,
                     Environment.NewLine,
                     ex),
-                StringResolver.qn(-2098237302),
+                StringResolver.Resolve(-2098237302),
                 MessageBoxButtons.OK,
                 MessageBoxIcon.Error)
         End Try
@@ -128,12 +128,12 @@ Public Module M_DeskLauncher
             ' When IsInstanceRunning() is True, only a log line is written. Nothing is registered or
             ' validated.
             If MainForm.IsInstanceRunning() Then
-                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.qn(-2098236898))
+                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.Resolve(-2098236898))
                 Return
             End If
 
             Try
-                M_HostRegistry.s_register(StringResolver.qn(-2098236841))
+                M_HostRegistry.s_register(StringResolver.Resolve(-2098236841))
             Catch
             End Try
             ' Deregistration runs even if zh() throws. That exception is then logged at Error
@@ -144,8 +144,8 @@ Public Module M_DeskLauncher
                 Dim isValid As Boolean = appSettings.zh()
                 FileAndHashHelpers.WriteLogEntry(
                     E_Level.Info,
-                    String.Format(StringResolver.qn(-2098236741),
-                                  If(isValid, StringResolver.qn(-2098236663), StringResolver.qn(-2098236568))))
+                    String.Format(StringResolver.Resolve(-2098236741),
+                                  If(isValid, StringResolver.Resolve(-2098236663), StringResolver.Resolve(-2098236568))))
             Finally
                 Try
                     M_HostRegistry.s_deregister()
@@ -154,7 +154,7 @@ Public Module M_DeskLauncher
             End Try
         Catch ex As Exception
             ' This path has no UI. Only the exception message is logged, not the stack.
-            FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format(StringResolver.qn(-2098236647), ex.Message))
+            FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format(StringResolver.Resolve(-2098236647), ex.Message))
         End Try
     End Sub
 
@@ -167,7 +167,7 @@ Public Module M_DeskLauncher
         Try
             Dim otherCount As Integer = M_HostRegistry.f_othersAlive(Nothing)
             If otherCount > 0 Then
-                FileAndHashHelpers.WriteLogEntry(E_Level.Info, String.Format(StringResolver.qn(-2098236623), otherCount))
+                FileAndHashHelpers.WriteLogEntry(E_Level.Info, String.Format(StringResolver.Resolve(-2098236623), otherCount))
                 Return
             End If
 
@@ -181,15 +181,15 @@ Public Module M_DeskLauncher
             ' When nothing is recalled (Nothing), the notice is still sent. Only an explicit
             ' AutoLink = False stops it.
             If relLc IsNot Nothing AndAlso Not relLc.AutoLink Then
-                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.qn(-2098234302))
+                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.Resolve(-2098234302))
                 Return
             End If
 
             Dim courierLc As New C_Courier(packLc)
             Dim bodyLc As New Dictionary(Of String, String) From {
-                {StringResolver.qn(-2098210425), StringResolver.qn(-2098235434)},
-                {StringResolver.qn(-2098210415), idLc},
-                {StringResolver.qn(-2098210279), FileAndHashHelpers.FormatUtcIso(FileAndHashHelpers.GetUtcNowSafe())}
+                {StringResolver.Resolve(-2098210425), StringResolver.Resolve(-2098235434)},
+                {StringResolver.Resolve(-2098210415), idLc},
+                {StringResolver.Resolve(-2098210279), FileAndHashHelpers.FormatUtcIso(FileAndHashHelpers.GetUtcNowSafe())}
             }
             ' pingOk is written on the worker thread. It is read only when Wait reports that
             ' the task finished, so a late write after a timeout is never seen.
@@ -201,21 +201,21 @@ Public Module M_DeskLauncher
             Dim doneLc As Boolean = System.Threading.Tasks.Task.Run(
                 Sub()
                     Try
-                        pingOk = courierLc.f_send(StringResolver.qn(-2098235434), bodyLc) IsNot Nothing
+                        pingOk = courierLc.f_send(StringResolver.Resolve(-2098235434), bodyLc) IsNot Nothing
                     Catch
                     End Try
                 End Sub).Wait(2000)
             ' Three outcomes: a response came back, the send finished without one, or the
             ' 2-second wait timed out.
             If doneLc AndAlso pingOk Then
-                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.qn(-2098234155))
+                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.Resolve(-2098234155))
             ElseIf doneLc Then
-                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.qn(-2098234016))
+                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.Resolve(-2098234016))
             Else
-                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.qn(-2098233963))
+                FileAndHashHelpers.WriteLogEntry(E_Level.Info, StringResolver.Resolve(-2098233963))
             End If
         Catch ex As Exception
-            FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format(StringResolver.qn(-2098233806), ex.Message))
+            FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format(StringResolver.Resolve(-2098233806), ex.Message))
         End Try
     End Sub
 
@@ -233,7 +233,7 @@ Public Module M_DeskLauncher
             If String.IsNullOrEmpty(reqName) Then Return Nothing
 
             ' Engine assembly may already be loaded by the host
-            If reqName.Equals(StringResolver.qn(-2098233629), StringComparison.OrdinalIgnoreCase) Then
+            If reqName.Equals(StringResolver.Resolve(-2098233629), StringComparison.OrdinalIgnoreCase) Then
                 ' The engine name never uses the shared folder.
                 Return m_ResolveEngineAlreadyLoaded()
             End If
@@ -250,7 +250,7 @@ Public Module M_DeskLauncher
             Dim bridgeDir As String = IO.Path.GetDirectoryName(envDir)
             If String.IsNullOrEmpty(bridgeDir) Then Return Nothing
 
-            Dim sharedDir As String = System.IO.Path.Combine(bridgeDir, StringResolver.qn(-2098233725))
+            Dim sharedDir As String = System.IO.Path.Combine(bridgeDir, StringResolver.Resolve(-2098233725))
             If Not QuaneRia.oGF.f_Directory_exists(sharedDir) Then Return Nothing
 
             ' Search for the requested assembly across all subdirectories
@@ -264,7 +264,7 @@ Public Module M_DeskLauncher
                 If s_asmDirLookup Is Nothing Then
                     s_asmDirLookup = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
                     Try
-                        For Each filePath As String In IO.Directory.EnumerateFiles(sharedDir, StringResolver.qn(-2098233708), IO.SearchOption.AllDirectories)
+                        For Each filePath As String In IO.Directory.EnumerateFiles(sharedDir, StringResolver.Resolve(-2098233708), IO.SearchOption.AllDirectories)
                             Dim baseAsm As String = QuaneRia.oGF.f_FileNameWithoutExtension(filePath)
                             If Not String.IsNullOrEmpty(baseAsm) AndAlso Not s_asmDirLookup.ContainsKey(baseAsm) Then s_asmDirLookup(baseAsm) = filePath
                         Next
@@ -292,7 +292,7 @@ Public Module M_DeskLauncher
         Try
             ' 1. Check if it's already in the AppDomain
             For Each loadedAsm As System.Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
-                If loadedAsm IsNot Nothing AndAlso String.Equals(loadedAsm.GetName().Name, StringResolver.qn(-2098233629), StringComparison.OrdinalIgnoreCase) Then
+                If loadedAsm IsNot Nothing AndAlso String.Equals(loadedAsm.GetName().Name, StringResolver.Resolve(-2098233629), StringComparison.OrdinalIgnoreCase) Then
                     Return loadedAsm
                 End If
             Next
@@ -303,12 +303,12 @@ Public Module M_DeskLauncher
 
             For Each root As String In roots
                 If Not String.IsNullOrEmpty(root) Then
-                    Dim adskDir As String = System.IO.Path.Combine(root, StringResolver.qn(-2098233688))
+                    Dim adskDir As String = System.IO.Path.Combine(root, StringResolver.Resolve(-2098233688))
                     If System.IO.Directory.Exists(adskDir) Then
                         Try
                             ' An error while enumerating one root skips only that root.
-                            For Each subDir As String In System.IO.Directory.EnumerateDirectories(adskDir, StringResolver.qn(-2098233671))
-                                Dim enginePath As String = System.IO.Path.Combine(subDir, StringResolver.qn(-2098233527), StringResolver.qn(-2098233505), StringResolver.qn(-2098233497))
+                            For Each subDir As String In System.IO.Directory.EnumerateDirectories(adskDir, StringResolver.Resolve(-2098233671))
+                                Dim enginePath As String = System.IO.Path.Combine(subDir, StringResolver.Resolve(-2098233527), StringResolver.Resolve(-2098233505), StringResolver.Resolve(-2098233497))
                                 If System.IO.File.Exists(enginePath) Then allPaths.Add(enginePath)
                             Next
                         Catch

@@ -22,7 +22,7 @@ Partial Friend Module ShellDialogHelper
     ''' Passed as riid, and the result is received as IShellItemNode, so this must identify that
     ''' interface.
     ''' </summary>
-    Private ReadOnly attIShellItemGuid As Guid = New Guid(StringResolver.qn(-2098233597))
+    Private ReadOnly attIShellItemGuid As Guid = New Guid(StringResolver.Resolve(-2098233597))
 
     ' Path: SolnoFen.Bridge/ShellDialogHelper.CollectSelectedPaths
     ''' <summary>Shows the native Windows folder dialog (IFileOpenDialog) and returns the selected paths.</summary>
@@ -75,7 +75,7 @@ Partial Friend Module ShellDialogHelper
                         Runtime.InteropServices.Marshal.ReleaseComObject(dialogPlace)
                     End If
                 Catch ex2 As Exception
-                    SettingsHelpers.mz(E_Level.Info, String.Format(StringResolver.qn(-2098233544), ex2.Message))
+                    SettingsHelpers.mz(E_Level.Info, String.Format(StringResolver.Resolve(-2098233544), ex2.Message))
                 End Try
             End If
 
@@ -117,7 +117,7 @@ Partial Friend Module ShellDialogHelper
             Runtime.InteropServices.Marshal.ReleaseComObject(selectionResult)
 
         Catch ex As Exception
-            SettingsHelpers.mz(E_Level.Error, String.Format(StringResolver.qn(-2098233346), ex.Message))
+            SettingsHelpers.mz(E_Level.Error, String.Format(StringResolver.Resolve(-2098233346), ex.Message))
         Finally
             If Not openfiledialognet Is Nothing Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(openfiledialognet)

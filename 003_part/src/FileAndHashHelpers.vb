@@ -6,7 +6,7 @@ Friend Module FileAndHashHelpers
 
     ' Pattern used to recognise identifiers whose leading groups are replaced by short hashes.
     Private ReadOnly IdentifierPattern As New System.Text.RegularExpressions.Regex(
-        StringTable.tt(1110128190),
+        StringTable.GetString(1110128190),
         System.Text.RegularExpressions.RegexOptions.Compiled)
 
     ' Triggers the purge sweep once per process run. Deletes log files older than
@@ -45,7 +45,7 @@ Friend Module FileAndHashHelpers
             ' Different identifiers can therefore share a token, so tokens are not unique keys.
             Using sha = Security.Cryptography.SHA256.Create()
                 Return BitConverter.ToString(sha.ComputeHash(bytes), 0, 2).
-                    Replace(StringTable.tt(1110128338), String.Empty)
+                    Replace(StringTable.GetString(1110128338), String.Empty)
             End Using
         Catch
             Return value
@@ -64,9 +64,9 @@ Friend Module FileAndHashHelpers
             Dim firstPart = m.Groups(1).Value, thirdPart = m.Groups(3).Value
             Dim maskedPrefix As String
             If IsBlank(thirdPart) Then
-                maskedPrefix = String.Format(StringTable.tt(1110128330), ComputeShortHash(firstPart))
+                maskedPrefix = String.Format(StringTable.GetString(1110128330), ComputeShortHash(firstPart))
             Else
-                maskedPrefix = String.Format(StringTable.tt(1110128381), ComputeShortHash(firstPart), ComputeShortHash(thirdPart))
+                maskedPrefix = String.Format(StringTable.GetString(1110128381), ComputeShortHash(firstPart), ComputeShortHash(thirdPart))
             End If
             ' The tail is cut at m.Length, which lines up with the end of the match when the match
             ' starts at the first character.
@@ -85,8 +85,8 @@ Friend Module FileAndHashHelpers
         If isLogging Then Return
         isLogging = True
         Try
-            Dim maskedMessage As String = MaskIdentifier(message), logPath As String = GetConfigDirectory() & StringTable.tt(1110128365), stamp As String = DateTime.UtcNow.ToString(StringTable.tt(1110128285)),
-            line As String = String.Format(StringTable.tt(1110128263), stamp, level, maskedMessage, System.Environment.NewLine)
+            Dim maskedMessage As String = MaskIdentifier(message), logPath As String = GetConfigDirectory() & StringTable.GetString(1110128365), stamp As String = DateTime.UtcNow.ToString(StringTable.GetString(1110128285)),
+            line As String = String.Format(StringTable.GetString(1110128263), stamp, level, maskedMessage, System.Environment.NewLine)
             ' Enforce retention + size ceiling before appending so the active file stays lean.
             PurgeOldLogs(logPath) : RotateLogIfTooLarge(logPath) : EnsureDirectoryExists(System.IO.Path.GetDirectoryName(logPath))
             System.IO.File.AppendAllText(logPath, line, System.Text.Encoding.UTF8)
@@ -107,18 +107,18 @@ Friend Module FileAndHashHelpers
             If info.Length < 5242880L Then Return
             ' Only lines containing the fixed marker text are carried into the fresh file. Every
             ' other line survives only in the archive written below.
-            Dim allLines = System.IO.File.ReadAllLines(logPath, System.Text.Encoding.UTF8), keptLines = allLines.Where(Function(line) line.Contains(StringTable.tt(1110128242))).ToArray()
+            Dim allLines = System.IO.File.ReadAllLines(logPath, System.Text.Encoding.UTF8), keptLines = allLines.Where(Function(line) line.Contains(StringTable.GetString(1110128242))).ToArray()
             ' Only one archive generation is kept. Each rotation deletes the previous archive
             ' before the move, because File.Move throws when the target already exists.
-            Dim archivePath = logPath & StringTable.tt(1110128292) : If System.IO.File.Exists(archivePath) Then System.IO.File.Delete(archivePath)
+            Dim archivePath = logPath & StringTable.GetString(1110128292) : If System.IO.File.Exists(archivePath) Then System.IO.File.Delete(archivePath)
             ' The file is moved before the fresh file is written, so the line being appended by
             ' WriteLogEntry lands after the new header rather than in the archive.
             System.IO.File.Move(logPath, archivePath)
-            Dim header = String.Format(StringTable.tt(1110127965), BuildInfo.GetVersionLabel()),
+            Dim header = String.Format(StringTable.GetString(1110127965), BuildInfo.GetVersionLabel()),
                 newLines As New List(Of String) From {header}
             ' The separator line is written only when at least one line was kept, so a rotation
             ' with nothing to carry over leaves just the header.
-            If keptLines.Length > 0 Then newLines.Add(StringTable.tt(1110127945)) : newLines.AddRange(keptLines)
+            If keptLines.Length > 0 Then newLines.Add(StringTable.GetString(1110127945)) : newLines.AddRange(keptLines)
             System.IO.File.WriteAllLines(logPath, newLines, System.Text.Encoding.UTF8)
         Catch
             ' Never throw from rotation; losing a rotation should not break the caller.
@@ -140,7 +140,7 @@ Friend Module FileAndHashHelpers
             ' LastWriteTime. A file therefore survives between 30 and 31 days, depending on the
             ' time of day.
             Dim cutoff = DateTime.Today.AddDays(-30)
-            For Each logFile In System.IO.Directory.GetFiles(logFolder, StringTable.tt(1110127922))
+            For Each logFile In System.IO.Directory.GetFiles(logFolder, StringTable.GetString(1110127922))
                 Try
                     If New System.IO.FileInfo(logFile).LastWriteTime < cutoff Then System.IO.File.Delete(logFile)
                 Catch
@@ -161,7 +161,7 @@ Friend Module FileAndHashHelpers
         Catch ex As Exception
             ' A Nothing input reaches this catch through GetBytes, so it yields Nothing with an
             ' error line rather than a digest.
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127907), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127907), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -174,7 +174,7 @@ Friend Module FileAndHashHelpers
                     ComputeHash(data))
             End Using
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110128077), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110128077), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -189,7 +189,7 @@ Friend Module FileAndHashHelpers
                     ComputeHash(System.Text.Encoding.UTF8.GetBytes(message)))
             End Using
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110128118), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110128118), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -205,7 +205,7 @@ Friend Module FileAndHashHelpers
             End Using
             Return buffer
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110128096), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110128096), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -213,9 +213,9 @@ Friend Module FileAndHashHelpers
     ' Lowercase hex-encode a byte array. Inverse of HexToBytes().
     Friend Function ToLowerHex(data As Byte()) As String
         Try
-            Return BitConverter.ToString(data).Replace(StringTable.tt(1110128338), String.Empty).ToLowerInvariant()
+            Return BitConverter.ToString(data).Replace(StringTable.GetString(1110128338), String.Empty).ToLowerInvariant()
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110128012), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110128012), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -232,7 +232,7 @@ Friend Module FileAndHashHelpers
             Next
             Return data
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110128061), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110128061), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -243,7 +243,7 @@ Friend Module FileAndHashHelpers
         Try
             Return Text.Json.JsonSerializer.Serialize(value)
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110128040), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110128040), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -257,7 +257,7 @@ Friend Module FileAndHashHelpers
             ' without logging.
             Return Text.Json.JsonSerializer.Deserialize(Of T)(json)
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127706), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127706), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -287,7 +287,7 @@ Friend Module FileAndHashHelpers
             If String.IsNullOrEmpty(value) OrElse value.Length <= maxLength Then Return value
             Return value.Substring(0, maxLength)
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127685), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127685), ex.Message))
             Return value
         End Try
     End Function
@@ -298,7 +298,7 @@ Friend Module FileAndHashHelpers
         Try
             Return DateTime.UtcNow
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127728), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127728), ex.Message))
             Return DateTime.MinValue
         End Try
     End Function
@@ -308,9 +308,9 @@ Friend Module FileAndHashHelpers
         Try
             ' A value of Unspecified kind is treated as local time by ToUniversalTime and shifted
             ' by the local offset.
-            Return value.ToUniversalTime().ToString(StringTable.tt(1110127713))
+            Return value.ToUniversalTime().ToString(StringTable.GetString(1110127713))
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127620), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127620), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -325,7 +325,7 @@ Friend Module FileAndHashHelpers
             Return DateTime.Parse(text, Nothing,
                                   Globalization.DateTimeStyles.RoundtripKind).ToUniversalTime()
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127669), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127669), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -337,7 +337,7 @@ Friend Module FileAndHashHelpers
             ' the UTC offset. DateTime.MinValue from GetUtcNowSafe always counts as older.
             Return (DateTime.UtcNow - value).TotalHours > hours
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127653), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127653), ex.Message))
             Return True
         End Try
     End Function
@@ -348,7 +348,7 @@ Friend Module FileAndHashHelpers
             If Not System.IO.File.Exists(path) Then Return Nothing
             Return System.IO.File.ReadAllText(path, System.Text.Encoding.UTF8)
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127826), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127826), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -359,7 +359,7 @@ Friend Module FileAndHashHelpers
             If Not System.IO.File.Exists(path) Then Return Nothing
             Return System.IO.File.ReadAllBytes(path)
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127868), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127868), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -374,7 +374,7 @@ Friend Module FileAndHashHelpers
             System.IO.File.WriteAllText(path, content, System.Text.Encoding.UTF8)
             Return True
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127848), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127848), ex.Message))
             Return False
         End Try
     End Function
@@ -386,7 +386,7 @@ Friend Module FileAndHashHelpers
             System.IO.File.WriteAllBytes(path, data)
             Return True
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127771), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127771), ex.Message))
             Return False
         End Try
     End Function
@@ -398,7 +398,7 @@ Friend Module FileAndHashHelpers
             If Not System.IO.Directory.Exists(path) Then System.IO.Directory.CreateDirectory(path)
             Return True
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127744), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127744), ex.Message))
             Return False
         End Try
     End Function
@@ -409,7 +409,7 @@ Friend Module FileAndHashHelpers
             If Not System.IO.File.Exists(path) Then Return Nothing
             Return DateTime.UtcNow - System.IO.File.GetLastWriteTimeUtc(path)
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127788), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127788), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -420,7 +420,7 @@ Friend Module FileAndHashHelpers
             If Not System.IO.File.Exists(path) Then Return Nothing
             Return System.IO.File.GetLastWriteTimeUtc(path)
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127453), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127453), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -430,14 +430,14 @@ Friend Module FileAndHashHelpers
     Friend Function ParseVersionFromFileName(ByVal path As String) As Version
         Try
             Dim fileName As String = System.IO.Path.GetFileName(path)
-            If Not fileName.StartsWith(StringTable.tt(1110161212)) Then Return Nothing
+            If Not fileName.StartsWith(StringTable.GetString(1110161212)) Then Return Nothing
             ' TrimStart removes every leading "v", and only the text before the first "_" is
             ' parsed. For example, "v2.3.1_setup.zip" gives 2.3.1. System.Version needs two to
             ' four parts, so "v1_x" throws and yields Nothing.
             Dim parts = fileName.TrimStart("v"c).Split("_"c), version = New Version(parts(0))
             Return version
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127432), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127432), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -453,7 +453,7 @@ Friend Module FileAndHashHelpers
                 OrderByDescending(Function(p) ParseVersionFromFileName(p)).
                 ThenByDescending(Function(p) System.IO.Path.GetFileName(p)) : Return ordered.FirstOrDefault()
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127481), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127481), ex.Message))
             Return Nothing
         End Try
     End Function
@@ -466,7 +466,7 @@ Friend Module FileAndHashHelpers
             ' either side is treated as outdated.
             Return New Version(current) < New Version(latest)
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.WARN, String.Format(StringTable.tt(1110127461), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.WARN, String.Format(StringTable.GetString(1110127461), ex.Message))
             Return True
         End Try
     End Function
@@ -476,13 +476,13 @@ Friend Module FileAndHashHelpers
         Try
             Dim rootPath As String = System.IO.Path.Combine(
                 Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData),
-                StringTable.tt(1110127376), StringTable.tt(1110127367), StringTable.tt(1110154203)
+                StringTable.GetString(1110127376), StringTable.GetString(1110127367), StringTable.GetString(1110154203)
             ) & System.IO.Path.DirectorySeparatorChar
             ' The path is returned even when creation failed. The trailing separator lets callers
             ' append a file name directly, as WriteLogEntry does.
             EnsureDirectoryExists(rootPath) : Return rootPath
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127400), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127400), ex.Message))
             Return String.Empty
         End Try
     End Function
@@ -494,7 +494,7 @@ Friend Module FileAndHashHelpers
             ' subfolder may not exist either.
             Return System.IO.Path.Combine(ResolveInstallDirectory(), name) & System.IO.Path.DirectorySeparatorChar
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127573), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127573), ex.Message))
             Return String.Empty
         End Try
     End Function
@@ -509,7 +509,7 @@ Friend Module FileAndHashHelpers
             End If
             ' Both parts are lowercased, so paths that differ only in casing share one cache entry
             ' under the ordinal comparer.
-            Dim cacheKey As String = baseFolder.ToLowerInvariant() & StringTable.tt(1110177822) & subFolder.ToLowerInvariant()
+            Dim cacheKey As String = baseFolder.ToLowerInvariant() & StringTable.GetString(1110177822) & subFolder.ToLowerInvariant()
             SyncLock cacheLock
                 If directoryCache Is Nothing Then
                     directoryCache = New Dictionary(Of String, String)(StringComparer.Ordinal)
@@ -534,7 +534,7 @@ Friend Module FileAndHashHelpers
                 For Each candidate In System.IO.Directory.GetDirectories(baseFolder)
                     If matches(candidate) Then
                         resolved = candidate
-                        WriteLogEntry(SolnoFen.[Global].E_Level.INFO, String.Format(StringTable.tt(1110127554), subFolder, baseFolder) & String.Format(StringTable.tt(1110127507), System.IO.Path.GetFileName(candidate)))
+                        WriteLogEntry(SolnoFen.[Global].E_Level.INFO, String.Format(StringTable.GetString(1110127554), subFolder, baseFolder) & String.Format(StringTable.GetString(1110127507), System.IO.Path.GetFileName(candidate)))
                         Exit For
                     End If
                 Next
@@ -545,22 +545,22 @@ Friend Module FileAndHashHelpers
             End SyncLock
             Return resolved
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127537), baseFolder, subFolder, ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127537), baseFolder, subFolder, ex.Message))
             Return System.IO.Path.Combine(If(baseFolder, String.Empty), If(subFolder, String.Empty))
         End Try
     End Function
 
     ' Resolves a folder under baseFolder that contains one of the two marker subfolders.
     Friend Function ResolveFolderWithMarkers(baseFolder As String) As String
-        Return ResolveCachedDirectory(baseFolder, StringTable.tt(1110127181), Function(folder) System.IO.Directory.Exists(System.IO.Path.Combine(folder, StringTable.tt(1110154203))) OrElse System.IO.Directory.Exists(System.IO.Path.Combine(folder, StringTable.tt(1110128224))))
+        Return ResolveCachedDirectory(baseFolder, StringTable.GetString(1110127181), Function(folder) System.IO.Directory.Exists(System.IO.Path.Combine(folder, StringTable.GetString(1110154203))) OrElse System.IO.Directory.Exists(System.IO.Path.Combine(folder, StringTable.GetString(1110128224))))
     End Function
 
     ' Resolves a folder under baseFolder that has at least one matching subfolder.
     Friend Function ResolveFolderWithSubdirs(baseFolder As String) As String
-        Return ResolveCachedDirectory(baseFolder, StringTable.tt(1110154203),
+        Return ResolveCachedDirectory(baseFolder, StringTable.GetString(1110154203),
             Function(folder)
                 Try
-                    Return System.IO.Directory.GetDirectories(folder, StringTable.tt(1110128151)).Length > 0
+                    Return System.IO.Directory.GetDirectories(folder, StringTable.GetString(1110128151)).Length > 0
                 Catch
                     Return False
                 End Try
@@ -570,16 +570,16 @@ Friend Module FileAndHashHelpers
     ' Resolves a folder under baseFolder without matching subfolders but with matching files
     ' two levels down.
     Friend Function ResolveFolderWithNestedFiles(baseFolder As String) As String
-        Return ResolveCachedDirectory(baseFolder, StringTable.tt(1110128224),
+        Return ResolveCachedDirectory(baseFolder, StringTable.GetString(1110128224),
             Function(folder)
                 Try
                     ' A folder that has the subfolders counted by ResolveFolderWithSubdirs is
                     ' rejected here. Because both use the same pattern, the two resolvers never
                     ' accept the same folder.
-                    If System.IO.Directory.GetDirectories(folder, StringTable.tt(1110128151)).Length > 0 Then Return False
+                    If System.IO.Directory.GetDirectories(folder, StringTable.GetString(1110128151)).Length > 0 Then Return False
                     For Each child In System.IO.Directory.GetDirectories(folder)
                         For Each grandchild In System.IO.Directory.GetDirectories(child)
-                            If System.IO.Directory.GetFiles(grandchild, StringTable.tt(1110128138)).Length > 0 Then Return True
+                            If System.IO.Directory.GetFiles(grandchild, StringTable.GetString(1110128138)).Length > 0 Then Return True
                         Next
                     Next
                 Catch
@@ -591,11 +591,11 @@ Friend Module FileAndHashHelpers
     ' Locates the install folder under the AppData root; only folders with a child that
     ' contains one of the two marker subfolders qualify.
     Friend Function ResolveInstallDirectory() As String
-        Return ResolveCachedDirectory(GetAppDataRoot(), StringTable.tt(1110161166),
+        Return ResolveCachedDirectory(GetAppDataRoot(), StringTable.GetString(1110161166),
             Function(folder)
                 Try
                     For Each child In System.IO.Directory.GetDirectories(folder)
-                        If System.IO.Directory.Exists(System.IO.Path.Combine(child, StringTable.tt(1110178541))) OrElse System.IO.Directory.Exists(System.IO.Path.Combine(child, StringTable.tt(1110178534))) Then Return True
+                        If System.IO.Directory.Exists(System.IO.Path.Combine(child, StringTable.GetString(1110178541))) OrElse System.IO.Directory.Exists(System.IO.Path.Combine(child, StringTable.GetString(1110178534))) Then Return True
                     Next
                 Catch
                 End Try
@@ -606,9 +606,9 @@ Friend Module FileAndHashHelpers
     ' Named subfolder of the shared data folder under the AppData root. Empty on failure.
     Friend Function GetAppDataSubDir(name As String) As String
         Try
-            Return System.IO.Path.Combine(GetAppDataRoot(), StringTable.tt(1110153444), name) & System.IO.Path.DirectorySeparatorChar
+            Return System.IO.Path.Combine(GetAppDataRoot(), StringTable.GetString(1110153444), name) & System.IO.Path.DirectorySeparatorChar
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127168), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127168), ex.Message))
             Return String.Empty
         End Try
     End Function
@@ -616,9 +616,9 @@ Friend Module FileAndHashHelpers
     ' Returns a fixed folder under the AppData root.
     Friend Function GetLogDirectory() As String
         Try
-            Return System.IO.Path.Combine(GetAppDataRoot(), StringTable.tt(1110127210)) & System.IO.Path.DirectorySeparatorChar
+            Return System.IO.Path.Combine(GetAppDataRoot(), StringTable.GetString(1110127210)) & System.IO.Path.DirectorySeparatorChar
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127134), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127134), ex.Message))
             Return String.Empty
         End Try
     End Function
@@ -626,9 +626,9 @@ Friend Module FileAndHashHelpers
     ' Returns a fixed folder under the AppData root; the log file lives here.
     Friend Function GetConfigDirectory() As String
         Try
-            Return System.IO.Path.Combine(GetAppDataRoot(), StringTable.tt(1110127109)) & System.IO.Path.DirectorySeparatorChar
+            Return System.IO.Path.Combine(GetAppDataRoot(), StringTable.GetString(1110127109)) & System.IO.Path.DirectorySeparatorChar
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127161), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127161), ex.Message))
             Return String.Empty
         End Try
     End Function
@@ -636,9 +636,9 @@ Friend Module FileAndHashHelpers
     ' Returns the application folder under LocalAppData, or empty string on error.
     Friend Function GetLocalAppDataDirectory() As String
         Try
-            Return System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), StringTable.tt(1110127136), StringTable.tt(1110127319)) & System.IO.Path.DirectorySeparatorChar
+            Return System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), StringTable.GetString(1110127136), StringTable.GetString(1110127319)) & System.IO.Path.DirectorySeparatorChar
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.tt(1110127357), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.ERR, String.Format(StringTable.GetString(1110127357), ex.Message))
             Return String.Empty
         End Try
     End Function
@@ -652,11 +652,11 @@ Friend Module FileAndHashHelpers
             ' The guard is held across both folder copies, so they are not interleaved with
             ' another guarded run.
             Using guard As New SingleInstanceGuard()
-                For Each folderName In New String() {StringTable.tt(1110153444), StringTable.tt(1110127210)}
+                For Each folderName In New String() {StringTable.GetString(1110153444), StringTable.GetString(1110127210)}
                     Dim sourceFolder As String = System.IO.Path.Combine(GetAppDataRoot(), folderName)
                     ' The search is recursive, so a folder that holds only empty subfolders is
                     ' skipped.
-                    If System.IO.Directory.Exists(sourceFolder) AndAlso System.IO.Directory.GetFiles(sourceFolder, StringTable.tt(1110175686), System.IO.SearchOption.AllDirectories).Length <> 0 Then
+                    If System.IO.Directory.Exists(sourceFolder) AndAlso System.IO.Directory.GetFiles(sourceFolder, StringTable.GetString(1110175686), System.IO.SearchOption.AllDirectories).Length <> 0 Then
                         ' Overwrite is on here. Roaming copies replace LocalAppData files, the
                         ' opposite direction and policy from CopyMissingUserFiles.
                         CopyDirectory(sourceFolder, System.IO.Path.Combine(localRoot, folderName), True)
@@ -664,7 +664,7 @@ Friend Module FileAndHashHelpers
                 Next
             End Using
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.WARN, String.Format(StringTable.tt(1110127333), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.WARN, String.Format(StringTable.GetString(1110127333), ex.Message))
         End Try
     End Sub
 
@@ -675,15 +675,15 @@ Friend Module FileAndHashHelpers
         Try
             Dim localRoot As String = GetLocalAppDataDirectory()
             If String.IsNullOrEmpty(localRoot) OrElse Not System.IO.Directory.Exists(localRoot) Then Return 0
-            For Each folderName In New String() {StringTable.tt(1110153444), StringTable.tt(1110127210)}
+            For Each folderName In New String() {StringTable.GetString(1110153444), StringTable.GetString(1110127210)}
                 Dim sourceFolder As String = System.IO.Path.Combine(localRoot, folderName)
                 ' This runs LocalAppData to roaming, and files that already exist at the
                 ' destination are never replaced.
                 If System.IO.Directory.Exists(sourceFolder) Then total = total + CopyMissingFiles(sourceFolder, System.IO.Path.Combine(GetAppDataRoot(), folderName))
             Next
-            If total > 0 Then WriteLogEntry(SolnoFen.[Global].E_Level.WARN, String.Format(StringTable.tt(1110127241), total) & StringTable.tt(1110126898))
+            If total > 0 Then WriteLogEntry(SolnoFen.[Global].E_Level.WARN, String.Format(StringTable.GetString(1110127241), total) & StringTable.GetString(1110126898))
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.WARN, String.Format(StringTable.tt(1110127102), ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.WARN, String.Format(StringTable.GetString(1110127102), ex.Message))
         End Try
         ' The count is declared outside the Try, so after an exception it still reports the files
         ' copied before the failure.
@@ -709,7 +709,7 @@ Friend Module FileAndHashHelpers
                 total = total + CopyDirectory(entry, System.IO.Path.Combine(targetFolder, System.IO.Path.GetFileName(entry)), overwrite)
             Next
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.WARN, String.Format(StringTable.tt(1110126996), sourceFolder, ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.WARN, String.Format(StringTable.GetString(1110126996), sourceFolder, ex.Message))
         End Try
         Return total
     End Function
@@ -731,7 +731,7 @@ Friend Module FileAndHashHelpers
                 total = total + CopyMissingFiles(entry, System.IO.Path.Combine(targetFolder, System.IO.Path.GetFileName(entry)))
             Next
         Catch ex As Exception
-            WriteLogEntry(SolnoFen.[Global].E_Level.WARN, String.Format(StringTable.tt(1110127039), sourceFolder, ex.Message))
+            WriteLogEntry(SolnoFen.[Global].E_Level.WARN, String.Format(StringTable.GetString(1110127039), sourceFolder, ex.Message))
         End Try
         Return total
     End Function

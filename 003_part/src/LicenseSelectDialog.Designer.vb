@@ -60,7 +60,7 @@ Partial Class LicenseSelectDialog
 		'TitleLabel
 		'
 		Me.TitleLabel.AutoSize = True
-		Me.TitleLabel.Font = New System.Drawing.Font(StringTable.tt(1110129651), 12.0F, System.Drawing.FontStyle.Bold)
+		Me.TitleLabel.Font = New System.Drawing.Font(StringTable.GetString(1110129651), 12.0F, System.Drawing.FontStyle.Bold)
 		Me.TitleLabel.ForeColor = System.Drawing.Color.FromArgb(11, 27, 58)
 		Me.TitleLabel.Location = New System.Drawing.Point(16, 9)
 		'
@@ -69,7 +69,7 @@ Partial Class LicenseSelectDialog
 		Me.BodyLabel.AutoSize = True
 		Me.BodyLabel.ForeColor = System.Drawing.SystemColors.GrayText
 		Me.BodyLabel.Location = New System.Drawing.Point(17, 33)
-		Me.BodyLabel.Text = StringTable.tt(1110129563)
+		Me.BodyLabel.Text = StringTable.GetString(1110129563)
 		'
 		'HeaderDivider
 		'
@@ -113,19 +113,19 @@ Partial Class LicenseSelectDialog
 		'
 		'PlanColumn
 		'
-		Me.PlanColumn.HeaderText = StringTable.tt(1110129247)
+		Me.PlanColumn.HeaderText = StringTable.GetString(1110129247)
 		Me.PlanColumn.FillWeight = 16.0F
 		Me.PlanColumn.ReadOnly = True
 		'
 		'KeyColumn
 		'
-		Me.KeyColumn.HeaderText = StringTable.tt(1110148160)
+		Me.KeyColumn.HeaderText = StringTable.GetString(1110148160)
 		Me.KeyColumn.FillWeight = 20.0F
 		Me.KeyColumn.ReadOnly = True
 		'
 		'StatusColumn
 		'
-		Me.StatusColumn.HeaderText = StringTable.tt(1110148541)
+		Me.StatusColumn.HeaderText = StringTable.GetString(1110148541)
 		Me.StatusColumn.FillWeight = 32.0F
 		Me.StatusColumn.ReadOnly = True
 		'
@@ -168,7 +168,7 @@ Partial Class LicenseSelectDialog
 		Me.ContinueButton.FlatStyle = System.Windows.Forms.FlatStyle.Flat
 		Me.ContinueButton.Location = New System.Drawing.Point(14, 11)
 		Me.ContinueButton.Size = New System.Drawing.Size(150, 30)
-		Me.ContinueButton.Text = StringTable.tt(1110129234)
+		Me.ContinueButton.Text = StringTable.GetString(1110129234)
 		Me.ContinueButton.UseVisualStyleBackColor = False
 		Me.ContinueButton.FlatAppearance.BorderColor = System.Drawing.Color.FromArgb(205, 212, 220)
 		'
@@ -181,7 +181,7 @@ Partial Class LicenseSelectDialog
 		Me.CloseButton.ForeColor = System.Drawing.Color.White
 		Me.CloseButton.Location = New System.Drawing.Point(476, 11)
 		Me.CloseButton.Size = New System.Drawing.Size(110, 30)
-		Me.CloseButton.Text = StringTable.tt(1110162351)
+		Me.CloseButton.Text = StringTable.GetString(1110162351)
 		Me.CloseButton.UseVisualStyleBackColor = False
 		Me.CloseButton.FlatAppearance.BorderSize = 0
 		'
@@ -191,7 +191,7 @@ Partial Class LicenseSelectDialog
 		Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Dpi
 		Me.BackColor = System.Drawing.Color.White
 		Me.ClientSize = New System.Drawing.Size(600, 320)
-		Me.Font = New System.Drawing.Font(StringTable.tt(1110162295), 9.0F)
+		Me.Font = New System.Drawing.Font(StringTable.GetString(1110162295), 9.0F)
 		Me.Controls.Add(Me.GridPanel)
 		Me.Controls.Add(Me.FooterPanel)
 		Me.Controls.Add(Me.HeaderDivider)
@@ -202,7 +202,7 @@ Partial Class LicenseSelectDialog
 		Me.MinimumSize = New System.Drawing.Size(480, 260)
 		Me.ShowInTaskbar = False
 		Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
-		Me.Text = StringTable.tt(1110129279)
+		Me.Text = StringTable.GetString(1110129279)
 		Me.CancelButton = Me.CloseButton
 		Me.HeaderPanel.ResumeLayout(False)
 		Me.HeaderPanel.PerformLayout()

@@ -9,20 +9,20 @@ Partial Friend NotInheritable Class MainForm
         ' One Try covers all icons, so the first failing call leaves every later button without
         ' its icon.
         Try
-            SetButtonIcon(uninstallButton, StringTable.tt(1110153964), True, False)
-            SetButtonIcon(enableButton, StringTable.tt(1110153952), False, False)
-            SetButtonIcon(updateButton, StringTable.tt(1110153878), False, False)
-            SetButtonIcon(installButton, StringTable.tt(1110153865), False, False)
-            SetButtonIcon(disableButton, StringTable.tt(1110153913), False, False)
-            SetButtonIcon(importButton, StringTable.tt(1110153913), False, False)
-            SetButtonIcon(exportButton, StringTable.tt(1110153896), True, False)
-            SetButtonIcon(reloadButton, StringTable.tt(1110153890), False, False)
-            SetButtonIcon(browseButton, StringTable.tt(1110153559), False, True)
-            SetButtonIcon(applyButton, StringTable.tt(1110153540), False, False)
-            SetButtonIcon(searchButton, StringTable.tt(1110153594), False, False)
-            SetButtonIcon(saveProfileButton, StringTable.tt(1110153581), False, False)
-            SetButtonIcon(resetButton, StringTable.tt(1110153569), False, False)
-            SetButtonIcon(scanButton, StringTable.tt(1110153495), False, False)
+            SetButtonIcon(uninstallButton, StringTable.GetString(1110153964), True, False)
+            SetButtonIcon(enableButton, StringTable.GetString(1110153952), False, False)
+            SetButtonIcon(updateButton, StringTable.GetString(1110153878), False, False)
+            SetButtonIcon(installButton, StringTable.GetString(1110153865), False, False)
+            SetButtonIcon(disableButton, StringTable.GetString(1110153913), False, False)
+            SetButtonIcon(importButton, StringTable.GetString(1110153913), False, False)
+            SetButtonIcon(exportButton, StringTable.GetString(1110153896), True, False)
+            SetButtonIcon(reloadButton, StringTable.GetString(1110153890), False, False)
+            SetButtonIcon(browseButton, StringTable.GetString(1110153559), False, True)
+            SetButtonIcon(applyButton, StringTable.GetString(1110153540), False, False)
+            SetButtonIcon(searchButton, StringTable.GetString(1110153594), False, False)
+            SetButtonIcon(saveProfileButton, StringTable.GetString(1110153581), False, False)
+            SetButtonIcon(resetButton, StringTable.GetString(1110153569), False, False)
+            SetButtonIcon(scanButton, StringTable.GetString(1110153495), False, False)
         Catch Exc As Exception
         End Try
     End Sub
@@ -151,16 +151,16 @@ Partial Friend NotInheritable Class MainForm
     Private Sub OnWebsiteLinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs)
         Try
             updateLink.LinkVisited = True
-            oGF.S_Start_website(StringTable.tt(1110158907))
+            oGF.S_Start_website(StringTable.GetString(1110158907))
         Catch Exc As Exception
-            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.tt(1110153482), Exc.Message))
+            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.GetString(1110153482), Exc.Message))
         End Try
     End Sub
     Private Sub OnWebsiteButtonClick(sender As Object, e As EventArgs)
         Try
-            oGF.S_Start_website(StringTable.tt(1110153688))
+            oGF.S_Start_website(StringTable.GetString(1110153688))
         Catch Exc As Exception
-            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.tt(1110153720), Exc.Message))
+            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.GetString(1110153720), Exc.Message))
         End Try
     End Sub
     ''' <summary>
@@ -190,7 +190,7 @@ Partial Friend NotInheritable Class MainForm
                 End If
             End If
         Catch Exc As Exception
-            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.tt(1110153623), Exc.Message))
+            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.GetString(1110153623), Exc.Message))
         End Try
     End Sub
     Private Sub OnPrimaryActionClick(sender As Object, e As EventArgs)
@@ -198,8 +198,8 @@ Partial Friend NotInheritable Class MainForm
             CommitGridEdits()
             SaveChanges(True)
         Catch Exc As Exception
-            progressLabel.Text = StringTable.tt(1110153647)
-            FileAndHashHelpers.WriteLogEntry(E_Level.wn, String.Format(StringTable.tt(1110153342), Exc.Message))
+            progressLabel.Text = StringTable.GetString(1110153647)
+            FileAndHashHelpers.WriteLogEntry(E_Level.wn, String.Format(StringTable.GetString(1110153342), Exc.Message))
         End Try
     End Sub
     Private Sub OnBackupToFolderClick(sender As Object, e As EventArgs)
@@ -209,26 +209,26 @@ Partial Friend NotInheritable Class MainForm
             CommitGridEdits()
             SaveChanges(False)
             Using dialog As New FolderBrowserDialog()
-                dialog.Description = StringTable.tt(1110153234)
+                dialog.Description = StringTable.GetString(1110153234)
                 dialog.ShowNewFolderButton = True
                 If dialog.ShowDialog(Me) <> DialogResult.OK Then Return
                 Dim selectedPath As String = dialog.SelectedPath
                 If FileAndHashHelpers.IsBlank(selectedPath) Then Return
                 ' The backup goes into a subfolder of the chosen folder, named like the source
                 ' module folder.
-                Dim targetDir As String = IO.Path.Combine(selectedPath, StringTable.tt(1110153444))
-                Dim copied As Integer = CopyModuleFolders(IO.Path.Combine(FileAndHashHelpers.GetAppDataRoot(), StringTable.tt(1110153444)), targetDir)
-                progressLabel.Text = String.Format(StringTable.tt(1110153371), copied, targetDir)
-                FileAndHashHelpers.WriteLogEntry(E_Level.um, String.Format(StringTable.tt(1110153390), copied, targetDir))
+                Dim targetDir As String = IO.Path.Combine(selectedPath, StringTable.GetString(1110153444))
+                Dim copied As Integer = CopyModuleFolders(IO.Path.Combine(FileAndHashHelpers.GetAppDataRoot(), StringTable.GetString(1110153444)), targetDir)
+                progressLabel.Text = String.Format(StringTable.GetString(1110153371), copied, targetDir)
+                FileAndHashHelpers.WriteLogEntry(E_Level.um, String.Format(StringTable.GetString(1110153390), copied, targetDir))
             End Using
         Catch Exc As Exception
-            progressLabel.Text = StringTable.tt(1110153069)
-            FileAndHashHelpers.WriteLogEntry(E_Level.wn, String.Format(StringTable.tt(1110153016), Exc.Message))
+            progressLabel.Text = StringTable.GetString(1110153069)
+            FileAndHashHelpers.WriteLogEntry(E_Level.wn, String.Format(StringTable.GetString(1110153016), Exc.Message))
         End Try
     End Sub
     Private Sub OnImportClick(sender As Object, e As EventArgs)
         Try
-            Dim selected As IReadOnlyList(Of String) = ShellDialogHelper.CollectSelectedPaths(Me.Handle, StringTable.tt(1110153161), True, _lastOpenDirectory)
+            Dim selected As IReadOnlyList(Of String) = ShellDialogHelper.CollectSelectedPaths(Me.Handle, StringTable.GetString(1110153161), True, _lastOpenDirectory)
             If selected Is Nothing OrElse selected.Count = 0 Then Return
             ' Failing to remember the folder is ignored so it never stops the import.
             Try
@@ -257,71 +257,71 @@ Partial Friend NotInheritable Class MainForm
             Next
             Dim nl As String = Environment.NewLine
             If sources.Count = 0 Then
-                progressLabel.Text = String.Format(StringTable.tt(1110153147), skipped.Count)
+                progressLabel.Text = String.Format(StringTable.GetString(1110153147), skipped.Count)
                 Dim skippedText As New System.Text.StringBuilder()
                 For Each skippedPath As String In skipped
-                    skippedText.AppendLine(String.Format(StringTable.tt(1110152764), skippedPath))
+                    skippedText.AppendLine(String.Format(StringTable.GetString(1110152764), skippedPath))
                 Next
-                MessageBox.Show(Me, String.Format(StringTable.tt(1110152745), nl, nl, skippedText, nl) & StringTable.tt(1110152840), StringTable.tt(1110152497), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                MessageBox.Show(Me, String.Format(StringTable.GetString(1110152745), nl, nl, skippedText, nl) & StringTable.GetString(1110152840), StringTable.GetString(1110152497), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return
             End If
             Dim summary As New System.Text.StringBuilder()
             For Each source As (Category As String, FilePath As String) In sources
-                Dim kind As String = If(source.Category = StringTable.tt(1110152692), StringTable.tt(1110152603), StringTable.tt(1110152681))
-                summary.AppendLine(String.Format(StringTable.tt(1110152583), source.FilePath, kind))
+                Dim kind As String = If(source.Category = StringTable.GetString(1110152692), StringTable.GetString(1110152603), StringTable.GetString(1110152681))
+                summary.AppendLine(String.Format(StringTable.GetString(1110152583), source.FilePath, kind))
             Next
             If skipped.Count > 0 Then
                 summary.AppendLine()
-                summary.AppendLine(StringTable.tt(1110152610))
+                summary.AppendLine(StringTable.GetString(1110152610))
                 For Each skippedPath As String In skipped
-                    summary.AppendLine(String.Format(StringTable.tt(1110152764), skippedPath))
+                    summary.AppendLine(String.Format(StringTable.GetString(1110152764), skippedPath))
                 Next
             End If
             ' Nothing is copied unless the user answers Yes to the summary.
-            If MessageBox.Show(Me, String.Format(StringTable.tt(1110152312), nl, summary, nl) & StringTable.tt(1110152223) & String.Format(StringTable.tt(1110152351), nl, nl), StringTable.tt(1110152497), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then Return
-            Dim targetDir As String = IO.Path.Combine(FileAndHashHelpers.GetAppDataRoot(), StringTable.tt(1110153444))
+            If MessageBox.Show(Me, String.Format(StringTable.GetString(1110152312), nl, summary, nl) & StringTable.GetString(1110152223) & String.Format(StringTable.GetString(1110152351), nl, nl), StringTable.GetString(1110152497), MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then Return
+            Dim targetDir As String = IO.Path.Combine(FileAndHashHelpers.GetAppDataRoot(), StringTable.GetString(1110153444))
             Dim total As Integer = 0
             ' Sources whose category matches neither value are counted in sources.Count but copy
             ' nothing.
             For Each source As (Category As String, FilePath As String) In sources
-                If source.Category = StringTable.tt(1110152370) Then
+                If source.Category = StringTable.GetString(1110152370) Then
                     total += CopyModuleFolders(source.FilePath, targetDir)
-                ElseIf source.Category = StringTable.tt(1110152692) Then
+                ElseIf source.Category = StringTable.GetString(1110152692) Then
                     total += CopyModuleFolder(source.FilePath, targetDir)
                 End If
             Next
-            Dim skippedNote As String = If(skipped.Count > 0, String.Format(StringTable.tt(1110152353), skipped.Count), String.Empty)
-            progressLabel.Text = String.Format(StringTable.tt(1110151946), total, sources.Count, skippedNote)
-            FileAndHashHelpers.WriteLogEntry(E_Level.um, String.Format(StringTable.tt(1110152140), total) & String.Format(StringTable.tt(1110152086), sources.Count, skipped.Count))
+            Dim skippedNote As String = If(skipped.Count > 0, String.Format(StringTable.GetString(1110152353), skipped.Count), String.Empty)
+            progressLabel.Text = String.Format(StringTable.GetString(1110151946), total, sources.Count, skippedNote)
+            FileAndHashHelpers.WriteLogEntry(E_Level.um, String.Format(StringTable.GetString(1110152140), total) & String.Format(StringTable.GetString(1110152086), sources.Count, skipped.Count))
             RefreshModules()
             RefreshDetails()
         Catch Exc As Exception
-            progressLabel.Text = StringTable.tt(1110152116)
-            FileAndHashHelpers.WriteLogEntry(E_Level.wn, String.Format(StringTable.tt(1110151751), Exc.Message))
+            progressLabel.Text = StringTable.GetString(1110152116)
+            FileAndHashHelpers.WriteLogEntry(E_Level.wn, String.Format(StringTable.GetString(1110151751), Exc.Message))
         End Try
     End Sub
     Private Sub OnExportClick(sender As Object, e As EventArgs)
         Try
             Dim deviceId As String = Me._deviceId
-            Dim stamp As String = Date.UtcNow.ToString(StringTable.tt(1110151696))
+            Dim stamp As String = Date.UtcNow.ToString(StringTable.GetString(1110151696))
             ' Slashes in the device id are replaced so it cannot add folder levels to the
             ' suggested file name.
-            Dim safeId As String = If(FileAndHashHelpers.IsBlank(deviceId), StringTable.tt(1110149856), deviceId.Replace("/"c, "-"c).Replace("\"c, "-"c))
-            Dim fileName As String = String.Format(StringTable.tt(1110151742), safeId, stamp)
+            Dim safeId As String = If(FileAndHashHelpers.IsBlank(deviceId), StringTable.GetString(1110149856), deviceId.Replace("/"c, "-"c).Replace("\"c, "-"c))
+            Dim fileName As String = String.Format(StringTable.GetString(1110151742), safeId, stamp)
             Dim desktop As String = Environment.GetFolderPath(Environment.SpecialFolder.Desktop)
             Using dialog As New SaveFileDialog() With {
-                    .Title = StringTable.tt(1110151897),
+                    .Title = StringTable.GetString(1110151897),
                     .FileName = fileName,
                     .InitialDirectory = desktop,
-                    .Filter = StringTable.tt(1110151924),
-                    .DefaultExt = StringTable.tt(1110151828),
+                    .Filter = StringTable.GetString(1110151924),
+                    .DefaultExt = StringTable.GetString(1110151828),
                     .OverwritePrompt = True,
                     .AddExtension = True
                 }
                 If dialog.ShowDialog(Me) <> DialogResult.OK Then Return
                 Dim zipPath As String = dialog.FileName
                 If FileAndHashHelpers.IsBlank(zipPath) Then Return
-                SetBusyState(True, StringTable.tt(1110151822))
+                SetBusyState(True, StringTable.GetString(1110151822))
                 Dim count As Integer
                 ' The Finally clears the busy cursor and progress bar even when archive creation
                 ' throws; the outer Catch then sets the failure text.
@@ -333,20 +333,20 @@ Partial Friend NotInheritable Class MainForm
                 ' Zero means no config file was stored, and the archive already written is left on
                 ' disk.
                 If count = 0 Then
-                    progressLabel.Text = StringTable.tt(1110151509)
+                    progressLabel.Text = StringTable.GetString(1110151509)
                     Return
                 End If
-                progressLabel.Text = String.Format(StringTable.tt(1110151543), count)
-                FileAndHashHelpers.WriteLogEntry(E_Level.um, String.Format(StringTable.tt(1110151622), zipPath, count))
+                progressLabel.Text = String.Format(StringTable.GetString(1110151543), count)
+                FileAndHashHelpers.WriteLogEntry(E_Level.um, String.Format(StringTable.GetString(1110151622), zipPath, count))
                 Dim nl As String = Environment.NewLine
-                MessageBox.Show(Me, String.Format(StringTable.tt(1110151614), nl, zipPath, nl, nl) & String.Format(StringTable.tt(1110151254), nl) &
-                           String.Format(StringTable.tt(1110151267), nl, nl) & StringTable.tt(1110151171),
-                           StringTable.tt(1110151360), MessageBoxButtons.OK, MessageBoxIcon.Information)
+                MessageBox.Show(Me, String.Format(StringTable.GetString(1110151614), nl, zipPath, nl, nl) & String.Format(StringTable.GetString(1110151254), nl) &
+                           String.Format(StringTable.GetString(1110151267), nl, nl) & StringTable.GetString(1110151171),
+                           StringTable.GetString(1110151360), MessageBoxButtons.OK, MessageBoxIcon.Information)
                 OpenPath(zipPath)
             End Using
         Catch Exc As Exception
-            progressLabel.Text = StringTable.tt(1110151317)
-            FileAndHashHelpers.WriteLogEntry(E_Level.wn, String.Format(StringTable.tt(1110175580), Exc.Message))
+            progressLabel.Text = StringTable.GetString(1110151317)
+            FileAndHashHelpers.WriteLogEntry(E_Level.wn, String.Format(StringTable.GetString(1110175580), Exc.Message))
         End Try
     End Sub
     ''' <summary>
@@ -365,9 +365,9 @@ Partial Friend NotInheritable Class MainForm
                 If oGF.f_Directory_exists(configDir) Then
                     ' Only the top level of the config folder is searched, while module files
                     ' below are gathered from all subfolders.
-                    For Each configFile As String In IO.Directory.GetFiles(configDir, StringTable.tt(1110175606))
+                    For Each configFile As String In IO.Directory.GetFiles(configDir, StringTable.GetString(1110175606))
                         Try
-                            Dim entryName As String = StringTable.tt(1110175595) & IO.Path.GetFileName(configFile)
+                            Dim entryName As String = StringTable.GetString(1110175595) & IO.Path.GetFileName(configFile)
                             ' In Create mode only one entry can be open at a time, so each entry
                             ' stream is closed by its Using before the next CreateEntry.
                             Using entryStream As IO.Stream = archive.CreateEntry(entryName, IO.Compression.CompressionLevel.Optimal).Open()
@@ -380,56 +380,56 @@ Partial Friend NotInheritable Class MainForm
                             End Using
                             count += 1
                         Catch Exc As Exception
-                            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.tt(1110175519), configFile, Exc.Message))
+                            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.GetString(1110175519), configFile, Exc.Message))
                         End Try
                     Next
                 End If
-                Dim dataDir As String = IO.Path.Combine(FileAndHashHelpers.GetAppDataRoot(), StringTable.tt(1110153444))
+                Dim dataDir As String = IO.Path.Combine(FileAndHashHelpers.GetAppDataRoot(), StringTable.GetString(1110153444))
                 If oGF.f_Directory_exists(dataDir) Then
-                    For Each dataFile As String In IO.Directory.GetFiles(dataDir, StringTable.tt(1110175686), IO.SearchOption.AllDirectories)
+                    For Each dataFile As String In IO.Directory.GetFiles(dataDir, StringTable.GetString(1110175686), IO.SearchOption.AllDirectories)
                         Try
                             ' Strips the data folder prefix and leading separators, then switches
                             ' to forward slashes, which zip entry names use. For example,
                             ' "D:\root\a\b.dll" under "D:\root" becomes "a/b.dll".
                             Dim relativePath As String = dataFile.Substring(dataDir.Length).TrimStart(New Char() {IO.Path.DirectorySeparatorChar, IO.Path.AltDirectorySeparatorChar}).Replace("\"c, "/"c)
-                            Using entryStream As IO.Stream = archive.CreateEntry(String.Format(StringTable.tt(1110175742), relativePath), IO.Compression.CompressionLevel.Optimal).Open()
+                            Using entryStream As IO.Stream = archive.CreateEntry(String.Format(StringTable.GetString(1110175742), relativePath), IO.Compression.CompressionLevel.Optimal).Open()
                                 Using source As New IO.FileStream(dataFile, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite Or IO.FileShare.Delete)
                                     source.CopyTo(entryStream)
                                 End Using
                             End Using
                         Catch Exc As Exception
-                            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.tt(1110175721), dataFile, Exc.Message))
+                            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.GetString(1110175721), dataFile, Exc.Message))
                         End Try
                     Next
                 End If
                 ' A failed report is logged and the archive still gets its readme.
                 Try
-                    Using reportStream As IO.Stream = archive.CreateEntry(StringTable.tt(1110175298), IO.Compression.CompressionLevel.Optimal).Open()
+                    Using reportStream As IO.Stream = archive.CreateEntry(StringTable.GetString(1110175298), IO.Compression.CompressionLevel.Optimal).Open()
                         Using reportWriter As New IO.StreamWriter(reportStream, System.Text.Encoding.UTF8)
                             WriteModuleReport(reportWriter, broker)
                         End Using
                     End Using
                 Catch Exc As Exception
-                    FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.tt(1110175332), Exc.Message))
+                    FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.GetString(1110175332), Exc.Message))
                 End Try
                 ' The readme is outside any Try, so a failure here reaches the caller's handler.
-                Using readmeStream As IO.Stream = archive.CreateEntry(StringTable.tt(1110175425), IO.Compression.CompressionLevel.Optimal).Open()
+                Using readmeStream As IO.Stream = archive.CreateEntry(StringTable.GetString(1110175425), IO.Compression.CompressionLevel.Optimal).Open()
                     Using readme As New IO.StreamWriter(readmeStream, System.Text.Encoding.UTF8)
-                        readme.WriteLine(StringTable.tt(1110175474))
-                        readme.WriteLine(String.Format(StringTable.tt(1110175419), Date.UtcNow))
-                        readme.WriteLine(String.Format(StringTable.tt(1110175049), BuildInfo.GetVersionLabel()))
-                        readme.WriteLine(String.Format(StringTable.tt(1110175095), If(FileAndHashHelpers.IsBlank(deviceId), StringTable.tt(1110175005), deviceId)))
-                        readme.WriteLine(String.Format(StringTable.tt(1110174989), Environment.OSVersion))
+                        readme.WriteLine(StringTable.GetString(1110175474))
+                        readme.WriteLine(String.Format(StringTable.GetString(1110175419), Date.UtcNow))
+                        readme.WriteLine(String.Format(StringTable.GetString(1110175049), BuildInfo.GetVersionLabel()))
+                        readme.WriteLine(String.Format(StringTable.GetString(1110175095), If(FileAndHashHelpers.IsBlank(deviceId), StringTable.GetString(1110175005), deviceId)))
+                        readme.WriteLine(String.Format(StringTable.GetString(1110174989), Environment.OSVersion))
                         readme.WriteLine()
-                        readme.WriteLine(StringTable.tt(1110175035))
-                        readme.WriteLine(StringTable.tt(1110175225))
+                        readme.WriteLine(StringTable.GetString(1110175035))
+                        readme.WriteLine(StringTable.GetString(1110175225))
                         readme.WriteLine()
-                        readme.WriteLine(StringTable.tt(1110175157))
-                        readme.WriteLine(StringTable.tt(1110175141))
-                        readme.WriteLine(StringTable.tt(1110174836))
-                        readme.WriteLine(StringTable.tt(1110174760))
+                        readme.WriteLine(StringTable.GetString(1110175157))
+                        readme.WriteLine(StringTable.GetString(1110175141))
+                        readme.WriteLine(StringTable.GetString(1110174836))
+                        readme.WriteLine(StringTable.GetString(1110174760))
                         readme.WriteLine()
-                        readme.WriteLine(StringTable.tt(1110174867))
+                        readme.WriteLine(StringTable.GetString(1110174867))
                     End Using
                 End Using
             End Using

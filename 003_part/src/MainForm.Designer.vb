@@ -73,7 +73,7 @@ Partial Friend NotInheritable Class MainForm
    Private _isInitialized As Boolean = False
    Private _allowAutoStart As Boolean = True
 
-   Private Shared ReadOnly _pidFilePath As String = QuaneRia.oGF.f_Path_Combine(New String() {QuaneRia.oGF.f_Path_GetTempPath(), StringTable.tt(1110149267)})
+   Private Shared ReadOnly _pidFilePath As String = QuaneRia.oGF.f_Path_Combine(New String() {QuaneRia.oGF.f_Path_GetTempPath(), StringTable.GetString(1110149267)})
    Private Shared _lastOpenDirectory As String = String.Empty
    Private Shared ReadOnly _imageCache As New Dictionary(Of String, Image)(StringComparer.OrdinalIgnoreCase)
    Private Shared ReadOnly _imageCacheLock As New Object()

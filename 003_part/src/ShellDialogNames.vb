@@ -5,8 +5,8 @@ Imports System.Runtime.InteropServices
 
 ' 002's hidden-string resolver: each id resolves to its own decimal text.
 Friend Module StringResolver
-    Friend Function qn(id As Integer) As String
-        Return StringTable.tt(id)
+    Friend Function Resolve(id As Integer) As String
+        Return StringTable.GetString(id)
     End Function
 End Module
 

@@ -13,7 +13,7 @@ Friend NotInheritable Class SingleInstanceGuard
 	' Private Shared (prs_*)
 	' ============================================================================ '
 
-	Private Shared ReadOnly prs_Mutex As Mutex = New Mutex(False, StringTable.tt(1110126655))
+	Private Shared ReadOnly prs_Mutex As Mutex = New Mutex(False, StringTable.GetString(1110126655))
 
 	' ============================================================================ '
 	' Private (pr_*)
@@ -31,14 +31,14 @@ Friend NotInheritable Class SingleInstanceGuard
 			' Waits up to 2000 ms. On timeout the instance owns nothing, and Dispose does nothing.
 			Me.pr_HasHandle = SingleInstanceGuard.prs_Mutex.WaitOne(2000)
 			If (Not Me.pr_HasHandle) Then
-				FileAndHashHelpers.WriteLogEntry(E_Level.Error, StringTable.tt(1110126627))
+				FileAndHashHelpers.WriteLogEntry(E_Level.Error, StringTable.GetString(1110126627))
 			End If
 		Catch lo_ex As AbandonedMutexException
 			' The wait still acquires an abandoned mutex, so ownership is recorded and must be
 			' released.
 			Me.pr_HasHandle = True
 		Catch lo_ex As Exception
-			FileAndHashHelpers.WriteLogEntry(E_Level.Critical, String.Format(StringTable.tt(1110126782), lo_ex.Message))
+			FileAndHashHelpers.WriteLogEntry(E_Level.Critical, String.Format(StringTable.GetString(1110126782), lo_ex.Message))
 		End Try
 
 	End Sub

@@ -6,16 +6,12 @@ Imports System.Globalization
 ''' </summary>
 Friend Module StringTable
 
-    Friend Function cy(id As Integer) As String
+    Friend Function GetString(id As Integer) As String
         Return id.ToString(CultureInfo.InvariantCulture)
     End Function
 
     Friend Function [Get](id As Integer) As String
-        Return cy(id)
-    End Function
-
-    Friend Function GetString(id As Integer) As String
-        Return cy(id)
+        Return GetString(id)
     End Function
 
 End Module

@@ -36,7 +36,7 @@ Partial Public Class C_Host
                 End If
                 _lastChangeUtc = now
             End SyncLock
-            Logger.di(E_Level.cp, String.Format(StringTable.cy(-1473277954), e.ChangeType, IO.Path.GetFileName(e.Name)))
+            Logger.di(E_Level.cp, String.Format(StringTable.GetString(-1473277954), e.ChangeType, IO.Path.GetFileName(e.Name)))
             ' The two tasks below run independently, with no ordering between them. Each catches
             ' and logs its own exceptions, since nothing awaits them.
             Threading.Tasks.Task.Run(
@@ -44,7 +44,7 @@ Partial Public Class C_Host
                     Try
                         SyncModuleStates()
                     Catch ex As Exception
-                        Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473308310), ex.Message))
+                        Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473308310), ex.Message))
                     End Try
                 End Sub)
             Threading.Tasks.Task.Run(
@@ -52,22 +52,22 @@ Partial Public Class C_Host
                     Try
                         LaunchEnabledModules()
                     Catch ex As Exception
-                        Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473308385), ex.Message))
+                        Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473308385), ex.Message))
                     End Try
                 End Sub)
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473278093), ex.Message))
+            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473278093), ex.Message))
         End Try
     End Sub
 
     Private Shared Sub DeleteObsoleteFiles()
         Try
-            For Each fileName In {StringTable.cy(-1473278178)}
+            For Each fileName In {StringTable.GetString(-1473278178)}
                 Dim fullPath = IO.Path.Combine(Logger.dk(), fileName)
                 If IO.File.Exists(fullPath) Then
                     Try
                         IO.File.Delete(fullPath)
-                        Logger.di(E_Level.cp, String.Format(StringTable.cy(-1473278160), fileName))
+                        Logger.di(E_Level.cp, String.Format(StringTable.GetString(-1473278160), fileName))
                     Catch
                     End Try
                 End If
@@ -95,7 +95,7 @@ Partial Public Class C_Host
                     Dim moduleDir = IO.Path.Combine(Logger.dj(), moduleId)
                     If IO.Directory.Exists(moduleDir) Then
                         IO.Directory.Delete(moduleDir, True)
-                        Logger.di(E_Level.cp, String.Format(StringTable.cy(-1473269532), moduleDir))
+                        Logger.di(E_Level.cp, String.Format(StringTable.GetString(-1473269532), moduleDir))
                     End If
                     ' The flag is cleared only after the folder is gone or was never there. If the
                     ' delete fails, the flag stays set and the entry is tried again on a later
@@ -103,11 +103,11 @@ Partial Public Class C_Host
                     settings.PendingUninstall = False
                     M_Settings.s_write(moduleId, settings)
                 Catch ex As Exception
-                    Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473269691), moduleId, ex.Message))
+                    Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473269691), moduleId, ex.Message))
                 End Try
             Next
         Catch ex As Exception
-            Logger.di(E_Level.es, String.Format(StringTable.cy(-1473269641), ex.Message))
+            Logger.di(E_Level.es, String.Format(StringTable.GetString(-1473269641), ex.Message))
         End Try
     End Sub
 
@@ -121,14 +121,14 @@ Partial Public Class C_Host
             ' This is called before the loop, so it runs even if every install below fails.
             M_FirstRun.s_armConsent()
 
-            Logger.di(E_Level.cp, String.Format(StringTable.cy(-1473269724), pending.Count))
+            Logger.di(E_Level.cp, String.Format(StringTable.GetString(-1473269724), pending.Count))
             For Each moduleId In pending
                 If Logger.tx(moduleId) Then
                     Continue For
                 End If
                 Dim result = M_FirstRun.f_installBundled(moduleId, _pack)
                 If result IsNot Nothing AndAlso result.Success Then
-                    Logger.di(E_Level.cp, String.Format(StringTable.cy(-1473269439), moduleId, result.Version))
+                    Logger.di(E_Level.cp, String.Format(StringTable.GetString(-1473269439), moduleId, result.Version))
                     ' These are copied into locals so the background task captures this
                     ' iteration's values.
                     Dim appName = moduleId
@@ -145,12 +145,12 @@ Partial Public Class C_Host
                             End Try
                         End Sub)
                 Else
-                    Dim reason = If(result IsNot Nothing, result.Reason, StringTable.cy(-1473269497))
-                    Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473269481), moduleId, reason))
+                    Dim reason = If(result IsNot Nothing, result.Reason, StringTable.GetString(-1473269497))
+                    Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473269481), moduleId, reason))
                 End If
             Next
         Catch ex As Exception
-            Logger.di(E_Level.es, String.Format(StringTable.cy(-1473269184), ex.Message))
+            Logger.di(E_Level.es, String.Format(StringTable.GetString(-1473269184), ex.Message))
         End Try
     End Sub
 
@@ -162,13 +162,13 @@ Partial Public Class C_Host
 
             ' When offline, this returns before asking, so nothing is applied or cleared.
             If Not C_NetStatus.f_isOnlineNow(700) Then
-                Logger.di(E_Level.cp, StringTable.cy(-1473269140))
+                Logger.di(E_Level.cp, StringTable.GetString(-1473269140))
                 Return
             End If
 
             Dim askUser As Func(Of Boolean) =
-                Function() MessageBox.Show(StringTable.cy(-1473274970),
-                                          StringTable.cy(-1473274711),
+                Function() MessageBox.Show(StringTable.GetString(-1473274970),
+                                          StringTable.GetString(-1473274711),
                                           MessageBoxButtons.YesNo,
                                           MessageBoxIcon.Question) = DialogResult.Yes
 
@@ -182,7 +182,7 @@ Partial Public Class C_Host
                     accepted = askUser()
                 End If
             Catch ex As Exception
-                Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473268743), ex.Message))
+                Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268743), ex.Message))
                 ' If the dialog fails, consent is neither applied nor cleared.
                 Return
             End Try
@@ -191,9 +191,9 @@ Partial Public Class C_Host
             ' clearing always follows.
             ApplyConsentToAll(accepted)
             M_FirstRun.s_clearConsent()
-            Logger.di(E_Level.cp, String.Format(StringTable.cy(-1473268914), If(accepted, StringTable.cy(-1473268970), StringTable.cy(-1473268877))))
+            Logger.di(E_Level.cp, String.Format(StringTable.GetString(-1473268914), If(accepted, StringTable.GetString(-1473268970), StringTable.GetString(-1473268877))))
         Catch ex As Exception
-            Logger.di(E_Level.es, String.Format(StringTable.cy(-1473268951), ex.Message))
+            Logger.di(E_Level.es, String.Format(StringTable.GetString(-1473268951), ex.Message))
         End Try
     End Sub
 
@@ -216,9 +216,9 @@ Partial Public Class C_Host
                 SetAutoUpdateFor(moduleId, accepted)
             Next
             ' This id is set even when the modules folder is missing or unreadable.
-            SetAutoUpdateFor(StringTable.cy(-1473268515), accepted)
+            SetAutoUpdateFor(StringTable.GetString(-1473268515), accepted)
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473268490), ex.Message))
+            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268490), ex.Message))
         End Try
     End Sub
 
@@ -235,7 +235,7 @@ Partial Public Class C_Host
             settings.AutoUpdate = enabled
             M_Settings.s_write(moduleId, settings)
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473268579), moduleId, ex.Message))
+            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268579), moduleId, ex.Message))
         End Try
     End Sub
 
@@ -247,20 +247,20 @@ Partial Public Class C_Host
             If _assemblyResolverHooked Then Exit Sub
             AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf ResolveAssemblyFromDisk
             _assemblyResolverHooked = True
-            Logger.di(E_Level.cp, StringTable.cy(-1473268668))
+            Logger.di(E_Level.cp, StringTable.GetString(-1473268668))
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473268619), ex.Message))
+            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268619), ex.Message))
         End Try
     End Sub
 
     Private Shared Function FilterCandidateAssemblies(candidates As List(Of Tuple(Of String, Version))) As List(Of Tuple(Of String, Version))
         If candidates Is Nothing OrElse candidates.Count = 0 Then Return Nothing
 
-        Dim preferredA = String.Format(StringTable.cy(-1473268707), _buildKind)
-        Dim preferredB = String.Format(StringTable.cy(-1473268703), _buildKind)
+        Dim preferredA = String.Format(StringTable.GetString(-1473268707), _buildKind)
+        Dim preferredB = String.Format(StringTable.GetString(-1473268703), _buildKind)
 
-        Dim excludedA = String.Format(StringTable.cy(-1473268707), _altBuildKind)
-        Dim excludedB = String.Format(StringTable.cy(-1473268703), _altBuildKind)
+        Dim excludedA = String.Format(StringTable.GetString(-1473268707), _altBuildKind)
+        Dim excludedB = String.Format(StringTable.GetString(-1473268703), _altBuildKind)
 
         Dim priority As New List(Of Tuple(Of String, Version))
         Dim fallback As New List(Of Tuple(Of String, Version))
@@ -343,7 +343,7 @@ Partial Public Class C_Host
 
             Return Nothing
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473268683), assemblyName, ex.Message))
+            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268683), assemblyName, ex.Message))
             Return Nothing
         End Try
     End Function
@@ -378,7 +378,7 @@ Partial Public Class C_Host
         Dim index As New Dictionary(Of String, List(Of Tuple(Of String, Version)))(StringComparer.OrdinalIgnoreCase)
         Try
             If Not IO.Directory.Exists(folder) Then Return index
-            For Each filePath In IO.Directory.EnumerateFiles(folder, StringTable.cy(-1473277697), IO.SearchOption.AllDirectories)
+            For Each filePath In IO.Directory.EnumerateFiles(folder, StringTable.GetString(-1473277697), IO.SearchOption.AllDirectories)
                 Dim simpleName As String = Nothing
                 Dim fileVersion As Version = Nothing
                 Try
@@ -401,7 +401,7 @@ Partial Public Class C_Host
                 entries.Add(Tuple.Create(filePath, fileVersion))
             Next
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473268262), ex.Message))
+            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268262), ex.Message))
         End Try
         Return index
     End Function
@@ -417,10 +417,10 @@ Partial Public Class C_Host
 
             ' For this one name, a copy already loaded in the process is returned before any disk
             ' lookup. This avoids loading a second copy from another path.
-            If simpleName.Equals(StringTable.cy(-1473268348), StringComparison.OrdinalIgnoreCase) Then
+            If simpleName.Equals(StringTable.GetString(-1473268348), StringComparison.OrdinalIgnoreCase) Then
                 For Each loaded In AppDomain.CurrentDomain.GetAssemblies()
                     If loaded Is Nothing Then Continue For
-                    If String.Equals(loaded.GetName().Name, StringTable.cy(-1473268348), StringComparison.OrdinalIgnoreCase) Then
+                    If String.Equals(loaded.GetName().Name, StringTable.GetString(-1473268348), StringComparison.OrdinalIgnoreCase) Then
                         Return loaded
                     End If
                 Next
@@ -433,7 +433,7 @@ Partial Public Class C_Host
                 If Not Logger.tx(requesterPath) Then
                     Dim requesterDir = IO.Path.GetDirectoryName(requesterPath)
                     If Not Logger.tx(requesterDir) Then
-                        Dim requesterCandidate = IO.Path.Combine(requesterDir, simpleName & StringTable.cy(-1473268316))
+                        Dim requesterCandidate = IO.Path.Combine(requesterDir, simpleName & StringTable.GetString(-1473268316))
                         If IO.File.Exists(requesterCandidate) Then
                             Return Reflection.Assembly.LoadFrom(requesterCandidate)
                         End If
@@ -447,7 +447,7 @@ Partial Public Class C_Host
             Dim hostPath = GetType(C_Host).Assembly.Location
             Dim hostDir = If(Logger.tx(hostPath), String.Empty, IO.Path.GetDirectoryName(hostPath))
             If Not Logger.tx(hostDir) Then
-                Dim localCandidate = IO.Path.Combine(hostDir, simpleName & StringTable.cy(-1473268316))
+                Dim localCandidate = IO.Path.Combine(hostDir, simpleName & StringTable.GetString(-1473268316))
                 If IO.File.Exists(localCandidate) Then
                     Return Reflection.Assembly.LoadFrom(localCandidate)
                 End If
@@ -472,10 +472,10 @@ Partial Public Class C_Host
                 ' The first module whose chosen version folder holds the file wins. GetDirectories
                 ' does not promise any order.
                 For Each moduleDir As String In IO.Directory.GetDirectories(modulesRoot)
-                    Dim versionsDir = IO.Path.Combine(moduleDir, StringTable.cy(-1473277821))
+                    Dim versionsDir = IO.Path.Combine(moduleDir, StringTable.GetString(-1473277821))
                     If Not IO.Directory.Exists(versionsDir) Then
                         ' The second folder name is used only when the first is absent.
-                        versionsDir = IO.Path.Combine(moduleDir, StringTable.cy(-1473277804))
+                        versionsDir = IO.Path.Combine(moduleDir, StringTable.GetString(-1473277804))
                         If Not IO.Directory.Exists(versionsDir) Then Continue For
                     End If
 
@@ -485,14 +485,14 @@ Partial Public Class C_Host
                     Dim chosenDir = Logger.di(versionDirs)
                     If Logger.tx(chosenDir) Then Continue For
 
-                    Dim moduleCandidate = IO.Path.Combine(chosenDir, simpleName & StringTable.cy(-1473268316))
+                    Dim moduleCandidate = IO.Path.Combine(chosenDir, simpleName & StringTable.GetString(-1473268316))
                     If Not IO.File.Exists(moduleCandidate) Then Continue For
 
                     Return Reflection.Assembly.LoadFrom(moduleCandidate)
                 Next
             End If
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473268305), args?.Name, ex.Message))
+            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268305), args?.Name, ex.Message))
         End Try
         ' Returning Nothing lets the runtime report its normal load failure. Exceptions above also
         ' end here.
@@ -501,23 +501,23 @@ Partial Public Class C_Host
 
     Private Sub RunStartupChecks()
         Try
-            Logger.di(E_Level.cp, StringTable.cy(-1473268400))
+            Logger.di(E_Level.cp, StringTable.GetString(-1473268400))
             Try
                 DeleteObsoleteFiles()
             Catch ex As Exception
-                Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473268479), ex.Message))
+                Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268479), ex.Message))
             End Try
 
             Try
                 C_Install.s_sweepPending()
             Catch ex As Exception
-                Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473268437), ex.Message))
+                Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268437), ex.Message))
             End Try
 
             Try
                 CheckForPluginUpdate()
             Catch ex As Exception
-                Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473280437), ex.Message))
+                Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473280437), ex.Message))
             End Try
 
 
@@ -537,12 +537,12 @@ Partial Public Class C_Host
 
             Dim guardResult = _guard.f_evaluate(_vaultRecord, serverMoment)
             If Not guardResult.Clean Then
-                Logger.di(E_Level.cs, String.Format(StringTable.cy(-1473268012), guardResult.Issues.Count))
+                Logger.di(E_Level.cs, String.Format(StringTable.GetString(-1473268012), guardResult.Issues.Count))
             End If
 
             ' A refresh is forced when there is no relay response or it has expired.
             If _relayResponse Is Nothing OrElse IsRelayExpired() Then
-                Logger.di(E_Level.cp, StringTable.cy(-1473267971))
+                Logger.di(E_Level.cp, StringTable.GetString(-1473267971))
                 RefreshAccess(True)
             Else
                 RefreshAccess(False)
@@ -552,14 +552,14 @@ Partial Public Class C_Host
             If isActive Then
                 StartSession()
             Else
-                Logger.di(E_Level.cp, StringTable.cy(-1473268194))
+                Logger.di(E_Level.cp, StringTable.GetString(-1473268194))
             End If
 
             ' The timer and watchers start whether or not the session is active.
             StartPeriodicCheck()
 
             StartWatchers()
-            Logger.di(E_Level.cp, StringTable.cy(-1473267805))
+            Logger.di(E_Level.cp, StringTable.GetString(-1473267805))
 
             ' The consent prompt, catalog refresh and module updates run only for an active
             ' session, and in that order, off the calling thread.
@@ -571,13 +571,13 @@ Partial Public Class C_Host
                             RefreshModuleCatalog()
                             UpdateModules(Nothing)
                         Catch ex As Exception
-                            Logger.di(E_Level.es, String.Format(StringTable.cy(-1473307966), ex.Message))
+                            Logger.di(E_Level.es, String.Format(StringTable.GetString(-1473307966), ex.Message))
                         End Try
                     End Sub)
             End If
 
         Catch ex As Exception
-            Logger.di(E_Level.es, String.Format(StringTable.cy(-1473267868), ex.Message))
+            Logger.di(E_Level.es, String.Format(StringTable.GetString(-1473267868), ex.Message))
         End Try
     End Sub
 
@@ -593,7 +593,7 @@ Partial Public Class C_Host
                 60000,
                 60000)
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.cy(-1473267846), ex.Message))
+            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473267846), ex.Message))
         End Try
     End Sub
 

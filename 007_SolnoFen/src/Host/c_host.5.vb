@@ -31,15 +31,15 @@ Namespace Host
                 If addIns Is Nothing OrElse addIns.Count = 0 Then Return
 
                 ' Build a note for the user.
-                Dim listing = String.Join(StringTable.cy(-1473254238), addIns.Select(
-                    Function(item) String.Format(StringTable.cy(-1473274414), If(Logger.tx(item.DisplayName), item.ModuleName, item.DisplayName))))
+                Dim listing = String.Join(StringTable.GetString(-1473254238), addIns.Select(
+                    Function(item) String.Format(StringTable.GetString(-1473274414), If(Logger.tx(item.DisplayName), item.ModuleName, item.DisplayName))))
                 ' The hidden owner form keeps the dialog from opening without a parent window. It
                 ' may be Nothing, and then MessageBox shows an unowned dialog.
-                Dim message = String.Format(StringTable.cy(-1473254229), clientId) & StringTable.cy(-1473254297) & listing & StringTable.cy(-1473254379)
+                Dim message = String.Format(StringTable.GetString(-1473254229), clientId) & StringTable.GetString(-1473254297) & listing & StringTable.GetString(-1473254379)
                 Dim owner As Form
                 owner = CreateHiddenOwnerForm()
                 Try
-                    If MessageBox.Show(owner, message, String.Format(StringTable.cy(-1473254088), clientId), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = DialogResult.Yes Then
+                    If MessageBox.Show(owner, message, String.Format(StringTable.GetString(-1473254088), clientId), MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button1) = DialogResult.Yes Then
 
                         ' User accepted: back up each legacy file by renaming it.
                         Dim count As Integer = 0
@@ -49,7 +49,7 @@ Namespace Host
                             If Logger.tx(source) Then source = addIn.Location
                             For Each legacyFile In addIn.MatchingFiles
                                 Try
-                                    Dim backup As String = legacyFile & StringTable.cy(-1473310628)
+                                    Dim backup As String = legacyFile & StringTable.GetString(-1473310628)
                                     ' Deleting an old backup is best effort. If it fails,
                                     ' File.Move throws because the target exists, and the catch
                                     ' below logs the file and leaves it unrenamed.
@@ -60,9 +60,9 @@ Namespace Host
                                     ' Counts renamed files, not add-ins, so one add-in can add
                                     ' several.
                                     count += 1
-                                    Logger.di(E_Level.Info, String.Format(StringTable.cy(-1473310612), addIn.ModuleName, legacyFile))
+                                    Logger.di(E_Level.Info, String.Format(StringTable.GetString(-1473310612), addIn.ModuleName, legacyFile))
                                 Catch ex As Exception
-                                    Logger.di(E_Level.Warning, String.Format(StringTable.cy(-1473310251), addIn.ModuleName, legacyFile, ex.Message))
+                                    Logger.di(E_Level.Warning, String.Format(StringTable.GetString(-1473310251), addIn.ModuleName, legacyFile, ex.Message))
                                 End Try
                             Next
                         Next
@@ -78,18 +78,18 @@ Namespace Host
                                 settings.PendingLegacyConfigSource = source
                                 M_Settings.s_write(clientId, settings)
                             Catch ex As Exception
-                                Logger.di(E_Level.Warning, String.Format(StringTable.cy(-1473308894), clientId, ex.Message))
+                                Logger.di(E_Level.Warning, String.Format(StringTable.GetString(-1473308894), clientId, ex.Message))
                             End Try
 
                             ' Failure here is ignored because the settings write above has already
                             ' happened.
                             Try : M_LegacySession.s_markAccepted(clientId) : Catch : End Try
 
-                            MessageBox.Show(owner, String.Format(StringTable.cy(-1473253757), count) & StringTable.cy(-1473253706),
-                                    StringTable.cy(-1473253782),
+                            MessageBox.Show(owner, String.Format(StringTable.GetString(-1473253757), count) & StringTable.GetString(-1473253706),
+                                    StringTable.GetString(-1473253782),
                                     MessageBoxButtons.OK, MessageBoxIcon.Information)
                         Else
-                            MessageBox.Show(owner, StringTable.cy(-1473253853), StringTable.cy(-1473253475), MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                            MessageBox.Show(owner, StringTable.GetString(-1473253853), StringTable.GetString(-1473253475), MessageBoxButtons.OK, MessageBoxIcon.Warning)
                         End If
                     End If
                 Finally
@@ -109,12 +109,12 @@ Namespace Host
                     End SyncLock
                     If pending IsNot Nothing Then pending.Invoke()
                 Catch ex As Exception
-                    Logger.di(E_Level.Warning, String.Format(StringTable.cy(-1473308489), clientId, ex.Message))
+                    Logger.di(E_Level.Warning, String.Format(StringTable.GetString(-1473308489), clientId, ex.Message))
                 End Try
 
             Catch ex As Exception
                 ' No exception escapes to the caller. Everything is logged instead.
-                Logger.di(E_Level.Error, String.Format(StringTable.cy(-1473308612), clientId, ex.Message))
+                Logger.di(E_Level.Error, String.Format(StringTable.GetString(-1473308612), clientId, ex.Message))
             End Try
         End Sub
 
@@ -220,14 +220,14 @@ Namespace Host
                 For Each root In New String() {appData, commonData}
                     If Logger.tx(root) Then Continue For
 
-                    Dim configFolder As String = Path.Combine(root, StringTable.cy(-1473277041), StringTable.cy(-1473277026))
+                    Dim configFolder As String = Path.Combine(root, StringTable.GetString(-1473277041), StringTable.GetString(-1473277026))
                     If Directory.Exists(configFolder) Then folders.Add(configFolder)
 
-                    Dim dataFolder As String = Path.Combine(root, StringTable.cy(-1473277041))
+                    Dim dataFolder As String = Path.Combine(root, StringTable.GetString(-1473277041))
                     If Directory.Exists(dataFolder) Then
                         Try
-                            For Each subFolder In Directory.GetDirectories(dataFolder, StringTable.cy(-1473308177))
-                                Dim childFolder As String = Path.Combine(subFolder, StringTable.cy(-1473308168))
+                            For Each subFolder In Directory.GetDirectories(dataFolder, StringTable.GetString(-1473308177))
+                                Dim childFolder As String = Path.Combine(subFolder, StringTable.GetString(-1473308168))
                                 If Directory.Exists(childFolder) Then folders.Add(childFolder)
                             Next
                         Catch
@@ -259,7 +259,7 @@ Namespace Host
                         If Not Directory.Exists(folder) Then Continue For
                         ' If any subfolder cannot be read, GetFiles throws and the whole folder is
                         ' skipped.
-                        For Each candidate In Directory.GetFiles(folder, StringTable.cy(-1473308275), SearchOption.AllDirectories)
+                        For Each candidate In Directory.GetFiles(folder, StringTable.GetString(-1473308275), SearchOption.AllDirectories)
                             If Not seen.Contains(candidate) Then
                                 Try
                                     ' Both sides are reduced to lower-case hex digits, so case and

@@ -66,7 +66,7 @@ Public Class CatalogTests
     Public Sub AnInstalledModuleLandsInTheModulesFolderIsMarkedAndListedInTheControlCentre()
         s_catalog(Sub(frm, broker)
                       ' After the install the host's loader is asked for the module: it finds no module file in it.
-                      Assert.Contains(Global.StringTable.tt(-1473256635), f_install(frm, "ModA"))
+                      Assert.Contains(Global.StringTable.GetString(-1473256635), f_install(frm, "ModA"))
                       Assert.Single(Directory.GetFiles(Path.Combine(LorlatoLib.f_modulesRoot(), "ModA"), "ModA.txt", SearchOption.AllDirectories))
                       Assert.Equal({"1.2.0", ""}, {f_row(frm, "ModA").Cells("InstalledVersion").Value, f_row(frm, "ModB").Cells("InstalledVersion").Value})
                       BridgeUi.f_row(BridgeUi.f_open(broker), "ModA")

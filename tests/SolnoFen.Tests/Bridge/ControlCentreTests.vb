@@ -221,9 +221,9 @@ Public Class ControlCentreTests
     <Fact>
     Public Sub BackupCopiesEachDataFolderWithItsMarkerIntoTheChosenFolder()
         BridgeUi.s_run(Sub()
-                           Dim data As String = Path.Combine(FileAndHashHelpers.GetAppDataRoot(), Global.StringTable.tt(1110153444), "Vault1")
+                           Dim data As String = Path.Combine(FileAndHashHelpers.GetAppDataRoot(), Global.StringTable.GetString(1110153444), "Vault1")
                            Directory.CreateDirectory(data)
-                           File.WriteAllText(Path.Combine(data, Global.StringTable.tt(1110173994)), "marker")
+                           File.WriteAllText(Path.Combine(data, Global.StringTable.GetString(1110173994)), "marker")
                            File.WriteAllText(Path.Combine(data, "notes.txt"), "notes")
                            Dim target As String = Path.Combine(Environment.GetEnvironmentVariable("XDG_CONFIG_HOME"), "backup")
                            Dim frm As MainForm = BridgeUi.f_open(m_broker)
@@ -232,7 +232,7 @@ Public Class ControlCentreTests
                                                  BridgeUi.f_find(Of Button)(dialog, "OK").PerformClick()
                                              End Sub)
                            frm.checkButton.PerformClick()
-                           Assert.Equal({"marker", "notes"}, {Global.StringTable.tt(1110173994), "notes.txt"}.Select(Function(f) File.ReadAllText(Path.Combine(target, Global.StringTable.tt(1110153444), "Vault1", f))))
+                           Assert.Equal({"marker", "notes"}, {Global.StringTable.GetString(1110173994), "notes.txt"}.Select(Function(f) File.ReadAllText(Path.Combine(target, Global.StringTable.GetString(1110153444), "Vault1", f))))
                        End Sub)
     End Sub
 
@@ -243,7 +243,7 @@ Public Class ControlCentreTests
         BridgeUi.s_run(Sub()
                            Dim frm As MainForm = BridgeUi.f_open(m_broker)
                            frm.repairButton.PerformClick()
-                           Assert.Equal(Global.StringTable.tt(1110152116), frm.progressLabel.Text)
+                           Assert.Equal(Global.StringTable.GetString(1110152116), frm.progressLabel.Text)
                        End Sub)
     End Sub
 
@@ -256,10 +256,10 @@ Public Class ControlCentreTests
                            Dim zipPath As String = Path.Combine(Environment.GetEnvironmentVariable("XDG_CONFIG_HOME"), "support.zip")
                            Dim frm As MainForm = BridgeUi.f_open(m_broker)
                            frm.resetButton.PerformClick()
-                           Assert.Equal(Global.StringTable.tt(1110151317), frm.progressLabel.Text)
+                           Assert.Equal(Global.StringTable.GetString(1110151317), frm.progressLabel.Text)
                            GetType(MainForm).GetMethod("CreateArchive", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, {zipPath, "device", m_broker})
                            Using zip As ZipArchive = ZipFile.OpenRead(zipPath)
-                               Assert.Equal({Global.StringTable.tt(1110175298), Global.StringTable.tt(1110175425)}, zip.Entries.Select(Function(e) e.FullName))
+                               Assert.Equal({Global.StringTable.GetString(1110175298), Global.StringTable.GetString(1110175425)}, zip.Entries.Select(Function(e) e.FullName))
                            End Using
                        End Sub)
     End Sub

@@ -24,7 +24,7 @@ Public Class HostBridgeTests
                            ' The host publishes every service the bridge reads, under the key the bridge reads it by.
                            Dim broker = CType(GetType(SolnoFen.Host.C_Host).GetField("_broker", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(host), I_Broker)
                            For Each key As String In {"INVENTOR_APP", "Access:Snapshot", "Modules:LoadState", "Net:DeskAvailable", "Action:OpenDesk", "Action:StartTrial", "bridge_ia_dispo_git", "install_GitHub_module"}.
-                               Concat({1110161204, 1110161526, 1110154887, 1110174622, 1110173313, 1110176800, 1110150170, 1110150005}.Select(Function(id) Global.StringTable.tt(id)))
+                               Concat({1110161204, 1110161526, 1110154887, 1110174622, 1110173313, 1110176800, 1110150170, 1110150005}.Select(Function(id) Global.StringTable.GetString(id)))
                                Assert.True(broker.Resolve(key) IsNot Nothing, key)
                            Next
                            Try
