@@ -18,18 +18,18 @@ Friend Module M_HotLoader
     ''' C_DebugLoadContext.Load.
     ''' </summary>
     Private ReadOnly m_sharedAssemblyNames As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
-        ae.ed(-509940901),
-        ae.ed(-509941039),
-        ae.ed(-509940891),
-        ae.ed(-509941617),
-        ae.ed(-509941585),
-        ae.ed(-509941598),
-        ae.ed(-509941555),
-        ae.ed(-509941551),
-        ae.ed(-509941519),
-        ae.ed(-509941738),
-        ae.ed(-509941728),
-        ae.ed(-509941711)
+        StringDecoder.GetString(-509940901),
+        StringDecoder.GetString(-509941039),
+        StringDecoder.GetString(-509940891),
+        StringDecoder.GetString(-509941617),
+        StringDecoder.GetString(-509941585),
+        StringDecoder.GetString(-509941598),
+        StringDecoder.GetString(-509941555),
+        StringDecoder.GetString(-509941551),
+        StringDecoder.GetString(-509941519),
+        StringDecoder.GetString(-509941738),
+        StringDecoder.GetString(-509941728),
+        StringDecoder.GetString(-509941711)
         }
 
     Friend Sub s_init(ByVal broker As I_Broker)
@@ -50,7 +50,7 @@ Friend Module M_HotLoader
             End If
 
             ' If no handler is registered, the call is silently skipped, and errors are swallowed.
-            Dim f = TryCast(m_broker.Resolve(ae.ed(-509941665)), Action(Of String, Boolean))
+            Dim f = TryCast(m_broker.Resolve(StringDecoder.GetString(-509941665)), Action(Of String, Boolean))
             If f IsNot Nothing Then
                 f.Invoke(moduleId, granted)
             End If
@@ -80,22 +80,22 @@ Friend Module M_HotLoader
         Try
 
             If String.IsNullOrEmpty(dllPath) OrElse Not File.Exists(dllPath) Then
-                reason = ae.ed(-509941663)
+                reason = StringDecoder.GetString(-509941663)
                 Return Nothing
             End If
 
             If m_broker Is Nothing Then
-                reason = ae.ed(-509941353)
+                reason = StringDecoder.GetString(-509941353)
                 Return Nothing
             End If
 
             '   Shield admission gate.
             Try
 
-                Dim d As Func(Of String, String, String) = TryCast(m_broker.Resolve(ae.ed(-509941432)), Func(Of String, String, String))
+                Dim d As Func(Of String, String, String) = TryCast(m_broker.Resolve(StringDecoder.GetString(-509941432)), Func(Of String, String, String))
                 ' Without the gate resolver the module is refused rather than loaded unchecked.
                 If d Is Nothing Then
-                    reason = ae.ed(-509941420)
+                    reason = StringDecoder.GetString(-509941420)
                     Return Nothing
                 End If
 
@@ -104,13 +104,13 @@ Friend Module M_HotLoader
                 Dim e As String = d.Invoke(Path.GetDirectoryName(dllPath), dllPath)
 
                 If Not String.IsNullOrEmpty(e) Then
-                    reason = String.Format(ae.ed(-509942251), e)
+                    reason = String.Format(StringDecoder.GetString(-509942251), e)
                     Return Nothing
                 End If
 
             Catch ex As Exception
 
-                reason = String.Format(ae.ed(-509942197), ex.Message)
+                reason = String.Format(StringDecoder.GetString(-509942197), ex.Message)
                 Return Nothing
 
             End Try
@@ -122,7 +122,7 @@ Friend Module M_HotLoader
 
             If debugMode Then
 
-                ctx = New C_DebugLoadContext(String.Format(ae.ed(-509942170), Path.GetFileNameWithoutExtension(dllPath), DateTime.UtcNow), Path.GetDirectoryName(dllPath))
+                ctx = New C_DebugLoadContext(String.Format(StringDecoder.GetString(-509942170), Path.GetFileNameWithoutExtension(dllPath), DateTime.UtcNow), Path.GetDirectoryName(dllPath))
 
                 Try
 
@@ -141,7 +141,7 @@ Friend Module M_HotLoader
 
                 Catch ex As Exception
 
-                    reason = String.Format(ae.ed(-509941881), ex.Message)
+                    reason = String.Format(StringDecoder.GetString(-509941881), ex.Message)
                     Try
                         ctx.Unload()
                     Catch
@@ -172,7 +172,7 @@ Friend Module M_HotLoader
 
                 Catch ex As Exception
 
-                    reason = String.Format(ae.ed(-509941847), ex.Message)
+                    reason = String.Format(StringDecoder.GetString(-509941847), ex.Message)
                     Return Nothing
 
                 End Try
@@ -182,7 +182,7 @@ Friend Module M_HotLoader
             ' From here on, each failure unloads the debug context. In release mode ctx is
             ' Nothing, so the ?. call does nothing.
             If asm Is Nothing Then
-                reason = ae.ed(-509941819)
+                reason = StringDecoder.GetString(-509941819)
                 Try
                     ctx?.Unload()
                 Catch
@@ -208,7 +208,7 @@ Friend Module M_HotLoader
 
                 ' Teshis: gercek LoaderExceptions mesajini goster.
                 Dim le = If(ex.LoaderExceptions IsNot Nothing AndAlso ex.LoaderExceptions.Length > 0, ex.LoaderExceptions(0)?.Message, ex.Message)
-                reason = String.Format(ae.ed(-509941790), le)
+                reason = String.Format(StringDecoder.GetString(-509941790), le)
                 Try
                     ctx?.Unload()
                 Catch
@@ -217,7 +217,7 @@ Friend Module M_HotLoader
 
             Catch ex As Exception
 
-                reason = String.Format(ae.ed(-509941997), ex.Message)
+                reason = String.Format(StringDecoder.GetString(-509941997), ex.Message)
                 Try
                     ctx?.Unload()
                 Catch
@@ -227,7 +227,7 @@ Friend Module M_HotLoader
             End Try
 
             If moduleType Is Nothing Then
-                reason = String.Format(ae.ed(-509941968), Path.GetFileName(dllPath))
+                reason = String.Format(StringDecoder.GetString(-509941968), Path.GetFileName(dllPath))
                 Try
                     ctx?.Unload()
                 Catch
@@ -244,7 +244,7 @@ Friend Module M_HotLoader
 
             Catch ex As Exception
 
-                reason = String.Format(ae.ed(-509941891), moduleType.FullName, ex.Message)
+                reason = String.Format(StringDecoder.GetString(-509941891), moduleType.FullName, ex.Message)
                 Try
                     ctx?.Unload()
                 Catch
@@ -254,7 +254,7 @@ Friend Module M_HotLoader
             End Try
 
             If inst Is Nothing Then
-                reason = ae.ed(-509942614)
+                reason = StringDecoder.GetString(-509942614)
                 Try
                     ctx?.Unload()
                 Catch
@@ -270,7 +270,7 @@ Friend Module M_HotLoader
 
             Catch ex As Exception
 
-                reason = String.Format(ae.ed(-509942725), ex.Message)
+                reason = String.Format(StringDecoder.GetString(-509942725), ex.Message)
                 Try
                     inst.Retire()
                 Catch
@@ -289,7 +289,7 @@ Friend Module M_HotLoader
                 Dim a As New C_Access With {
                     .ModuleId = inst.ModuleId,
                     .State = E_Access.Full,
-                        .Plan = New C_Plan With {.Label = ae.ed(-509942717)},
+                        .Plan = New C_Plan With {.Label = StringDecoder.GetString(-509942717)},
                         .Trial = New C_Trial(),
                         .Rights = New C_Rights With {.Items = New List(Of String)()}
                         }
@@ -298,7 +298,7 @@ Friend Module M_HotLoader
 
             Catch ex As Exception
 
-                reason = String.Format(ae.ed(-509942699), ex.Message)
+                reason = String.Format(StringDecoder.GetString(-509942699), ex.Message)
                 Try
                     inst.Retire()
                 Catch
@@ -325,7 +325,7 @@ Friend Module M_HotLoader
                         ' The assembly Guid becomes ClientId, which f_unload uses to delete the
                         ' module's command definitions. Without the attribute, no deletion
                         ' happens.
-                        i = ae.ed(-509942659) & ga.Value & ae.ed(-509942667)
+                        i = StringDecoder.GetString(-509942659) & ga.Value & StringDecoder.GetString(-509942667)
                     End If
 
                 End If
@@ -336,7 +336,7 @@ Friend Module M_HotLoader
             Dim sess As New C_HotSession With {
                 .ModuleName = If(inst.ModuleId, asm.GetName().Name),
                 .DllPath = dllPath,
-                .Mode = If(debugMode, ae.ed(-509942369), ae.ed(-509942387)),
+                .Mode = If(debugMode, StringDecoder.GetString(-509942369), StringDecoder.GetString(-509942387)),
                 .Instance = inst,
                 .Context = ctx,
                 .ClientId = i,
@@ -351,7 +351,7 @@ Friend Module M_HotLoader
 
         Catch ex As Exception
 
-            reason = String.Format(ae.ed(-509942381), ex.Message)
+            reason = String.Format(StringDecoder.GetString(-509942381), ex.Message)
             Return Nothing
 
         End Try
@@ -368,7 +368,7 @@ Friend Module M_HotLoader
         shadowForProbe = Nothing
 
         If sess Is Nothing Then
-            reason = ae.ed(-509942341)
+            reason = StringDecoder.GetString(-509942341)
             Return False
         End If
 
@@ -402,7 +402,7 @@ Friend Module M_HotLoader
 
                 Catch ex As Exception
 
-                    reason = String.Format(ae.ed(-509942327), ex.Message)
+                    reason = String.Format(StringDecoder.GetString(-509942327), ex.Message)
 
                 End Try
 
@@ -425,7 +425,7 @@ Friend Module M_HotLoader
 
         Catch ex As Exception
 
-            reason = String.Format(ae.ed(-509942291), ex.Message)
+            reason = String.Format(StringDecoder.GetString(-509942291), ex.Message)
             Return False
 
         End Try
@@ -473,7 +473,7 @@ Friend Module M_HotLoader
 
             ' Every failure returns three empty strings, never Nothing, with reason set.
             If String.IsNullOrEmpty(dllPath) OrElse Not File.Exists(dllPath) Then
-                reason = ae.ed(-509941663)
+                reason = StringDecoder.GetString(-509941663)
                 Return Tuple.Create(String.Empty, String.Empty, String.Empty)
             End If
 
@@ -487,13 +487,13 @@ Friend Module M_HotLoader
 
             Catch ex As Exception
 
-                reason = String.Format(ae.ed(-509942285), ex.Message)
+                reason = String.Format(StringDecoder.GetString(-509942285), ex.Message)
                 Return Tuple.Create(String.Empty, String.Empty, String.Empty)
 
             End Try
 
             If asm Is Nothing Then
-                reason = ae.ed(-509942483)
+                reason = StringDecoder.GetString(-509942483)
                 Return Tuple.Create(String.Empty, String.Empty, String.Empty)
             End If
 
@@ -516,13 +516,13 @@ Friend Module M_HotLoader
 
             Catch ex As Exception
 
-                reason = String.Format(ae.ed(-509942457), ex.Message)
+                reason = String.Format(StringDecoder.GetString(-509942457), ex.Message)
                 Return Tuple.Create(String.Empty, String.Empty, String.Empty)
 
             End Try
 
             If f Is Nothing Then
-                reason = ae.ed(-509942427)
+                reason = StringDecoder.GetString(-509942427)
                 Return Tuple.Create(String.Empty, String.Empty, String.Empty)
             End If
 
@@ -532,7 +532,7 @@ Friend Module M_HotLoader
                 Dim p As I_Module = TryCast(Activator.CreateInstance(f), I_Module)
 
                 If p Is Nothing Then
-                    reason = ae.ed(-509943139)
+                    reason = StringDecoder.GetString(-509943139)
                     Return Tuple.Create(String.Empty, String.Empty, String.Empty)
                 End If
 
@@ -540,14 +540,14 @@ Friend Module M_HotLoader
 
             Catch ex As Exception
 
-                reason = String.Format(ae.ed(-509943093), ex.Message)
+                reason = String.Format(StringDecoder.GetString(-509943093), ex.Message)
                 Return Tuple.Create(String.Empty, String.Empty, String.Empty)
 
             End Try
 
         Catch ex As Exception
 
-            reason = String.Format(ae.ed(-509943071), ex.Message)
+            reason = String.Format(StringDecoder.GetString(-509943071), ex.Message)
             Return Tuple.Create(String.Empty, String.Empty, String.Empty)
 
         End Try
@@ -565,12 +565,12 @@ Friend Module M_HotLoader
         Try
 
             If String.IsNullOrEmpty(dllPath) OrElse Not File.Exists(dllPath) Then
-                reason = ae.ed(-509943295)
+                reason = StringDecoder.GetString(-509943295)
                 Return New Byte() {}
             End If
 
             If String.IsNullOrEmpty(resourceName) Then
-                reason = ae.ed(-509943252)
+                reason = StringDecoder.GetString(-509943252)
                 Return New Byte() {}
             End If
 
@@ -583,13 +583,13 @@ Friend Module M_HotLoader
 
             Catch ex As Exception
 
-                reason = String.Format(ae.ed(-509942285), ex.Message)
+                reason = String.Format(StringDecoder.GetString(-509942285), ex.Message)
                 Return New Byte() {}
 
             End Try
 
             If asm Is Nothing Then
-                reason = ae.ed(-509942483)
+                reason = StringDecoder.GetString(-509942483)
                 Return New Byte() {}
             End If
 
@@ -610,14 +610,14 @@ Friend Module M_HotLoader
 
             Catch ex As Exception
 
-                reason = String.Format(ae.ed(-509943248), ex.Message)
+                reason = String.Format(StringDecoder.GetString(-509943248), ex.Message)
                 Return New Byte() {}
 
             End Try
 
         Catch ex As Exception
 
-            reason = String.Format(ae.ed(-509943215), ex.Message)
+            reason = String.Format(StringDecoder.GetString(-509943215), ex.Message)
             Return New Byte() {}
 
         End Try
@@ -625,7 +625,7 @@ Friend Module M_HotLoader
     End Function
 
     Private Function f_shadowRoot() As String
-        Return Path.Combine(Path.GetTempPath(), ae.ed(-509942908))
+        Return Path.Combine(Path.GetTempPath(), StringDecoder.GetString(-509942908))
     End Function
 
     Private Function f_shadowCopy(ByVal sourcePath As String) As String
@@ -723,7 +723,7 @@ Friend Module M_HotLoader
                 Return Nothing
             End If
 
-            Dim d As String = Path.Combine(directoryPath, assemblyName.Name & ae.ed(-509940922))
+            Dim d As String = Path.Combine(directoryPath, assemblyName.Name & StringDecoder.GetString(-509940922))
 
             If File.Exists(d) Then
                 Return loadContext.LoadFromAssemblyPath(d)
@@ -777,7 +777,7 @@ Friend Module M_HotLoader
                 End If
 
                 ' Non-shared dependencies load into this context, so they unload with it.
-                Dim b As String = Path.Combine(m_probeDirectory, assemblyName.Name & ae.ed(-509940922))
+                Dim b As String = Path.Combine(m_probeDirectory, assemblyName.Name & StringDecoder.GetString(-509940922))
 
                 If File.Exists(b) Then
                     Return LoadFromAssemblyPath(b)

@@ -557,7 +557,7 @@ Friend Class C_AutoDim
                                                             oDimArt As Integer,
                                                             oISide As Integer, oContinusRunning As Boolean) As Object
 
-        GuiFactory.f_StatusBar(StringLookup.eh(-703978998))
+        GuiFactory.f_StatusBar(StringLookup.GetString(-703978998))
 
         Dim oOBJ_DimensionSet As Object
         ' The collection keeps the list order, and that order is the order in which the set
@@ -1274,7 +1274,7 @@ Friend Class C_AutoDim
 
         For Each oObj In oFoundObjects
             If TypeOf oObj Is DrawingCurveSegment Then
-                oDCurve = CallByName(oObj, StringLookup.eh(-703978960), CallType.Get)
+                oDCurve = CallByName(oObj, StringLookup.GetString(-703978960), CallType.Get)
                 ' Skipping the last curve and curves already in the chain keeps the walk from
                 ' revisiting them.
                 If oDCurve IsNot oLastCurve AndAlso Not oChain_List.Contains(oDCurve) Then
@@ -1360,9 +1360,9 @@ Friend Class C_AutoDim
 
         Try
             ' This is the late-bound form of the parallel test; any failure gives False.
-            Dim oDirection1 As Object = CallByName(oDCurve1.Segments.Item(1).Geometry, StringLookup.eh(-703978973), CallType.Get)
-            Dim oDirection2 As Object = CallByName(oDCurve2.Segments.Item(1).Geometry, StringLookup.eh(-703978973), CallType.Get)
-            If CBool(CallByName(oDirection1, StringLookup.eh(-703978797), CallType.Method, oDirection2)) Then Return True
+            Dim oDirection1 As Object = CallByName(oDCurve1.Segments.Item(1).Geometry, StringLookup.GetString(-703978973), CallType.Get)
+            Dim oDirection2 As Object = CallByName(oDCurve2.Segments.Item(1).Geometry, StringLookup.GetString(-703978973), CallType.Get)
+            If CBool(CallByName(oDirection1, StringLookup.GetString(-703978797), CallType.Method, oDirection2)) Then Return True
         Catch
             Err.Clear()
         End Try
@@ -1502,7 +1502,7 @@ Friend Class C_AutoDim
         ' A face asks for its feature through a late-bound member. An edge goes through its
         ' cylinder or sphere faces. Any other geometry has no feature.
         If TypeOf oModelGeometry Is Face Then
-            Return f_Feature_FaceFeature(CType(CallByName(oModelGeometry, StringLookup.eh(-703978811), CallType.Get), PartFeature), CType(oModelGeometry, Face))
+            Return f_Feature_FaceFeature(CType(CallByName(oModelGeometry, StringLookup.GetString(-703978811), CallType.Get), PartFeature), CType(oModelGeometry, Face))
         ElseIf TypeOf oModelGeometry Is Edge Then
             Return f_Edge_Feature(CType(oModelGeometry, Edge))
         Else
@@ -1530,16 +1530,16 @@ Friend Class C_AutoDim
 
         Try
             ' If this late-bound member is Nothing, the feature itself is the answer.
-            If CallByName(oFeature, StringLookup.eh(-703978770), CallType.Get) Is Nothing Then Return oFeature
+            If CallByName(oFeature, StringLookup.GetString(-703978770), CallType.Get) Is Nothing Then Return oFeature
 
-            If CallByName(CallByName(oFeature, StringLookup.eh(-703978770), CallType.Get), StringLookup.eh(-703978855), CallType.Get) = 1 Then
-                Return CType(CallByName(CallByName(oFeature, StringLookup.eh(-703978770), CallType.Get), StringLookup.eh(-703978867), CallType.Get, 1), PartFeature)
+            If CallByName(CallByName(oFeature, StringLookup.GetString(-703978770), CallType.Get), StringLookup.GetString(-703978855), CallType.Get) = 1 Then
+                Return CType(CallByName(CallByName(oFeature, StringLookup.GetString(-703978770), CallType.Get), StringLookup.GetString(-703978867), CallType.Get, 1), PartFeature)
             End If
 
             ' Otherwise the sub-feature owning a face with exactly the same area as oFace is
             ' returned. Area is compared with Equals, so there is no tolerance. Any failure, or no
             ' match, returns oFeature.
-            For Each oSubFeature As PartFeature In CType(CallByName(oFeature, StringLookup.eh(-703978770), CallType.Get), IEnumerable)
+            For Each oSubFeature As PartFeature In CType(CallByName(oFeature, StringLookup.GetString(-703978770), CallType.Get), IEnumerable)
                 For Each oSubFace As Face In oSubFeature.Faces
                     If oSubFace.Evaluator.Area.Equals(oFace.Evaluator.Area) Then Return oSubFeature
                 Next

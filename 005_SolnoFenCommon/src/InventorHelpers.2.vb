@@ -163,7 +163,7 @@ Partial Friend Class InventorHelpers
         Try
             ' If the interests collection cannot be read, the exception is caught and the document
             ' counts as not a frame component.
-            If f_Document_DocumentInterests(oTDoc).HasInterest(StringLookup.eh(-703976506)) Then Return True
+            If f_Document_DocumentInterests(oTDoc).HasInterest(StringLookup.GetString(-703976506)) Then Return True
         Catch
         End Try
 
@@ -187,7 +187,7 @@ Partial Friend Class InventorHelpers
     Friend Function f_DocumentInterests_DocumentInterest_FrameGenerator(oTDoc As Document) As DocumentInterest
 
         Try
-            Return f_DocumentInterests_DocumentInterest(oTDoc, StringLookup.eh(-703976506))
+            Return f_DocumentInterests_DocumentInterest(oTDoc, StringLookup.GetString(-703976506))
         Catch
         End Try
 
@@ -205,7 +205,7 @@ Partial Friend Class InventorHelpers
             Dim oDI As DocumentInterest = f_DocumentInterests_DocumentInterest_FrameGenerator(oTDoc)
 
             ' Frame and solve-assembly documents share one interest and differ only by its name.
-            If f_String_Compare_2Value(oDI.Name, StringLookup.eh(-703976551), False) Then Return True
+            If f_String_Compare_2Value(oDI.Name, StringLookup.GetString(-703976551), False) Then Return True
 
         Catch
         End Try
@@ -223,7 +223,7 @@ Partial Friend Class InventorHelpers
 
             Dim oDI As DocumentInterest = f_DocumentInterests_DocumentInterest_FrameGenerator(oTDoc)
 
-            If f_String_Compare_2Value(oDI.Name, StringLookup.eh(-703976566), False) Then Return True
+            If f_String_Compare_2Value(oDI.Name, StringLookup.GetString(-703976566), False) Then Return True
 
         Catch
         End Try
@@ -248,7 +248,7 @@ Partial Friend Class InventorHelpers
     Friend Function f_Document_is_REF_Skeleton(oTDoc As Document) As Boolean
 
         Try
-            If f_Document_DocumentInterests(oTDoc).HasInterest(StringLookup.eh(-703976525)) Then Return True
+            If f_Document_DocumentInterests(oTDoc).HasInterest(StringLookup.GetString(-703976525)) Then Return True
         Catch
         End Try
 
@@ -265,7 +265,7 @@ Partial Friend Class InventorHelpers
     Friend Function f_Document_HasInterest_Tube_Pipe(oTDoc As Document) As Boolean
 
         Try
-            If f_Document_DocumentInterests(oTDoc).HasInterest(StringLookup.eh(-703976543)) Then Return True
+            If f_Document_DocumentInterests(oTDoc).HasInterest(StringLookup.GetString(-703976543)) Then Return True
         Catch
         End Try
 
@@ -301,7 +301,7 @@ Partial Friend Class InventorHelpers
     Friend Function f_Document_is_REF_EndPlate(oTDoc As Document) As Boolean
 
         Try
-            If oTDoc.DocumentInterests.HasInterest(StringLookup.eh(-703977356)) Then Return True
+            If oTDoc.DocumentInterests.HasInterest(StringLookup.GetString(-703977356)) Then Return True
         Catch
         End Try
 
@@ -329,14 +329,14 @@ Partial Friend Class InventorHelpers
 
         ' Replace swaps every occurrence of the extension text in the full path, not only the one
         ' at the end.
-        Dim oTestDrawingFile As String = oDocFullFileName.Replace(oDocExtension, StringLookup.eh(-703976930))
+        Dim oTestDrawingFile As String = oDocFullFileName.Replace(oDocExtension, StringLookup.GetString(-703976930))
 
         If f_File_exists(oTestDrawingFile) Then
 
             oDrawFullName = oTestDrawingFile
             Return True
 
-        ElseIf Not f_String_ReplaceCharsInString(oDocFullFileName, oTestDrawingFile, oDocExtension, StringLookup.eh(-703976941), True) Then
+        ElseIf Not f_String_ReplaceCharsInString(oDocFullFileName, oTestDrawingFile, oDocExtension, StringLookup.GetString(-703976941), True) Then
 
             Return False
 
@@ -442,7 +442,7 @@ Partial Friend Class InventorHelpers
 
         ' Returns False either way; oTSilent only suppresses the message.
         If Not oTSilent Then
-            S_Msgbox(StringLookup.eh(-703977371), MsgBoxStyle.Information, Nothing)
+            S_Msgbox(StringLookup.GetString(-703977371), MsgBoxStyle.Information, Nothing)
         End If
 
         Return False
@@ -682,24 +682,24 @@ Partial Friend Class InventorHelpers
 
         ElseIf f_Is_Doc_an_Assembly(oTDoc) Then
 
-            Return StringLookup.eh(-703976694)
+            Return StringLookup.GetString(-703976694)
 
         ElseIf f_Is_Doc_a_Part(oTDoc) Then
 
-            Return StringLookup.eh(-703976635)
+            Return StringLookup.GetString(-703976635)
 
         ElseIf f_Is_Doc_a_Drawing(oTDoc) Then
 
             ' Drawings get different labels depending on whether they are Inventor DWG files.
             If f_Drawing_is_an_Inventor_DWG(oTDoc) Then
-                Return StringLookup.eh(-703976941)
+                Return StringLookup.GetString(-703976941)
             Else
-                Return StringLookup.eh(-703976930)
+                Return StringLookup.GetString(-703976930)
             End If
 
         ElseIf f_Is_Doc_a_Presentation(oTDoc) Then
 
-            Return StringLookup.eh(-703977435)
+            Return StringLookup.GetString(-703977435)
 
         End If
 

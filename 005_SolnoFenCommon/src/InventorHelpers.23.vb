@@ -67,12 +67,12 @@ Partial Friend Class InventorHelpers
 
         Catch ex As Exception
 
-            Me.LogMessage(StringLookup.eh(-703987261), String.Format(StringLookup.eh(-703958516), sType, olist.Count, ex.Message))
+            Me.LogMessage(StringLookup.GetString(-703987261), String.Format(StringLookup.GetString(-703958516), sType, olist.Count, ex.Message))
 
         End Try
 
         If oCenterline Is Nothing Then
-            Me.LogMessage(StringLookup.eh(-703986796), String.Format(StringLookup.eh(-703958297), sType, olist.Count))
+            Me.LogMessage(StringLookup.GetString(-703986796), String.Format(StringLookup.GetString(-703958297), sType, olist.Count))
         End If
 
         If Not oCenterline Is Nothing AndAlso Not olPoints Is Nothing AndAlso olPoints.Count >= 2 Then
@@ -104,10 +104,10 @@ Partial Friend Class InventorHelpers
 
         ' Only items 0 and 2 are used, each through its center-point intent. Items 1 and 3 are not
         ' read.
-        Dim oCenterLineConnectedLines As Inventor.Centerline = CreateCenterlineBetween(oSheet, olGeometryIntents(0), olGeometryIntents(2), Inventor.PointIntentEnum.kCenterPointIntent, StringLookup.eh(-703958357))
+        Dim oCenterLineConnectedLines As Inventor.Centerline = CreateCenterlineBetween(oSheet, olGeometryIntents(0), olGeometryIntents(2), Inventor.PointIntentEnum.kCenterPointIntent, StringLookup.GetString(-703958357))
 
         If oCenterLineConnectedLines Is Nothing Then
-            Me.LogMessage(StringLookup.eh(-703986796), StringLookup.eh(-703958180))
+            Me.LogMessage(StringLookup.GetString(-703986796), StringLookup.GetString(-703958180))
         End If
 
         Return oCenterLineConnectedLines
@@ -124,7 +124,7 @@ Partial Friend Class InventorHelpers
             ' Both intents are needed. If either cannot be made, nothing is added to the sheet.
             If (oGeometryIntent1 Is Nothing = True) OrElse (oGeometryIntent2 Is Nothing = True) Then
 
-                Me.LogMessage(StringLookup.eh(-703986796), String.Format(StringLookup.eh(-703958046), sText))
+                Me.LogMessage(StringLookup.GetString(-703986796), String.Format(StringLookup.GetString(-703958046), sText))
 
                 Return Nothing
 
@@ -138,12 +138,12 @@ Partial Friend Class InventorHelpers
 
             oCenterLine = QuaneRia.GuiFactory.f_Sheet_Centerlines_Add(oSheet, oColl, Nothing, Nothing, False)
 
-            Me.LogMessage(StringLookup.eh(-703986796), String.Format(StringLookup.eh(-703958093), sText, If(oCenterLine Is Nothing = True, StringLookup.eh(-703959023), StringLookup.eh(-703959014))))
+            Me.LogMessage(StringLookup.GetString(-703986796), String.Format(StringLookup.GetString(-703958093), sText, If(oCenterLine Is Nothing = True, StringLookup.GetString(-703959023), StringLookup.GetString(-703959014))))
 
             Return oCenterLine
         Catch ex As Exception
 
-            Me.LogMessage(StringLookup.eh(-703987261), String.Format(StringLookup.eh(-703959037), sText, ex.Message))
+            Me.LogMessage(StringLookup.GetString(-703987261), String.Format(StringLookup.GetString(-703959037), sText, ex.Message))
 
         End Try
 
@@ -163,8 +163,8 @@ Partial Friend Class InventorHelpers
             ' break ties among equal radii. They are read from the same center object used in the
             ' loop.
             Dim olSorted As List(Of Object) = olCurves.OrderByDescending(Function(oItem) QuaneRia.GuiFactory.f_DrawingCurve_Radius(CType(oItem, Inventor.DrawingCurve))) _
-                .ThenByDescending(Function(oItem) CallByName(CallByName(oItem, StringLookup.eh(-703979310), CallType.Get), StringLookup.eh(-703979499), CallType.Get)) _
-                .ThenByDescending(Function(oItem) CallByName(CallByName(oItem, StringLookup.eh(-703979310), CallType.Get), StringLookup.eh(-703979507), CallType.Get)) _
+                .ThenByDescending(Function(oItem) CallByName(CallByName(oItem, StringLookup.GetString(-703979310), CallType.Get), StringLookup.GetString(-703979499), CallType.Get)) _
+                .ThenByDescending(Function(oItem) CallByName(CallByName(oItem, StringLookup.GetString(-703979310), CallType.Get), StringLookup.GetString(-703979507), CallType.Get)) _
                 .ToList()
 
             ' The caller's list is emptied and refilled with one curve per distinct center, so the
@@ -174,7 +174,7 @@ Partial Friend Class InventorHelpers
             Dim olCenters As New List(Of Inventor.Point2d)
 
             For Each oCurve As Object In olSorted
-                Dim oCenter As Inventor.Point2d = CType(CallByName(oCurve, StringLookup.eh(-703979310), CallType.Get), Inventor.Point2d)
+                Dim oCenter As Inventor.Point2d = CType(CallByName(oCurve, StringLookup.GetString(-703979310), CallType.Get), Inventor.Point2d)
                 Dim bDuplicate As Boolean = False
                 For Each oKnownCenter As Inventor.Point2d In olCenters
                     If QuaneRia.GuiFactory.f_Points_2PointsAreTheSame(oCenter, oKnownCenter, 6) Then
@@ -243,8 +243,8 @@ Partial Friend Class InventorHelpers
 
         Try
             Dim dWidth, dHeight As Double
-            Dim oStart As Inventor.Point2d = CType(CallByName(oCurve, StringLookup.eh(-703959003), CallType.Get), Inventor.Point2d)
-            Dim oEnd As Inventor.Point2d = CType(CallByName(oCurve, StringLookup.eh(-703958828), CallType.Get), Inventor.Point2d)
+            Dim oStart As Inventor.Point2d = CType(CallByName(oCurve, StringLookup.GetString(-703959003), CallType.Get), Inventor.Point2d)
+            Dim oEnd As Inventor.Point2d = CType(CallByName(oCurve, StringLookup.GetString(-703958828), CallType.Get), Inventor.Point2d)
 
             If oStart Is Nothing OrElse oEnd Is Nothing Then
                 Return False
@@ -288,7 +288,7 @@ Partial Friend Class InventorHelpers
                 Return False
             End If
 
-            Dim oBox As Inventor.Box2d = TryCast(CallByName(CallByName(oGeometry, StringLookup.eh(-703976069), CallType.Get), StringLookup.eh(-703976085), CallType.Get), Inventor.Box2d)
+            Dim oBox As Inventor.Box2d = TryCast(CallByName(CallByName(oGeometry, StringLookup.GetString(-703976069), CallType.Get), StringLookup.GetString(-703976085), CallType.Get), Inventor.Box2d)
             If oBox Is Nothing Then
                 Return False
             End If
@@ -313,7 +313,7 @@ Partial Friend Class InventorHelpers
                 Return
             End If
 
-            Me.LogMessage(StringLookup.eh(-703987514), String.Format(StringLookup.eh(-703958843), sText, oStopwatch.ElapsedMilliseconds))
+            Me.LogMessage(StringLookup.GetString(-703987514), String.Format(StringLookup.GetString(-703958843), sText, oStopwatch.ElapsedMilliseconds))
             ' Restarting makes each call report the time since the previous call.
             oStopwatch.Restart()
         Catch ex As Exception
@@ -349,7 +349,7 @@ Partial Friend Class InventorHelpers
             ' untrimmed centerline is built.
             If AreAllCenterlinesUnused(oSheet, oSpec.Item1) Then
                 _attemptIndex += 1
-                Me.LogMessage(StringLookup.eh(-703986796), StringLookup.eh(-703958797))
+                Me.LogMessage(StringLookup.GetString(-703986796), StringLookup.GetString(-703958797))
                 Return Nothing
             Else
                 Return Me.CreateCenterlineFromSpec(oSheet, oSpec, Nothing)
@@ -377,7 +377,7 @@ Partial Friend Class InventorHelpers
         End If
 
         _attemptIndex += 1
-        Me.LogMessage(StringLookup.eh(-703986796), String.Format(StringLookup.eh(-703958758), olExisting.Count))
+        Me.LogMessage(StringLookup.GetString(-703986796), String.Format(StringLookup.GetString(-703958758), olExisting.Count))
 
         ' When overlapping centerlines exist, no new one is created. The first match is returned
         ' instead, and _centerlinesCreatedCount is not raised.
@@ -421,7 +421,7 @@ Partial Friend Class InventorHelpers
 
             Dim iViewCount As Integer = If(oCenterlines Is Nothing, 0, oCenterlines.Count)
 
-            Me.LogMessage(StringLookup.eh(-703986796), String.Format(StringLookup.eh(-703958651), oDrawingView.Name, iSheetCount, iViewCount))
+            Me.LogMessage(StringLookup.GetString(-703986796), String.Format(StringLookup.GetString(-703958651), oDrawingView.Name, iSheetCount, iViewCount))
         Catch ex As Exception
         End Try
 
@@ -518,14 +518,14 @@ Partial Friend Class InventorHelpers
         For Each oItem As Object In olItems
             Try
                 ' Items with no faces are dropped.
-                If CallByName(CallByName(oItem, StringLookup.eh(-703975449), CallType.Get), StringLookup.eh(-703972002), CallType.Get) < 1 Then
+                If CallByName(CallByName(oItem, StringLookup.GetString(-703975449), CallType.Get), StringLookup.GetString(-703972002), CallType.Get) < 1 Then
                     Continue For
                 End If
 
-                For Each oFace As Object In CType(CallByName(oItem, StringLookup.eh(-703975449), CallType.Get), IEnumerable)
+                For Each oFace As Object In CType(CallByName(oItem, StringLookup.GetString(-703975449), CallType.Get), IEnumerable)
                     ' An item is kept if any one of its faces is not a rounded type. It is added
                     ' only once, however many such faces it has.
-                    If Not aRoundedTypes.Contains(CType(CallByName(oFace, StringLookup.eh(-703979459), CallType.Get), Inventor.SurfaceTypeEnum)) AndAlso Not olResult.Contains(oItem) Then
+                    If Not aRoundedTypes.Contains(CType(CallByName(oFace, StringLookup.GetString(-703979459), CallType.Get), Inventor.SurfaceTypeEnum)) AndAlso Not olResult.Contains(oItem) Then
                         olResult.Add(oItem)
                     End If
                 Next

@@ -502,7 +502,7 @@ Partial Friend Class InventorHelpers
                 ' into the next.
                 w = 0
                 sHeader = oColumnNView.Title
-                f_StatusBar(StringLookup.eh(-703955972) + sHeader)
+                f_StatusBar(StringLookup.GetString(-703955972) + sHeader)
 
                 '   ON FIRST COLUMN: CREATE ONE GN
                 '------------------------------------
@@ -546,7 +546,7 @@ Partial Friend Class InventorHelpers
                             sData = f_PL_RowCell_Value(f_PL_RowCell(oPLRow, i), Nothing)
 
                             'verbose
-                            f_StatusBar(StringLookup.eh(-703955972) + sData)
+                            f_StatusBar(StringLookup.GetString(-703955972) + sData)
 
                             ' The data note is created for the first visible cell of the first
                             ' scanned column. Every later cell in every column only rewrites its
@@ -1400,16 +1400,16 @@ Partial Friend Class InventorHelpers
 
                     ' Dimensions for which this late-bound property reads False are skipped
                     ' without being inspected further.
-                    If CallByName(oDrawDim, StringLookup.eh(-703955988), CallType.Get) = False Then Continue For
+                    If CallByName(oDrawDim, StringLookup.GetString(-703955988), CallType.Get) = False Then Continue For
 
-                    Dim oDimSource As Object = CallByName(oDrawDim, StringLookup.eh(-703986903), CallType.Get)
+                    Dim oDimSource As Object = CallByName(oDrawDim, StringLookup.GetString(-703986903), CallType.Get)
 
                     'MAKE SURE HOLE FEATURE
                     Select Case True
 
                         ' Both cases read the same property of the dimension source. The dimension
                         ' is deleted only when that value is a HoleFeature or a ThreadFeature.
-                        Case TypeOf CallByName(oDimSource, StringLookup.eh(-703978960), CallType.Get) Is HoleFeature, TypeOf CallByName(oDimSource, StringLookup.eh(-703978960), CallType.Get) Is ThreadFeature
+                        Case TypeOf CallByName(oDimSource, StringLookup.GetString(-703978960), CallType.Get) Is HoleFeature, TypeOf CallByName(oDimSource, StringLookup.GetString(-703978960), CallType.Get) Is ThreadFeature
 
                             f_Draw_Dims_delete_dimension(oDrawDim)
 
@@ -1466,7 +1466,7 @@ Partial Friend Class InventorHelpers
         'TRY
         Try
 
-            Return CallByName(oTObject, StringLookup.eh(-703956068), CallType.Get)
+            Return CallByName(oTObject, StringLookup.GetString(-703956068), CallType.Get)
 
             '   If error...
         Catch
@@ -1654,12 +1654,12 @@ Partial Friend Class InventorHelpers
 
             Select Case oIndex
                 Case 1
-                    Return CallByName(oDDim, StringLookup.eh(-703986731), CallType.Get)
+                    Return CallByName(oDDim, StringLookup.GetString(-703986731), CallType.Get)
 
                 Case 2
-                    Return CallByName(oDDim, StringLookup.eh(-703986747), CallType.Get)
+                    Return CallByName(oDDim, StringLookup.GetString(-703986747), CallType.Get)
                 Case 3
-                    Return CallByName(oDDim, StringLookup.eh(-703956079), CallType.Get)
+                    Return CallByName(oDDim, StringLookup.GetString(-703956079), CallType.Get)
                 ' Unmapped indices fall through to the Nothing return below.
                 Case Else
             End Select
@@ -1701,7 +1701,7 @@ Partial Friend Class InventorHelpers
         'TRY
         Try
 
-            Return CallByName(oDDim, StringLookup.eh(-703956033), CallType.Get)
+            Return CallByName(oDDim, StringLookup.GetString(-703956033), CallType.Get)
 
         Catch
             Err.Clear()

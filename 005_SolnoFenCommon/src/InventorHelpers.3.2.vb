@@ -45,7 +45,7 @@ Partial Friend Class InventorHelpers
             ' that entry itself if it is needed.
             If IsNothing(oBaseViewOptions) Then
                 oBaseViewOptions = f_App_oTO_CreateNameValueMap()
-                oBaseViewOptions.Add(StringLookup.eh(-703956566), False)
+                oBaseViewOptions.Add(StringLookup.GetString(-703956566), False)
             End If
 
             f_Sheet_View_AddBaseView_FP_Detailed = oTSheet.DrawingViews.AddBaseView(oModel, oPosition, oTS, oViewOrient, oVieStyle, oModelViewName, oCamera, oBaseViewOptions)

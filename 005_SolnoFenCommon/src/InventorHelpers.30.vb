@@ -35,7 +35,7 @@ Partial Friend Class InventorHelpers
         ' With no name given, the name is the plug-in display name plus a fixed suffix, so callers
         ' normally rely on the default.
         If Not f_String_IsNotEmptyAndNotNothing(oDrawingSketchName) Then
-            oDrawingSketchName = f_Plug_in_Active_Display_Name() & StringLookup.eh(-703955126)
+            oDrawingSketchName = f_Plug_in_Active_Display_Name() & StringLookup.GetString(-703955126)
         End If
 
         Dim oDrawDoc As DrawingDocument = CType(oTSheet.Parent, DrawingDocument)
@@ -127,7 +127,7 @@ Partial Friend Class InventorHelpers
         Dim oSheet As Sheet = f_Sheet_View_Parent(CType(oDViewOBJColl(1), DrawingView))
         Dim oDocsViews As Dictionary(Of Document, List(Of DrawingView)) = f_Sheet_Views_Referencing_DocsAndtTheirViews(oDViewOBJColl)
         If f_List_CheckListIsNothingOrEmpty(oDocsViews) Then
-            f_BalloonTips_Simplified(StringLookup.eh(-703955085) & oSheet.Name)
+            f_BalloonTips_Simplified(StringLookup.GetString(-703955085) & oSheet.Name)
             Return Nothing
         End If
 
@@ -135,7 +135,7 @@ Partial Friend Class InventorHelpers
         Dim oIsPart As Func(Of KeyValuePair(Of Document, List(Of DrawingView)), Boolean) = Function(oPair) f_Is_Doc_a_Part(oPair.Key)
         Dim oPartDocsViews As Dictionary(Of Document, List(Of DrawingView)) = f_List_Dictionary_Where(Of Document, List(Of DrawingView))(oDocsViews, oIsPart)
         If f_List_CheckListIsNothingOrEmpty(oPartDocsViews) Then
-            f_BalloonTips_Simplified(StringLookup.eh(-703955185))
+            f_BalloonTips_Simplified(StringLookup.GetString(-703955185))
             Return Nothing
         End If
 
@@ -298,18 +298,18 @@ Partial Friend Class InventorHelpers
     ''' </summary>
     Private Function BuildFaceKey(oFace As Object) As String
         Try
-            Dim oType As Integer = CInt(CallByName(oFace, StringLookup.eh(-703979459), CallType.Get))
+            Dim oType As Integer = CInt(CallByName(oFace, StringLookup.GetString(-703979459), CallType.Get))
             Dim oRadius As Double = 0
             Try
                 ' Surfaces with no radius property keep 0.
-                oRadius = Math.Round(CDbl(CallByName(CallByName(oFace, StringLookup.eh(-703976069), CallType.Get), StringLookup.eh(-703955162), CallType.Get)), 4)
+                oRadius = Math.Round(CDbl(CallByName(CallByName(oFace, StringLookup.GetString(-703976069), CallType.Get), StringLookup.GetString(-703955162), CallType.Get)), 4)
             Catch
             End Try
             Dim oThreadMark As String = String.Empty
             If Not f_OBJColl_IsNothingOrEmpty(f_Faces_ThreadInfos(oFace)) Then
-                oThreadMark = StringLookup.eh(-703954981)
+                oThreadMark = StringLookup.GetString(-703954981)
             End If
-            Return oType.ToString() & StringLookup.eh(-703981764) & oRadius.ToString() & oThreadMark
+            Return oType.ToString() & StringLookup.GetString(-703981764) & oRadius.ToString() & oThreadMark
         Catch
             Err.Clear()
         End Try
@@ -332,7 +332,7 @@ Partial Friend Class InventorHelpers
                 End If
             Next
             oKeys.Sort()
-            Return String.Join(StringLookup.eh(-703974800), oKeys)
+            Return String.Join(StringLookup.GetString(-703974800), oKeys)
         Catch
             Err.Clear()
         End Try
@@ -422,10 +422,10 @@ Partial Friend Class InventorHelpers
 
     Private Sub WriteLog(oText As String)
         Try
-            Dim oFolder As String = System.IO.Path.Combine(New String() {System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData), StringLookup.eh(-703973698), StringLookup.eh(-703973713), StringLookup.eh(-703973546), StringLookup.eh(-703954989)})
+            Dim oFolder As String = System.IO.Path.Combine(New String() {System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData), StringLookup.GetString(-703973698), StringLookup.GetString(-703973713), StringLookup.GetString(-703973546), StringLookup.GetString(-703954989)})
             ' Any failure is swallowed, so logging never interrupts the caller.
             System.IO.Directory.CreateDirectory(oFolder)
-            System.IO.File.AppendAllText(System.IO.Path.Combine(oFolder, StringLookup.eh(-703955001)), oText & System.Environment.NewLine)
+            System.IO.File.AppendAllText(System.IO.Path.Combine(oFolder, StringLookup.GetString(-703955001)), oText & System.Environment.NewLine)
         Catch
         End Try
     End Sub

@@ -81,7 +81,7 @@ Partial Friend Class InventorHelpers
             ' Multiplicar por 100 creo que es suficiente ...
             Dim iR As Long = CLng(dR * 100)
 
-            BuildCurveKey = sTy & StringLookup.eh(-703974800) & sCT & StringLookup.eh(-703974800) & iR.ToString
+            BuildCurveKey = sTy & StringLookup.GetString(-703974800) & sCT & StringLookup.GetString(-703974800) & iR.ToString
         Catch
             BuildCurveKey = Nothing
         End Try
@@ -242,7 +242,7 @@ Partial Friend Class InventorHelpers
         iTotal = 0
         Try
             ' If the count cannot be read, iTotal stays 0 and no progress is shown.
-            iTotal = CInt(CallByName(oListofDC, StringLookup.eh(-703972002), CallType.Get))
+            iTotal = CInt(CallByName(oListofDC, StringLookup.GetString(-703972002), CallType.Get))
         Catch
         End Try
 
@@ -250,7 +250,7 @@ Partial Friend Class InventorHelpers
         For Each oDC As Object In oListofDC
             iCount += 1
             If iTotal > 0 Then
-                f_StatusBar(StringLookup.eh(-703954964) & CStr(iCount) & StringLookup.eh(-703971977) & CStr(iTotal))
+                f_StatusBar(StringLookup.GetString(-703954964) & CStr(iCount) & StringLookup.GetString(-703971977) & CStr(iTotal))
             End If
 
             ' A failure on one curve skips that curve only, and the batch continues.
@@ -687,7 +687,7 @@ Partial Friend Class InventorHelpers
         Try
             ' The same late-bound DimensionLine property supplies the leader's first point and, in
             ' GetDimensionLinePoint, the anchor.
-            Dim oP1 As Point2d = CType(CallByName(oHTN.DimensionLine, StringLookup.eh(-703959003), CallType.Get), Point2d)
+            Dim oP1 As Point2d = CType(CallByName(oHTN.DimensionLine, StringLookup.GetString(-703959003), CallType.Get), Point2d)
             Dim oP2 As Point2d = oHTN.Text.Origin
 
             If oP1 IsNot Nothing AndAlso oP2 IsNot Nothing Then
@@ -702,7 +702,7 @@ Partial Friend Class InventorHelpers
 
     Private Function GetDimensionLinePoint(oHTN As HoleThreadNote) As Point2d
         Try
-            GetDimensionLinePoint = CType(CallByName(oHTN.DimensionLine, StringLookup.eh(-703959003), CallType.Get), Point2d)
+            GetDimensionLinePoint = CType(CallByName(oHTN.DimensionLine, StringLookup.GetString(-703959003), CallType.Get), Point2d)
         Catch
             GetDimensionLinePoint = Nothing
         End Try
@@ -714,7 +714,7 @@ Partial Friend Class InventorHelpers
 
         ' On failure, segments already added to dLPL are kept.
         Try
-            Dim oNodes As LeaderNodesEnumerator = CType(CallByName(oLN, StringLookup.eh(-703955054), CallType.Get), LeaderNodesEnumerator)
+            Dim oNodes As LeaderNodesEnumerator = CType(CallByName(oLN, StringLookup.GetString(-703955054), CallType.Get), LeaderNodesEnumerator)
             Dim dPoints As New List(Of Point2d)
 
             For Each oLNode As LeaderNode In oNodes

@@ -159,7 +159,7 @@ Partial Friend Class InventorHelpers
                                            ByVal oTFirstAngleProjection As Boolean) As Inventor.SectionDrawingView
 
         Try
-            Dim sectionalLineName As String = f_Plug_in_Active_Display_Name() & StringLookup.eh(-703955126)
+            Dim sectionalLineName As String = f_Plug_in_Active_Display_Name() & StringLookup.GetString(-703955126)
 
             '---------------------------------------------CREATE SECTIONAL LINE
             Dim oDrawingSketch As Inventor.DrawingSketch = f_Sheet_View_AddSectionalDrawingSketch(oParentView, oHZ, sectionalLineName)

@@ -387,11 +387,11 @@ Partial Friend Class InventorHelpers
             Dim aAssemblyName As String = f_CallingAssemblyDisplayName()
             Dim aMsg As String
             If oTCount = 0 Or oTi = 0 Then
-                aMsg = aAssemblyName & StringLookup.eh(-703980872) & oTMsg
+                aMsg = aAssemblyName & StringLookup.GetString(-703980872) & oTMsg
             Else
-                aMsg = aAssemblyName & StringLookup.eh(-703980872) & f_String_StatusBar_ProcentToText(oTMsg, oTi, oTCount, oTDigit)
+                aMsg = aAssemblyName & StringLookup.GetString(-703980872) & f_String_StatusBar_ProcentToText(oTMsg, oTi, oTCount, oTDigit)
             End If
-            Return aMsg & StringLookup.eh(-703980881)
+            Return aMsg & StringLookup.GetString(-703980881)
         Catch
             Err.Clear()
         End Try
@@ -400,7 +400,7 @@ Partial Friend Class InventorHelpers
 
     Friend Function f_String_StatusBar_ProcentToText(Optional oTMsg As String = "", Optional oTi As Integer = 0, Optional oTCount As Integer = 0, Optional oTDigit As Integer = 0) As String
         Try
-            Return f_Math_GetProcent(oTi, oTCount, oTDigit).ToString() & StringLookup.eh(-703962905) & oTMsg
+            Return f_Math_GetProcent(oTi, oTCount, oTDigit).ToString() & StringLookup.GetString(-703962905) & oTMsg
         Catch
             Err.Clear()
         End Try
@@ -441,8 +441,8 @@ Partial Friend Class InventorHelpers
     ''' </summary>
     Friend Function f_System_GetMachineID() As String
         Try
-            Dim aKeyPath As String = StringLookup.eh(-703962980)
-            Dim aValueName As String = StringLookup.eh(-703962954)
+            Dim aKeyPath As String = StringLookup.GetString(-703962980)
+            Dim aValueName As String = StringLookup.GetString(-703962954)
             Using aBaseKey As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
                 Using aSubKey As RegistryKey = aBaseKey.OpenSubKey(aKeyPath)
                     If aSubKey IsNot Nothing Then
@@ -456,18 +456,18 @@ Partial Friend Class InventorHelpers
         Catch
             Return f_System_Environment_MachineName()
         End Try
-        Return StringLookup.eh(-703962972)
+        Return StringLookup.GetString(-703962972)
     End Function
 
     Friend Function f_System_Environment_MachineName() As String
         Try
             ' String.GetHashCode is not guaranteed to match across .NET versions or between 32-
             ' and 64-bit processes, so this ID can change with the runtime.
-            Return Environment.MachineName.GetHashCode().ToString(StringLookup.eh(-703979499))
+            Return Environment.MachineName.GetHashCode().ToString(StringLookup.GetString(-703979499))
         Catch
             Err.Clear()
         End Try
-        Return StringLookup.eh(-703962972)
+        Return StringLookup.GetString(-703962972)
     End Function
 
     ''' <summary>

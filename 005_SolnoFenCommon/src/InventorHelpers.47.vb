@@ -7,7 +7,7 @@ Friend Partial Class InventorHelpers
         ' The name is lowercased before matching, so every listed value must be lowercase. Null or
         ' empty input is never a facade.
         Select Case simpleName.ToLowerInvariant()
-            Case StringLookup.eh(-703961993), StringLookup.eh(-703963106), StringLookup.eh(-703962014), StringLookup.eh(-703962103), StringLookup.eh(-703962075), StringLookup.eh(-703961899), StringLookup.eh(-703961917), StringLookup.eh(-703961877), StringLookup.eh(-703961973), StringLookup.eh(-703961932), StringLookup.eh(-703961769), StringLookup.eh(-703961730), StringLookup.eh(-703961757)
+            Case StringLookup.GetString(-703961993), StringLookup.GetString(-703963106), StringLookup.GetString(-703962014), StringLookup.GetString(-703962103), StringLookup.GetString(-703962075), StringLookup.GetString(-703961899), StringLookup.GetString(-703961917), StringLookup.GetString(-703961877), StringLookup.GetString(-703961973), StringLookup.GetString(-703961932), StringLookup.GetString(-703961769), StringLookup.GetString(-703961730), StringLookup.GetString(-703961757)
                 Return True
         End Select
         Return False
@@ -21,7 +21,7 @@ Friend Partial Class InventorHelpers
             If ctl Is Nothing OrElse designerWidth <= 0 Then Return
             ' A writable property found by name is set to False before the width is assigned.
             ' Controls without it just get the width.
-            Dim p = ctl.GetType().GetProperty(StringLookup.eh(-703975146))
+            Dim p = ctl.GetType().GetProperty(StringLookup.GetString(-703975146))
             If p IsNot Nothing AndAlso p.CanWrite Then p.SetValue(ctl, False, Nothing)
             ctl.Width = designerWidth
         Catch
@@ -47,13 +47,13 @@ Friend Partial Class InventorHelpers
             Dim li = g_InventorApplication.LanguageCode : If String.IsNullOrEmpty(li) Then Return String.Empty
             ' One exact code, ignoring case, maps straight to a fixed result. All others fall
             ' through to the prefix check.
-            Dim i = li.Trim() : If String.Equals(i, StringLookup.eh(-703961852), StringComparison.OrdinalIgnoreCase) Then Return StringLookup.eh(-703974057)
+            Dim i = li.Trim() : If String.Equals(i, StringLookup.GetString(-703961852), StringComparison.OrdinalIgnoreCase) Then Return StringLookup.GetString(-703974057)
             Dim dashIndex = i.IndexOf("-"c)
             ' Keeps the part before the first dash, for example "ab-CD" becomes "ab". A leading
             ' dash (dashIndex 0) keeps the whole string.
             Dim tl = (If(dashIndex > 0, i.Substring(0, dashIndex), i)).ToLowerInvariant()
             Select Case tl
-                Case StringLookup.eh(-703974279), StringLookup.eh(-703974302), StringLookup.eh(-703974389), StringLookup.eh(-703974351), StringLookup.eh(-703974183), StringLookup.eh(-703974206), StringLookup.eh(-703974166), StringLookup.eh(-703974252), StringLookup.eh(-703974213), StringLookup.eh(-703974057) : Return tl
+                Case StringLookup.GetString(-703974279), StringLookup.GetString(-703974302), StringLookup.GetString(-703974389), StringLookup.GetString(-703974351), StringLookup.GetString(-703974183), StringLookup.GetString(-703974206), StringLookup.GetString(-703974166), StringLookup.GetString(-703974252), StringLookup.GetString(-703974213), StringLookup.GetString(-703974057) : Return tl
             End Select
         Catch
         End Try
@@ -187,7 +187,7 @@ Friend Partial Class InventorHelpers
         Public Property PropertyValueType As Inventor.UnitsTypeEnum
 
         Public Overrides Function ToString() As String
-            Return String.Format(StringLookup.eh(-703978580), PropertySetDisplayName, PropertyDisplayName, PropertyValue)
+            Return String.Format(StringLookup.GetString(-703978580), PropertySetDisplayName, PropertyDisplayName, PropertyValue)
         End Function
     End Class
 

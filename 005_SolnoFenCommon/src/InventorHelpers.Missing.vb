@@ -69,7 +69,7 @@ Partial Friend Class InventorHelpers
     End Sub
 
     Friend Function BMsg(id As Integer) As String
-        Return StringLookup.eh(id)
+        Return StringLookup.GetString(id)
     End Function
 
     ''' <summary>The first assembly on the call stack outside this library and the framework; this library when there is none.</summary>

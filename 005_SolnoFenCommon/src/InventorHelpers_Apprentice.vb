@@ -33,14 +33,14 @@ Partial Friend Class InventorHelpers
         Try
             ' Late bound, so any object exposing this member works. False covers both the value
             ' itself and a failed call.
-            Return CBool(CallByName(oComp, StringLookup.eh(-703979829), CallType.Get))
+            Return CBool(CallByName(oComp, StringLookup.GetString(-703979829), CallType.Get))
         Catch ex As Exception : Err.Clear() : End Try
         Return False
     End Function
     Friend Sub f_AI_Vis_SetOverrideVisible(ByVal oComp As Object, ByVal oVisible As Boolean)
         Try
             ' Failures are swallowed; the caller gets no sign that the value was not set.
-            CallByName(oComp, StringLookup.eh(-703979829), CallType.Let, oVisible)
+            CallByName(oComp, StringLookup.GetString(-703979829), CallType.Let, oVisible)
         Catch ex As Exception : Err.Clear() : End Try
     End Sub
 #End Region
@@ -65,7 +65,7 @@ Partial Friend Class InventorHelpers
         Try
             ' Two chained late-bound gets. Nothing comes back if either step fails or the result
             ' is not a Document.
-            Return CType(CallByName(CallByName(oObj, StringLookup.eh(-703979787), CallType.Get), StringLookup.eh(-703981716), CallType.Get), Document)
+            Return CType(CallByName(CallByName(oObj, StringLookup.GetString(-703979787), CallType.Get), StringLookup.GetString(-703981716), CallType.Get), Document)
         Catch ex As Exception : Err.Clear() : End Try
         Return Nothing
     End Function
@@ -150,24 +150,24 @@ Partial Friend Class InventorHelpers
             Try
                 Dim oApprenticeDoc As ApprenticeServerDocument = f_Apprentice_Open(filePath)
                 ' If opening failed, this throws and the catch below reports the message.
-                Dim oAuthorProp As [Property] = oApprenticeDoc.PropertySets(StringLookup.eh(-703983015))(StringLookup.eh(-703980774))
-                Console.WriteLine(StringLookup.eh(-703979798) + oAuthorProp.Value.ToString())
+                Dim oAuthorProp As [Property] = oApprenticeDoc.PropertySets(StringLookup.GetString(-703983015))(StringLookup.GetString(-703980774))
+                Console.WriteLine(StringLookup.GetString(-703979798) + oAuthorProp.Value.ToString())
 
-                Console.WriteLine(StringLookup.eh(-703979884))
+                Console.WriteLine(StringLookup.GetString(-703979884))
                 For Each oRefFileDesc As ReferencedFileDescriptor In oApprenticeDoc.ReferencedFileDescriptors
-                    Console.WriteLine(StringLookup.eh(-703979844) & oRefFileDesc.FullFileName)
+                    Console.WriteLine(StringLookup.GetString(-703979844) & oRefFileDesc.FullFileName)
                 Next
                 If oApprenticeDoc.DocumentType = DocumentTypeEnum.kDrawingDocumentObject Then
                     ' The cast is only valid because of the drawing type check above.
                     Dim oAppDrawDoc As ApprenticeServerDrawingDocument = CType(oApprenticeDoc, ApprenticeServerDrawingDocument)
-                    Console.WriteLine(StringLookup.eh(-703979854) & oAppDrawDoc.Sheets.Count)
+                    Console.WriteLine(StringLookup.GetString(-703979854) & oAppDrawDoc.Sheets.Count)
                 End If
 
                 ' The document is closed here; the shared component stays open.
                 oApprenticeDoc.Close()
 
             Catch ex As Exception
-                Console.WriteLine(StringLookup.eh(-703979682) + ex.Message)
+                Console.WriteLine(StringLookup.GetString(-703979682) + ex.Message)
             Finally
                 ' The shared component in g_apprentice is left open for later use.
                 If oAppServerComp IsNot g_apprentice Then oAppServerComp.Close()
@@ -234,7 +234,7 @@ Partial Friend Class InventorHelpers
             Return New InventorParameterDescriptor With {
                                                         .SourceDocumentType = oSourceDocumentType,
                                                         .ParameterType = oParameter.ParameterType,
-                                                        .ParameterTypeDisplayName = f_Enum_ConvertEnumToString(oParameter.ParameterType, StringLookup.eh(-703975328)),
+                                                        .ParameterTypeDisplayName = f_Enum_ConvertEnumToString(oParameter.ParameterType, StringLookup.GetString(-703975328)),
                                                         .Name = oParameter.Name,
                                                         .Precision = oParameter.Precision}
         Catch ex As Exception : Err.Clear() : End Try
@@ -293,7 +293,7 @@ Partial Friend Class InventorHelpers
                 If oBOMRow Is Nothing Then Return vModelStateName
                 Dim vOccs As ObjectCollection = CType(f_BOM_BOMRowComp_oCCs(oBOMRow, Nothing), ObjectCollection)
                 If f_OBJColl_IsNothingOrEmpty(vOccs) Then Return vModelStateName
-                Return CallByName(vOccs(1), StringLookup.eh(-703977004), CallType.Get)
+                Return CallByName(vOccs(1), StringLookup.GetString(-703977004), CallType.Get)
             ' Enum values not listed here yield Nothing.
             Case Else
                 Return Nothing
@@ -357,8 +357,8 @@ Partial Friend Class InventorHelpers
                         .SourceDocumentType = oSourceDocumentType,
                         .PropSetInternalName = System.String.Empty,
                         .PropSetDisplayName = System.String.Empty,
-                        .PropSetName = StringLookup.eh(-703979696),
-                        .PropertyDisplayName = f_Enum_ConvertEnumToString(Enum_Property, StringLookup.eh(-703975328)),
+                        .PropSetName = StringLookup.GetString(-703979696),
+                        .PropertyDisplayName = f_Enum_ConvertEnumToString(Enum_Property, StringLookup.GetString(-703975328)),
                         .C_BMAddedProp = Enum_Property}
 
             vList.Add(vProp)
@@ -434,7 +434,7 @@ Partial Friend Class InventorHelpers
 
         Try
             Dim cursor As Integer = 0
-            Dim oRegex As New System.Text.RegularExpressions.Regex(StringLookup.eh(-703979658))
+            Dim oRegex As New System.Text.RegularExpressions.Regex(StringLookup.GetString(-703979658))
             Dim matches = oRegex.Matches(oText)
 
             For Each m As System.Text.RegularExpressions.Match In matches

@@ -52,16 +52,16 @@ Partial Friend Module Localizer
     ' Unterstuetzte Sprachen (Code, Anzeigename). Der erste Eintrag ist der Fallback.
     Private ReadOnly _cultures As (String, String)() = {
         ("en", "English"),
-        (StringDecoder.eh(-703974302), StringDecoder.eh(-703974375)),
-        (StringDecoder.eh(-703974389), StringDecoder.eh(-703974398)),
-        (StringDecoder.eh(-703974351), StringDecoder.eh(-703974360)),
-        (StringDecoder.eh(-703974183), StringDecoder.eh(-703974192)),
-        (StringDecoder.eh(-703974206), StringDecoder.eh(-703974151)),
-        (StringDecoder.eh(-703974166), StringDecoder.eh(-703974175)),
-        (StringDecoder.eh(-703974252), StringDecoder.eh(-703974261)),
-        (StringDecoder.eh(-703974213), StringDecoder.eh(-703974222)),
-        (StringDecoder.eh(-703974057), StringDecoder.eh(-703974066)),
-        (StringDecoder.eh(-703974077), StringDecoder.eh(-703974022))
+        (StringDecoder.GetString(-703974302), StringDecoder.GetString(-703974375)),
+        (StringDecoder.GetString(-703974389), StringDecoder.GetString(-703974398)),
+        (StringDecoder.GetString(-703974351), StringDecoder.GetString(-703974360)),
+        (StringDecoder.GetString(-703974183), StringDecoder.GetString(-703974192)),
+        (StringDecoder.GetString(-703974206), StringDecoder.GetString(-703974151)),
+        (StringDecoder.GetString(-703974166), StringDecoder.GetString(-703974175)),
+        (StringDecoder.GetString(-703974252), StringDecoder.GetString(-703974261)),
+        (StringDecoder.GetString(-703974213), StringDecoder.GetString(-703974222)),
+        (StringDecoder.GetString(-703974057), StringDecoder.GetString(-703974066)),
+        (StringDecoder.GetString(-703974077), StringDecoder.GetString(-703974022))
     }
 
     ''' <summary>Liefert die unterstuetzten Sprachen in Tabellenreihenfolge.</summary>
@@ -89,7 +89,7 @@ Partial Friend Module Localizer
             If String.IsNullOrEmpty(name) Then Return String.Empty
             ' The cut of three characters assumes the suffix tested here is three characters long;
             ' change both together.
-            If name.EndsWith(StringDecoder.eh(-703973937), StringComparison.OrdinalIgnoreCase) Then
+            If name.EndsWith(StringDecoder.GetString(-703973937), StringComparison.OrdinalIgnoreCase) Then
                 name = name.Substring(0, name.Length - 3)
             End If
             Return name
@@ -199,7 +199,7 @@ Partial Friend Module Localizer
             ' This runs in its own Try after the embedded file, so a user file applies even if the
             ' resource is missing or failed. For a non-English culture the merge order is embedded
             ' English, user English, embedded target, user target, and the last one wins.
-            Dim rsceUsr = Path.Combine(GetUserOverrideFolder(moduleId), StringDecoder.eh(-703972587), culture & ".json")
+            Dim rsceUsr = Path.Combine(GetUserOverrideFolder(moduleId), StringDecoder.GetString(-703972587), culture & ".json")
             If File.Exists(rsceUsr) Then
                 ' UTF-8-JSON-Text von Disk: gleicher Weg wie der embedded Zweig.
                 MergeJson(File.ReadAllText(rsceUsr), target, String.Format("[Loc][Merge] {0}/{1} (Datei) :  Important Warnings: ", moduleId, culture))

@@ -405,7 +405,7 @@ Partial Friend Module Localizer
         Try
             ' The designer's component field is read by reflection, including non-public fields,
             ' and the first ToolTip found is returned.
-            Dim fld = frm.GetType().GetField(StringDecoder.eh(-703974112), BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
+            Dim fld = frm.GetType().GetField(StringDecoder.GetString(-703974112), BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic)
             If fld Is Nothing Then Return Nothing
 
             Dim container = TryCast(fld.GetValue(frm), IContainer)

@@ -3,12 +3,12 @@ Imports stdole
 
 Partial Friend Module M_BMButton
 #Region "Consts, Structs, Enums"
-    Dim baBAdd_ins_Only_Values_Define() As String = {StringLookup.eh(-703961800), StringLookup.eh(-703961823), StringLookup.eh(-703978530), StringLookup.eh(-703961640)}
-    Dim baM_Params() As String = {StringLookup.eh(-703961650), StringLookup.eh(-703961602)}
-    Dim baM_Uni_Params() As String = {StringLookup.eh(-703961613), StringLookup.eh(-703961632)}
-    Dim baM_Locs() As String = {StringLookup.eh(-703961716), StringLookup.eh(-703961602)}
-    Dim baP_ML() As String = {StringLookup.eh(-703961613)}
-    Dim baM_C() As String = {StringLookup.eh(-703961650)}
+    Dim baBAdd_ins_Only_Values_Define() As String = {StringLookup.GetString(-703961800), StringLookup.GetString(-703961823), StringLookup.GetString(-703978530), StringLookup.GetString(-703961640)}
+    Dim baM_Params() As String = {StringLookup.GetString(-703961650), StringLookup.GetString(-703961602)}
+    Dim baM_Uni_Params() As String = {StringLookup.GetString(-703961613), StringLookup.GetString(-703961632)}
+    Dim baM_Locs() As String = {StringLookup.GetString(-703961716), StringLookup.GetString(-703961602)}
+    Dim baP_ML() As String = {StringLookup.GetString(-703961613)}
+    Dim baM_C() As String = {StringLookup.GetString(-703961650)}
 #End Region
 #Region "Props"
     Dim baA_App_Events As ApplicationEvents
@@ -29,7 +29,7 @@ Partial Friend Module M_BMButton
     Friend oPluginFolderName As String
 
     Friend oLogCHK() As String
-    Friend Messages() As String = {StringLookup.eh(-703962761), StringLookup.eh(-703961689), StringLookup.eh(-703960464), StringLookup.eh(-703960565), StringLookup.eh(-703960544), StringLookup.eh(-703960323), StringLookup.eh(-703960438), StringLookup.eh(-703960411), StringLookup.eh(-703960207), StringLookup.eh(-703960317), StringLookup.eh(-703960275), StringLookup.eh(-703960118), StringLookup.eh(-703960152), StringLookup.eh(-703960989), StringLookup.eh(-703961042), StringLookup.eh(-703960841)}
+    Friend Messages() As String = {StringLookup.GetString(-703962761), StringLookup.GetString(-703961689), StringLookup.GetString(-703960464), StringLookup.GetString(-703960565), StringLookup.GetString(-703960544), StringLookup.GetString(-703960323), StringLookup.GetString(-703960438), StringLookup.GetString(-703960411), StringLookup.GetString(-703960207), StringLookup.GetString(-703960317), StringLookup.GetString(-703960275), StringLookup.GetString(-703960118), StringLookup.GetString(-703960152), StringLookup.GetString(-703960989), StringLookup.GetString(-703961042), StringLookup.GetString(-703960841)}
     ''' <summary>
     ''' Internal names of commands whose icons are never swapped.
     ''' </summary>
@@ -40,7 +40,7 @@ Partial Friend Module M_BMButton
     Dim baA_BM_ClientID As String
     Dim oCChecked_Value_Every_Time As Integer
     Dim tRating_Status_Notified_toUI As Boolean
-    Dim baSPath As String = StringLookup.eh(-703978735)
+    Dim baSPath As String = StringLookup.GetString(-703978735)
     Dim baOCollColl As New List(Of ObjectCollection)
     ''' <summary>
     ''' True at start, matching the original icons in place.
@@ -96,7 +96,7 @@ Partial Friend Module M_BMButton
         baM_Button_Prepare()
         Dim CS As CommandControls = baM_Button_CommandControls()
         If CS Is Nothing Then
-            baM_Button_AddToCDefs(oControlDefs, oSmallIcon, oLargeIcon, StringLookup.eh(-703960942), 43009)
+            baM_Button_AddToCDefs(oControlDefs, oSmallIcon, oLargeIcon, StringLookup.GetString(-703960942), 43009)
             GuiFactory.S_App_UserInterfaceManager_DoEvents()
             CS = baM_Button_CommandControls()
         Else
@@ -128,7 +128,7 @@ Partial Friend Module M_BMButton
             If RAPP Is Nothing Then
                 Return Nothing
             End If
-            Dim RTab As RibbonTab = GuiFactory.f_App_RibbonTab(RAPP, False, StringLookup.eh(-703960958), StringLookup.eh(-703960913))
+            Dim RTab As RibbonTab = GuiFactory.f_App_RibbonTab(RAPP, False, StringLookup.GetString(-703960958), StringLookup.GetString(-703960913))
             If RTab Is Nothing Then
                 Return Nothing
             End If
@@ -175,7 +175,7 @@ Partial Friend Module M_BMButton
                 For x = 0 To baP_ML.Length - 1
                     Try
                         RP = Nothing
-                        Dim RTab As RibbonTab = GuiFactory.f_App_RibbonTab(RAPP, True, StringLookup.eh(-703960958), StringLookup.eh(-703960913))
+                        Dim RTab As RibbonTab = GuiFactory.f_App_RibbonTab(RAPP, True, StringLookup.GetString(-703960958), StringLookup.GetString(-703960913))
                         RP = GuiFactory.f_App_RibbonPanel(RTab, True, baP_ML(x), baM_C(x), String.Empty, False)
                         If RP Is Nothing Then
                         Else
@@ -211,7 +211,7 @@ Partial Friend Module M_BMButton
     ''' </summary>
     Private Sub baM_App_Events_OnQuit(ByVal Context As NameValueMap)
         If f_Start_BMLicenser(String.Empty, String.Empty) = False Then
-            baM_Check_License_and_Update_CMD_create_Baloon_tip(StringLookup.eh(-703960922), False, False)
+            baM_Check_License_and_Update_CMD_create_Baloon_tip(StringLookup.GetString(-703960922), False, False)
         End If
     End Sub
     Private Sub baM_App_Events_OnStartComplete(ByVal Context As NameValueMap)
@@ -224,7 +224,7 @@ Partial Friend Module M_BMButton
         Dim oOPEN_FORMS As System.Windows.Forms.FormCollection = System.Windows.Forms.Application.OpenForms
         Dim oFORM As System.Windows.Forms.Form = Nothing
         Try
-            oFORM = oOPEN_FORMS.Item(StringLookup.eh(-703960736))
+            oFORM = oOPEN_FORMS.Item(StringLookup.GetString(-703960736))
             If oFORM IsNot Nothing Then
                 Return oFORM
             End If
@@ -261,7 +261,7 @@ Partial Friend Module M_BMButton
     End Function
 #Region "1. Check is BM LicMgr can be Worked."
     Private Function baM_Start_BMLicenser_Check_if_LicMgr_Can_Work() As Boolean
-        Dim aProcessArray As Process() = GuiFactory.f_Process_Get_Process(StringLookup.eh(-703960816))
+        Dim aProcessArray As Process() = GuiFactory.f_Process_Get_Process(StringLookup.GetString(-703960816))
         Dim oForm As System.Windows.Forms.Form = baM_Event_Forms_Check()
         ' True only when neither the process nor the form was found.
         If (aProcessArray Is Nothing) And (oForm Is Nothing) Then
@@ -440,7 +440,7 @@ Partial Friend Module M_BMButton
                             ' Messages(10) followed by "12" and the suffix text; action 4 clears
                             ' the flag.
                             If ORating < 30 Then
-                                baM_Check_License_and_Update_CMD_create_Baloon_tip(Messages(10) & ORating & StringLookup.eh(-703960770), Balloonerr, oNewVal)
+                                baM_Check_License_and_Update_CMD_create_Baloon_tip(Messages(10) & ORating & StringLookup.GetString(-703960770), Balloonerr, oNewVal)
                                 tRating_Status_Notified_toUI = True
                             End If
                         End If
@@ -456,7 +456,7 @@ Partial Friend Module M_BMButton
         If oSilent Then Return False
         Dim OMinor As String = String.Empty
         If oIsErr Then
-            OMinor = StringLookup.eh(-703961650)
+            OMinor = StringLookup.GetString(-703961650)
         End If
         Try
             Dim BatP As BalloonTip = Nothing
@@ -491,11 +491,11 @@ Partial Friend Module M_BMButton
         End If
         Dim oIDName As String
         If oTSIgnOut = False Then
-            oIDName = StringLookup.eh(-703960784)
+            oIDName = StringLookup.GetString(-703960784)
         Else
-            oIDName = StringLookup.eh(-703960616)
+            oIDName = StringLookup.GetString(-703960616)
         End If
-        Dim oBTL As BalloonTip = GuiFactory.f_App_UserInterfaceManager_BalloonTip(StringLookup.eh(-703960640), StringLookup.eh(-703961650), StringLookup.eh(-703961650), oTAdd, oIDName)
+        Dim oBTL As BalloonTip = GuiFactory.f_App_UserInterfaceManager_BalloonTip(StringLookup.GetString(-703960640), StringLookup.GetString(-703961650), StringLookup.GetString(-703961650), oTAdd, oIDName)
         If oBTL Is Nothing Then
             Return False
         End If
@@ -934,8 +934,8 @@ Partial Friend Module M_BMButton
     Private Function baM_Check_CMDS_BM_Licensing_and_Update_for_Max_3T_Retries_Swap_Std_with_Org_CTRLS_Get_EvalStdIcCTRLDE() As ObjectCollection
         Dim oSml_B0 As ObjectCollection = GuiFactory.f_OBJColl_Create_New_OBJColl()
         Try
-            Dim oSml_SB As IPictureDisp = GuiFactory.f_PIC_Resources_GetIPictureDispFromName(GuiFactory.f_String_Resources_AddAssemblyNameToResourceName(StringLookup.eh(-703960684), GuiFactory.f_PIC_GetExtensionFromFormat(System.Drawing.Imaging.ImageFormat.Bmp)))
-            Dim ObyM1 As IPictureDisp = GuiFactory.f_PIC_Resources_GetIPictureDispFromName(GuiFactory.f_String_Resources_AddAssemblyNameToResourceName(StringLookup.eh(-703960697), GuiFactory.f_PIC_GetExtensionFromFormat(System.Drawing.Imaging.ImageFormat.Bmp)))
+            Dim oSml_SB As IPictureDisp = GuiFactory.f_PIC_Resources_GetIPictureDispFromName(GuiFactory.f_String_Resources_AddAssemblyNameToResourceName(StringLookup.GetString(-703960684), GuiFactory.f_PIC_GetExtensionFromFormat(System.Drawing.Imaging.ImageFormat.Bmp)))
+            Dim ObyM1 As IPictureDisp = GuiFactory.f_PIC_Resources_GetIPictureDispFromName(GuiFactory.f_String_Resources_AddAssemblyNameToResourceName(StringLookup.GetString(-703960697), GuiFactory.f_PIC_GetExtensionFromFormat(System.Drawing.Imaging.ImageFormat.Bmp)))
             oSml_B0.Add(oSml_SB)
             oSml_B0.Add(ObyM1)
         Catch

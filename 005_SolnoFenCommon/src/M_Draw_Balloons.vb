@@ -34,7 +34,7 @@ Module M_Draw_Balloons
     ''' f_Draw_PL_Position only ever returns indexes 1 to 3 of this array; index 0 is never produced
     ''' there.
     ''' </summary>
-    Private m_PLLevels As String() = {StringLookup.eh(-703966663), StringLookup.eh(-703966677), StringLookup.eh(-703966502), StringLookup.eh(-703966466)}
+    Private m_PLLevels As String() = {StringLookup.GetString(-703966663), StringLookup.GetString(-703966677), StringLookup.GetString(-703966502), StringLookup.GetString(-703966466)}
     Private m_PLLevel As String
     Private m_AllLevels As Boolean
     Private m_DrawCount As Integer
@@ -229,16 +229,16 @@ Module M_Draw_Balloons
     ''' </summary>
     Private Function f_Draw_VW_Ballloon_Name_to_Number(StVal As String) As Integer
         Select Case StVal
-            Case StringLookup.eh(-703966483)
+            Case StringLookup.GetString(-703966483)
                 f_Draw_VW_Ballloon_Name_to_Number = 0
 
-            Case StringLookup.eh(-703966568)
+            Case StringLookup.GetString(-703966568)
                 f_Draw_VW_Ballloon_Name_to_Number = 1
 
-            Case StringLookup.eh(-703966592)
+            Case StringLookup.GetString(-703966592)
                 f_Draw_VW_Ballloon_Name_to_Number = 2
 
-            Case StringLookup.eh(-703966549)
+            Case StringLookup.GetString(-703966549)
                 f_Draw_VW_Ballloon_Name_to_Number = 3
 
             Case Else
@@ -284,7 +284,7 @@ Module M_Draw_Balloons
                         ' again.
                         If (i_PLRow.Ballooned = False) And (i_PLRow.Visible = True) Then
 
-                            GuiFactory.f_StatusBar(StringLookup.eh(-703966377) & CStr(oRowCount) & StringLookup.eh(-703971977) & CStr(PLRowTtlCount))
+                            GuiFactory.f_StatusBar(StringLookup.GetString(-703966377) & CStr(oRowCount) & StringLookup.GetString(-703971977) & CStr(PLRowTtlCount))
 
                             t_BOMRow = GuiFactory.f_Draw_PL_GetBOMRow_of_PLRow(i_PLRow)
 
@@ -299,7 +299,7 @@ Module M_Draw_Balloons
                                     Try
                                         f_Draw_Balloon_Insert_Balloon(oTSheet, Oplist, i_PLRow, View, oValSet)
                                     Catch ex As Exception
-                                        GuiFactory.f_StatusBar(StringLookup.eh(-703966377) & ex.Message)
+                                        GuiFactory.f_StatusBar(StringLookup.GetString(-703966377) & ex.Message)
                                     End Try
 
                                     ' Counts only rows that reached the insert step, so the status
@@ -366,11 +366,11 @@ Module M_Draw_Balloons
     ''' </summary>
     Private Function Get_IBalloonPlacementtemp(oIBLSide As Integer) As String
         Select Case oIBLSide
-            Case 0 : Get_IBalloonPlacementtemp = StringLookup.eh(-703983114)
-            Case 1 : Get_IBalloonPlacementtemp = StringLookup.eh(-703966394)
-            Case 2 : Get_IBalloonPlacementtemp = StringLookup.eh(-703966343)
-            Case 3 : Get_IBalloonPlacementtemp = StringLookup.eh(-703983167)
-            Case Else : Get_IBalloonPlacementtemp = StringLookup.eh(-703966355)
+            Case 0 : Get_IBalloonPlacementtemp = StringLookup.GetString(-703983114)
+            Case 1 : Get_IBalloonPlacementtemp = StringLookup.GetString(-703966394)
+            Case 2 : Get_IBalloonPlacementtemp = StringLookup.GetString(-703966343)
+            Case 3 : Get_IBalloonPlacementtemp = StringLookup.GetString(-703983167)
+            Case Else : Get_IBalloonPlacementtemp = StringLookup.GetString(-703966355)
         End Select
     End Function
 
@@ -444,9 +444,9 @@ Module M_Draw_Balloons
 
         Select Case BalloonSide
 
-            Case StringLookup.eh(-703983114), StringLookup.eh(-703966394) : f_Draw_Sheets_Get_X_Y_SpaceWidth = m_GridY
+            Case StringLookup.GetString(-703983114), StringLookup.GetString(-703966394) : f_Draw_Sheets_Get_X_Y_SpaceWidth = m_GridY
 
-            Case StringLookup.eh(-703966343), StringLookup.eh(-703983167) : f_Draw_Sheets_Get_X_Y_SpaceWidth = m_GridX
+            Case StringLookup.GetString(-703966343), StringLookup.GetString(-703983167) : f_Draw_Sheets_Get_X_Y_SpaceWidth = m_GridX
 
             Case Else
 
@@ -511,27 +511,27 @@ Module M_Draw_Balloons
 
         Select Case m_BalloonDirection
 
-            Case StringLookup.eh(-703983114)
+            Case StringLookup.GetString(-703983114)
                 oPos.Y = View.Top + BalloonOffset
                 ' Pulls the point 20% toward the view centre along the side, for example centre X
                 ' 10 and point X 15 give X 14.
                 oPos.X = View.Center.X + (oPoint.X - View.Center.X) * oFactor
 
-            Case StringLookup.eh(-703966394)
+            Case StringLookup.GetString(-703966394)
                 oPos.Y = View.Top - View.Height - BalloonOffset
                 oPos.X = View.Center.X + (oPoint.X - View.Center.X) * oFactor
 
-            Case StringLookup.eh(-703983167)
+            Case StringLookup.GetString(-703983167)
                 oPos.X = View.Left - BalloonOffset
                 oPos.Y = View.Center.Y + (oPoint.Y - View.Center.Y) * oFactor
 
-            Case StringLookup.eh(-703966343)
+            Case StringLookup.GetString(-703966343)
                 oPos.X = View.Left + View.Width + BalloonOffset
                 oPos.Y = View.Center.Y + (oPoint.Y - View.Center.Y) * oFactor
 
             ' The key returned when the angle lies exactly on a view diagonal; Nothing here means
             ' no balloon for this row.
-            Case StringLookup.eh(-703966368)
+            Case StringLookup.GetString(-703966368)
                 Return Nothing
 
         End Select
@@ -600,9 +600,9 @@ Module M_Draw_Balloons
 
         ' Only the two keys that place the balloon above or below the view set a direction; the
         ' other sides keep the balloon's current direction.
-        If m_BalloonDirection = StringLookup.eh(-703983114) Then
+        If m_BalloonDirection = StringLookup.GetString(-703983114) Then
             oDirection = CType(48385, BalloonDirectionEnum)
-        ElseIf m_BalloonDirection = StringLookup.eh(-703966394) Then
+        ElseIf m_BalloonDirection = StringLookup.GetString(-703966394) Then
             oDirection = CType(48386, BalloonDirectionEnum)
         Else
             oDirection = oBalloon.PlacementDirection
@@ -635,7 +635,7 @@ Module M_Draw_Balloons
         Try
             ' True only when the first referenced row's parent reports type code 100674816 through
             ' late binding; any error yields False.
-            If CallByName(CType(PLRow.ReferencedRows(1), DrawingBOMRow).BOMRow.Parent, StringLookup.eh(-703981619), CallType.Get) = CType(100674816, ObjectTypeEnum) Then
+            If CallByName(CType(PLRow.ReferencedRows(1), DrawingBOMRow).BOMRow.Parent, StringLookup.GetString(-703981619), CallType.Get) = CType(100674816, ObjectTypeEnum) Then
                 Return True
             End If
 
@@ -709,7 +709,7 @@ Module M_Draw_Balloons
 
                 If GuiFactory.f_is_the_Same_Doc(oTupleData.Item3, oBOMRowDef) = True Then
 
-                    If CallByName(oTupleData.Item5, StringLookup.eh(-703981619), CallType.Get) = CType(100674816, ObjectTypeEnum) Then
+                    If CallByName(oTupleData.Item5, StringLookup.GetString(-703981619), CallType.Get) = CType(100674816, ObjectTypeEnum) Then
 
                         Dim oTmpsTupleData3 As Document = CType(CType(oTupleData.Item5, BOMRow).ComponentDefinitions(1).Document, Document)
 
@@ -843,18 +843,18 @@ Module M_Draw_Balloons
         Dim oPos_point As Double = Math.Atan2(oPos.Y - View.Center.Y, oPos.X - View.Center.X)
 
         ' A fixed side always wins; the angle test runs only for the automatic key.
-        If BalloonSide <> StringLookup.eh(-703966355) Then
+        If BalloonSide <> StringLookup.GetString(-703966355) Then
             f_Get_BalloonLableDirection = BalloonSide
         ElseIf oPos_point < oH_V AndAlso oPos_point > -oH_V Then
-            f_Get_BalloonLableDirection = StringLookup.eh(-703966343)
+            f_Get_BalloonLableDirection = StringLookup.GetString(-703966343)
         ElseIf oPos_point > oH_V AndAlso oPos_point < Math.PI - oH_V Then
-            f_Get_BalloonLableDirection = StringLookup.eh(-703983114)
+            f_Get_BalloonLableDirection = StringLookup.GetString(-703983114)
         ElseIf oPos_point > Math.PI - oH_V Or oPos_point < -Math.PI + oH_V Then
-            f_Get_BalloonLableDirection = StringLookup.eh(-703983167)
+            f_Get_BalloonLableDirection = StringLookup.GetString(-703983167)
         ElseIf oPos_point > -Math.PI + oH_V AndAlso oPos_point < -oH_V Then
-            f_Get_BalloonLableDirection = StringLookup.eh(-703966394)
+            f_Get_BalloonLableDirection = StringLookup.GetString(-703966394)
         Else
-            f_Get_BalloonLableDirection = StringLookup.eh(-703966368)
+            f_Get_BalloonLableDirection = StringLookup.GetString(-703966368)
         End If
     End Function
 
@@ -957,7 +957,7 @@ Module M_Draw_Balloons
             For Each oCCo As Object In oCCS
                 Try
 
-                    If Not CallByName(oCCo, StringLookup.eh(-703977213), CallType.Get) Then
+                    If Not CallByName(oCCo, StringLookup.GetString(-703977213), CallType.Get) Then
 
                         Dim i_oCCs As Object
                         Dim oMainRow As BOMRow
@@ -1060,7 +1060,7 @@ Module M_Draw_Balloons
         ' sub-occurrences of the parent row's first occurrence.
         For Each oCOccSub As ComponentOccurrenceProxy In oParentRow.ComponentOccurrences(1).SubOccurrences
 
-            If CallByName(oOcc, StringLookup.eh(-703966457), CallType.Get) = oCOccSub._DisplayName Then
+            If CallByName(oOcc, StringLookup.GetString(-703966457), CallType.Get) = oCOccSub._DisplayName Then
                 GetOCC = oCOccSub
 
                 Exit Function
@@ -1107,9 +1107,9 @@ Module M_Draw_Balloons
 
         ' Type code 100674816 is the same code f_Get_BOM_ItemNumber_from_Doc_on_Same_BomRow_Level
         ' checks before casting to BOMRow; any other code yields False.
-        If CallByName(Parent_Row_Type, StringLookup.eh(-703979999), CallType.Get) = CType(100674304, ObjectTypeEnum) Then
+        If CallByName(Parent_Row_Type, StringLookup.GetString(-703979999), CallType.Get) = CType(100674304, ObjectTypeEnum) Then
             Return False
-        ElseIf CallByName(Parent_Row_Type, StringLookup.eh(-703979999), CallType.Get) = CType(100674816, ObjectTypeEnum) Then
+        ElseIf CallByName(Parent_Row_Type, StringLookup.GetString(-703979999), CallType.Get) = CType(100674816, ObjectTypeEnum) Then
             Return True
         End If
 
@@ -1222,7 +1222,7 @@ Module M_Draw_Balloons
         Dim oStartParam As Double
         Dim oEndParam As Double
 
-        Call CType(CallByName(oDrawingCurveSegment.Geometry, StringLookup.eh(-703976069), CallType.Get), Curve2dEvaluator).GetParamExtents(oStartParam, oEndParam)
+        Call CType(CallByName(oDrawingCurveSegment.Geometry, StringLookup.GetString(-703976069), CallType.Get), Curve2dEvaluator).GetParamExtents(oStartParam, oEndParam)
 
         Dim oStepParam As Integer
         Dim oTmpsTupleData4P() As Double
@@ -1233,7 +1233,7 @@ Module M_Draw_Balloons
         For oStepParam = 0 To oMAXParamSteps
             Try
                 oTmpsTupleData4P = New Double(1) {}
-                Call CType(CallByName(oDrawingCurveSegment.Geometry, StringLookup.eh(-703976069), CallType.Get), Curve2dEvaluator).GetPointAtParam(New Double() {oStartParam + oStepParam * (oEndParam - oStartParam) / oMAXParamSteps}, oTmpsTupleData4P)
+                Call CType(CallByName(oDrawingCurveSegment.Geometry, StringLookup.GetString(-703976069), CallType.Get), Curve2dEvaluator).GetPointAtParam(New Double() {oStartParam + oStepParam * (oEndParam - oStartParam) / oMAXParamSteps}, oTmpsTupleData4P)
                 oParamPointsList.Add(GuiFactory.f_Points_CreatePoint2D(oTmpsTupleData4P(0), oTmpsTupleData4P(1)))
             Catch
                 Err.Clear()
@@ -1247,13 +1247,13 @@ Module M_Draw_Balloons
 
         Select Case BalloonSide
 
-            Case StringLookup.eh(-703983114) : Return TopLine.DistanceTo(oPoint)
+            Case StringLookup.GetString(-703983114) : Return TopLine.DistanceTo(oPoint)
 
-            Case StringLookup.eh(-703966394) : Return BottomLine.DistanceTo(oPoint)
+            Case StringLookup.GetString(-703966394) : Return BottomLine.DistanceTo(oPoint)
 
-            Case StringLookup.eh(-703966343) : Return RightLine.DistanceTo(oPoint)
+            Case StringLookup.GetString(-703966343) : Return RightLine.DistanceTo(oPoint)
 
-            Case StringLookup.eh(-703983167) : Return LeftLine.DistanceTo(oPoint)
+            Case StringLookup.GetString(-703983167) : Return LeftLine.DistanceTo(oPoint)
 
             Case Else
 
@@ -1275,13 +1275,13 @@ Module M_Draw_Balloons
             Return oCurvSegment.EndPoint.DistanceTo(oCurvSegment.StartPoint)
         End If
 
-        Return f_Get_Length_of_CurveEvaluator2d(CType(CallByName(oCurvSegment.Geometry, StringLookup.eh(-703976069), CallType.Get), Curve2dEvaluator))
+        Return f_Get_Length_of_CurveEvaluator2d(CType(CallByName(oCurvSegment.Geometry, StringLookup.GetString(-703976069), CallType.Get), Curve2dEvaluator))
 
     End Function
 
     Private Function f_Get_Longest_Curv_MidPoint(oCurvSegment As DrawingCurveSegment) As Point2d
 
-        Dim oCurveEv As Curve2dEvaluator = CType(CallByName(oCurvSegment.Geometry, StringLookup.eh(-703976069), CallType.Get), Curve2dEvaluator)
+        Dim oCurveEv As Curve2dEvaluator = CType(CallByName(oCurvSegment.Geometry, StringLookup.GetString(-703976069), CallType.Get), Curve2dEvaluator)
 
         Dim oStartParam As Double
         Dim oEndParam As Double
@@ -1328,17 +1328,17 @@ Module M_Draw_Balloons
         ' the intent uses the point kind that matches that side.
         If oCurvSegment.GeometryType = CType(5252, Curve2dTypeEnum) Or oCurvSegment.GeometryType = CType(5254, Curve2dTypeEnum) Then
 
-            Select Case f_Get_BalloonLableDirection(CType(CallByName(oCurvSegment.Geometry, StringLookup.eh(-703976133), CallType.Get), Point2d), oCurvSegment.Parent.Parent)
+            Select Case f_Get_BalloonLableDirection(CType(CallByName(oCurvSegment.Geometry, StringLookup.GetString(-703976133), CallType.Get), Point2d), oCurvSegment.Parent.Parent)
 
-                Case StringLookup.eh(-703983114) : Return GuiFactory.f_Sheet_GeometryIntent_CreateGeometryIntent(oDrawing, oCurvSegment.Parent, CType(57863, PointIntentEnum))
+                Case StringLookup.GetString(-703983114) : Return GuiFactory.f_Sheet_GeometryIntent_CreateGeometryIntent(oDrawing, oCurvSegment.Parent, CType(57863, PointIntentEnum))
 
-                Case StringLookup.eh(-703966394) : Return GuiFactory.f_Sheet_GeometryIntent_CreateGeometryIntent(oDrawing, oCurvSegment.Parent, CType(57864, PointIntentEnum))
+                Case StringLookup.GetString(-703966394) : Return GuiFactory.f_Sheet_GeometryIntent_CreateGeometryIntent(oDrawing, oCurvSegment.Parent, CType(57864, PointIntentEnum))
 
-                Case StringLookup.eh(-703983167) : Return GuiFactory.f_Sheet_GeometryIntent_CreateGeometryIntent(oDrawing, oCurvSegment.Parent, CType(57861, PointIntentEnum))
+                Case StringLookup.GetString(-703983167) : Return GuiFactory.f_Sheet_GeometryIntent_CreateGeometryIntent(oDrawing, oCurvSegment.Parent, CType(57861, PointIntentEnum))
 
-                Case StringLookup.eh(-703966343) : Return GuiFactory.f_Sheet_GeometryIntent_CreateGeometryIntent(oDrawing, oCurvSegment.Parent, CType(57862, PointIntentEnum))
+                Case StringLookup.GetString(-703966343) : Return GuiFactory.f_Sheet_GeometryIntent_CreateGeometryIntent(oDrawing, oCurvSegment.Parent, CType(57862, PointIntentEnum))
 
-                Case StringLookup.eh(-703966368) : Return GuiFactory.f_Sheet_GeometryIntent_CreateGeometryIntent(oDrawing, oCurvSegment.Parent, CType(57860, PointIntentEnum))
+                Case StringLookup.GetString(-703966368) : Return GuiFactory.f_Sheet_GeometryIntent_CreateGeometryIntent(oDrawing, oCurvSegment.Parent, CType(57860, PointIntentEnum))
 
             End Select
 
@@ -1375,7 +1375,7 @@ Module M_Draw_Balloons
 
                 For Each oBalloon As Balloon In oTSheet.Balloons
 
-                    GuiFactory.f_StatusBar(StringLookup.eh(-703966264) & CStr(oBalloonCount) & StringLookup.eh(-703971977) & CStr(oTotalCount) & StringLookup.eh(-703966226) & CStr(oLoopCount) & StringLookup.eh(-703966235))
+                    GuiFactory.f_StatusBar(StringLookup.GetString(-703966264) & CStr(oBalloonCount) & StringLookup.GetString(-703971977) & CStr(oTotalCount) & StringLookup.GetString(-703966226) & CStr(oLoopCount) & StringLookup.GetString(-703966235))
 
                     collision_Check(oBalloon, oColTest, oTSheet)
 
@@ -1580,7 +1580,7 @@ Module M_Draw_Balloons
 
                 If GuiFactory.f_is_the_Same_Doc(oTupleData.Item3, oBOMRowDef) = True Then
 
-                    If CallByName(oTupleData.Item5, StringLookup.eh(-703981619), CallType.Get) = CType(100674816, ObjectTypeEnum) Then
+                    If CallByName(oTupleData.Item5, StringLookup.GetString(-703981619), CallType.Get) = CType(100674816, ObjectTypeEnum) Then
 
                         Dim oTmpsTupleData3 As Document = CType(CType(oTupleData.Item5, BOMRow).ComponentDefinitions(1).Document, Document)
 

@@ -32,7 +32,7 @@ Module M_GlobalLanguage
     Friend Function f_path() As String
         Try
             Dim sAppData As String = Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData)
-            Return Path.Combine(sAppData, StringDecoder.eh(-703973698), StringDecoder.eh(-703973713), StringDecoder.eh(-703973546), StringDecoder.eh(-703973561), StringDecoder.eh(-703973512))
+            Return Path.Combine(sAppData, StringDecoder.GetString(-703973698), StringDecoder.GetString(-703973713), StringDecoder.GetString(-703973546), StringDecoder.GetString(-703973561), StringDecoder.GetString(-703973512))
         Catch
             ' Callers treat an empty path as "no file"; writes then fail with a recorded
             ' error.
@@ -44,14 +44,14 @@ Module M_GlobalLanguage
     ''' Reads the current global culture code from Language.json. Returns String.Empty if the file/key is absent or invalid.
     ''' </summary>
     Friend Function f_get() As String
-        Return ReadLanguageField(StringDecoder.eh(-703973530))
+        Return ReadLanguageField(StringDecoder.GetString(-703973530))
     End Function
 
     ''' <summary>
     ''' Reads the last-used culture code from Language.json. Returns String.Empty if the file/key is absent or invalid.
     ''' </summary>
     Friend Function f_getLastUsed() As String
-        Return ReadLanguageField(StringDecoder.eh(-703973609))
+        Return ReadLanguageField(StringDecoder.GetString(-703973609))
     End Function
 
     ''' <summary>
@@ -69,7 +69,7 @@ Module M_GlobalLanguage
 
         Catch ex As Exception
             g_lastWriteOk = False
-            g_lastWriteError = String.Format(StringDecoder.eh(-703973632), ex.GetType().FullName, ex.Message)
+            g_lastWriteError = String.Format(StringDecoder.GetString(-703973632), ex.GetType().FullName, ex.Message)
         End Try
     End Sub
 
@@ -155,7 +155,7 @@ Module M_GlobalLanguage
                 g_lastPath = If(sPath, String.Empty)
                 If String.IsNullOrEmpty(sPath) Then
                     g_lastWriteOk = False
-                    g_lastWriteError = StringDecoder.eh(-703973590)
+                    g_lastWriteError = StringDecoder.GetString(-703973590)
                     Return
                 End If
 
@@ -166,14 +166,14 @@ Module M_GlobalLanguage
                 ' Nothing means leave the current culture unchanged, so only the last-used
                 ' field is written.
                 If sCulture IsNot Nothing Then
-                    aFields.Add(StringDecoder.eh(-703973530))
+                    aFields.Add(StringDecoder.GetString(-703973530))
                     aFields.Add(sCulture)
                 End If
                 If bClearLastUsed Then
-                    aFields.Add(StringDecoder.eh(-703973609))
+                    aFields.Add(StringDecoder.GetString(-703973609))
                     aFields.Add(String.Empty)
                 ElseIf sLastUsed IsNot Nothing Then
-                    aFields.Add(StringDecoder.eh(-703973609))
+                    aFields.Add(StringDecoder.GetString(-703973609))
                     aFields.Add(sLastUsed)
                 End If
 
@@ -186,12 +186,12 @@ Module M_GlobalLanguage
                 Dim ok As Boolean = QuaneRia.GuiFactory.s_AI_Json_Node_WriteFields(sPath, aFields.ToArray())
                 g_lastWriteOk = ok
                 If Not ok Then
-                    g_lastWriteError = StringDecoder.eh(-703973419)
+                    g_lastWriteError = StringDecoder.GetString(-703973419)
                 End If
 
             Catch ex As Exception
                 g_lastWriteOk = False
-                g_lastWriteError = String.Format(StringDecoder.eh(-703973403), ex.GetType().Name, ex.Message)
+                g_lastWriteError = String.Format(StringDecoder.GetString(-703973403), ex.GetType().Name, ex.Message)
             End Try
         End SyncLock
     End Sub

@@ -20,7 +20,7 @@ Retry:
         k_retry += 1
         Try
             Return create()
-        Catch ex As COMException When String.Equals(ex.HResult.ToString(StringLookup.eh(-703980786)), StringLookup.eh(-703980795), StringComparison.OrdinalIgnoreCase) AndAlso
+        Catch ex As COMException When String.Equals(ex.HResult.ToString(StringLookup.GetString(-703980786)), StringLookup.GetString(-703980795), StringComparison.OrdinalIgnoreCase) AndAlso
                                       k_retry < 5
             ' Type-Mismatch am Inventor.ButtonDefinition.Add: Oberfläche pumpen und erneut versuchen.
             Try : onRetry?.Invoke(k_retry, 5) : Catch : End Try
@@ -166,7 +166,7 @@ Retry:
         Try
             ' TryCast gives Nothing when the slot is missing, the broker is Nothing or the
             ' delegate has another signature. In each case nothing is invoked.
-            Dim registerIcon = TryCast(broker?.Resolve(StringLookup.eh(-703967229)), Action(Of String, String, Object, Object, Boolean))
+            Dim registerIcon = TryCast(broker?.Resolve(StringLookup.GetString(-703967229)), Action(Of String, String, Object, Object, Boolean))
             registerIcon?.Invoke(moduleId, controlInternalName, smallIcon, largeIcon, alwaysLive)
         Catch
         End Try
@@ -178,7 +178,7 @@ Retry:
     ''' </summary>
     Friend Sub s_registerLockedDefaults(broker As SolnoFen.[Global].I_Broker, smallIcon As Object, largeIcon As Object)
         Try
-            Dim registerLocked = TryCast(broker?.Resolve(StringLookup.eh(-703967193)), Action(Of Object, Object))
+            Dim registerLocked = TryCast(broker?.Resolve(StringLookup.GetString(-703967193)), Action(Of Object, Object))
             registerLocked?.Invoke(smallIcon, largeIcon)
         Catch
         End Try
@@ -201,7 +201,7 @@ Retry:
     ''' Ruft den Broker-Slot für frischen Ribbon-Zugriff auf.
     ''' </summary>
     Friend Sub s_ensureFreshAccess(broker As SolnoFen.[Global].I_Broker)
-        s_invokeBroker(broker, StringLookup.eh(-703967036))
+        s_invokeBroker(broker, StringLookup.GetString(-703967036))
     End Sub
 
     ''' <summary>
@@ -231,7 +231,7 @@ Retry:
             ' 1) Sicherungsdateien neben der Legacy-Konfiguration übernehmen.
             Dim bakFiles() As String
             Try
-                bakFiles = IO.Directory.GetFiles(legacyDir, StringLookup.eh(-703967088))
+                bakFiles = IO.Directory.GetFiles(legacyDir, StringLookup.GetString(-703967088))
             Catch
                 bakFiles = New String() {}
             End Try
@@ -302,8 +302,8 @@ Retry:
     Friend Sub s_nudgeOnce(broker As SolnoFen.[Global].I_Broker)
         ' The two slots are always invoked in this order. A failure in the first does not stop the
         ' second.
-        s_invokeBroker(broker, StringLookup.eh(-703966908))
-        s_invokeBroker(broker, StringLookup.eh(-703966872))
+        s_invokeBroker(broker, StringLookup.GetString(-703966908))
+        s_invokeBroker(broker, StringLookup.GetString(-703966872))
     End Sub
 
 #End Region

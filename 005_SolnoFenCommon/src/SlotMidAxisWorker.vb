@@ -350,7 +350,7 @@ Friend Class SlotMidAxisWorker
             Dim iIndex As Integer
 
             iColl += 1
-            BM_StatusBar(StringLookup.eh(-703966183) & iColl)
+            BM_StatusBar(StringLookup.GetString(-703966183) & iColl)
 
             oFeature = Nothing
 
@@ -500,11 +500,11 @@ Friend Class SlotMidAxisWorker
         ' This is exactly two faces of one surface type in the chain (centroid route), or four of
         ' either of two others (sketch-arc route).
         If GetFacesNumber(oFace, CType(5890, SurfaceTypeEnum)) = 2 Then
-            BM_StatusBar(StringLookup.eh(-703966164))
+            BM_StatusBar(StringLookup.GetString(-703966164))
             If CreateAxisOnSlotFaces(oFaceColl) Then Return True
 
         ElseIf GetFacesNumber(oFace, CType(5891, SurfaceTypeEnum)) = 4 Or GetFacesNumber(oFace, CType(5893, SurfaceTypeEnum)) = 4 Then
-            BM_StatusBar(StringLookup.eh(-703965998))
+            BM_StatusBar(StringLookup.GetString(-703965998))
             If create_2WorkPointsAtVertexByFirstFaceName_1Edge(oFeature, oFaceColl) Then Return True
 
         End If
@@ -515,12 +515,12 @@ Friend Class SlotMidAxisWorker
 
     Private Sub ReorderBrowserNodes(ByVal oFeature As Object)
 
-        BM_StatusBar(StringLookup.eh(-703965963))
+        BM_StatusBar(StringLookup.GetString(-703965963))
 
         Dim oNode As BrowserNode
         Dim oFeatNode As BrowserNode
         Dim oAdded As Tuple(Of Object, Integer)
-        Dim oTrans As Transaction = f_StartTransaction(StringLookup.eh(-703966059))
+        Dim oTrans As Transaction = f_StartTransaction(StringLookup.GetString(-703966059))
         Dim oAx As WorkAxis
 
         If bpBrowserP IsNot Nothing Then
@@ -719,23 +719,23 @@ Friend Class SlotMidAxisWorker
 
             If OC1.Count > 0 Then
                 If FindExistingWorkAxis(oFace, oSurfType, True) Then
-                    BM_StatusBar(StringLookup.eh(-703966078))
+                    BM_StatusBar(StringLookup.GetString(-703966078))
                     Return False
                 End If
             ElseIf FindExistingWorkAxis(oFace, oSurfType, True) Then
-                BM_StatusBar(StringLookup.eh(-703966078))
+                BM_StatusBar(StringLookup.GetString(-703966078))
                 Return False
             End If
 
             If Not CreateAxisByCentroids(oFace) Then
-                BM_StatusBar(StringLookup.eh(-703966047))
+                BM_StatusBar(StringLookup.GetString(-703966047))
                 ' The existing-axis branch returns False even though FindExistingWorkAxis has
                 ' already put the axis in cWAx. The caller then skips AddToAddedList and
                 ' ReorderBrowserNodes, but Create_SetWP_ByObj_AddingFaceswithTangent still reads
                 ' cWAx, so the reused axis is still attached to the pattern.
                 Return False
             Else
-                BM_StatusBar(StringLookup.eh(-703965882))
+                BM_StatusBar(StringLookup.GetString(-703965882))
                 Return True
             End If
 
@@ -859,7 +859,7 @@ Friend Class SlotMidAxisWorker
 
         Next
 
-        oTrans = f_StartTransaction(StringLookup.eh(-703965922))
+        oTrans = f_StartTransaction(StringLookup.GetString(-703965922))
         oAx = m_CreateWorkAxisOfTwoPoint(aWPs(0), aWPs(1))
         CloseTransaction(oTrans)
 
@@ -867,7 +867,7 @@ Friend Class SlotMidAxisWorker
             Return False
         Else
             oTrans = Nothing
-            oTrans = f_StartTransaction(StringLookup.eh(-703965944))
+            oTrans = f_StartTransaction(StringLookup.GetString(-703965944))
             ' The axis is sized to run from one centroid point to the other.
             GuiFactory.f_AI_Feat_SetWorkAxisSize(oAx, GuiFactory.f_AI_Feat_GetWorkPointPoint(aWPs(0)), GuiFactory.f_AI_Feat_GetWorkPointPoint(aWPs(1)))
             CloseTransaction(oTrans)
@@ -1054,7 +1054,7 @@ Friend Class SlotMidAxisWorker
         ' FindProfilePath fills oSk1 and oSk2 through IsSlotProfilePath. The Nothing check that
         ' follows depends on that side effect, so this call has to come first.
         If FindProfilePath(oFeature, oFace) Is Nothing Then
-            BM_StatusBar(StringLookup.eh(-703965703))
+            BM_StatusBar(StringLookup.GetString(-703965703))
             Return False
         ElseIf oSk1 Is Nothing Or oSk2 Is Nothing Then
             Return False
@@ -1105,7 +1105,7 @@ Friend Class SlotMidAxisWorker
         End If
 
         If Create_WP_WA_ConstructionForUserAxis(oRef, oSk2Middle) Then
-            BM_StatusBar(StringLookup.eh(-703965882))
+            BM_StatusBar(StringLookup.GetString(-703965882))
             Return True
         End If
 
@@ -1115,7 +1115,7 @@ Friend Class SlotMidAxisWorker
 
     Private Function BM_AddMidPointToSketchArc(ByVal oSketch As PlanarSketch, ByVal oArc As SketchArc, ByVal oCenter As Point2d) As SketchPoint
 
-        Dim oTrans As Transaction = f_StartTransaction(StringLookup.eh(-703965786))
+        Dim oTrans As Transaction = f_StartTransaction(StringLookup.GetString(-703965786))
 
         Dim oPt As Point2d = GuiFactory.f_Points_CreatePoint2D(oCenter.X, oCenter.Y)
 
@@ -1202,7 +1202,7 @@ Friend Class SlotMidAxisWorker
             ' If the feature has no readable profile, this returns Nothing and the caller reports
             ' failure.
             Err.Clear()
-            BM_StatusBar(StringLookup.eh(-703964589))
+            BM_StatusBar(StringLookup.GetString(-703964589))
             Return Nothing
         End Try
 
@@ -1305,7 +1305,7 @@ Friend Class SlotMidAxisWorker
 
         For Each oEdge As Edge In oEC
             If oEdge.CurveType = 5122 Then
-                oColl.Add(CallByName(oEdge.Geometry, StringLookup.eh(-703955009), CallType.Get))
+                oColl.Add(CallByName(oEdge.Geometry, StringLookup.GetString(-703955009), CallType.Get))
             End If
         Next
 
@@ -1403,7 +1403,7 @@ Friend Class SlotMidAxisWorker
 
     Private Function Create_WP_WA_ConstructionForUserAxis(ByVal oRef As Object, ByVal oSkPoint As SketchPoint) As Boolean
 
-        Dim oTrans As Transaction = f_StartTransaction(StringLookup.eh(-703965922))
+        Dim oTrans As Transaction = f_StartTransaction(StringLookup.GetString(-703965922))
 
         Dim oAx As WorkAxis = GuiFactory.f_AI_Feat_AddWorkAxisByLineAndPoint(oCdef1, oRef, oSkPoint, False)
 
@@ -1416,7 +1416,7 @@ Friend Class SlotMidAxisWorker
         cWAx.Add(oAx)
 
         oTrans = Nothing
-        oTrans = f_StartTransaction(StringLookup.eh(-703965944))
+        oTrans = f_StartTransaction(StringLookup.GetString(-703965944))
 
         ' oLS1 is built in GetAxisReference from the two arc-pair midpoints. When set, the axis is
         ' sized to span exactly between them.
@@ -1524,7 +1524,7 @@ Friend Class SlotMidAxisWorker
     Private Sub UncheckCylindersParetFeatNoCircleSk_check(ByVal oFeatureImp As Object, ByVal bValue As Boolean)
 
         ' Objects of this type code are made visible; every other result feature is hidden.
-        If CallByName(oFeatureImp, StringLookup.eh(-703981619), CallType.Get) = 83891200 Then
+        If CallByName(oFeatureImp, StringLookup.GetString(-703981619), CallType.Get) = 83891200 Then
             SolidFeatureViz(oFeatureImp, True)
             Exit Sub
         End If
@@ -1537,8 +1537,8 @@ Friend Class SlotMidAxisWorker
 
         Try
             ' The late-bound property is written only when it differs from bValue.
-            If CallByName(objFeat, StringLookup.eh(-703981693), CallType.Get) <> bValue Then
-                CallByName(objFeat, StringLookup.eh(-703981693), CallType.Let, bValue)
+            If CallByName(objFeat, StringLookup.GetString(-703981693), CallType.Get) <> bValue Then
+                CallByName(objFeat, StringLookup.GetString(-703981693), CallType.Let, bValue)
             End If
 
         Catch
@@ -1660,7 +1660,7 @@ Friend Class SlotMidAxisWorker
 
     Private Sub FillFaceCollsFromFeature(ByVal oFeature As Object)
 
-        For Each oFace As Face In CallByName(oFeature, StringLookup.eh(-703977166), CallType.Get)
+        For Each oFace As Face In CallByName(oFeature, StringLookup.GetString(-703977166), CallType.Get)
 
             If (oFace.SurfaceType = 5891 Or oFace.SurfaceType = 5893) AndAlso Not IsFaceInFacesColls(oFace) Then
 
@@ -1773,7 +1773,7 @@ Friend Class SlotMidAxisWorker
 
         For Each oPattern In OC1
 
-            For Each oElem As FeaturePatternElement In CallByName(oPattern, StringLookup.eh(-703964614), CallType.Get)
+            For Each oElem As FeaturePatternElement In CallByName(oPattern, StringLookup.GetString(-703964614), CallType.Get)
                 For Each oItem As Face In oElem.Faces
                     If oItem Is oFace Then
                         Return oElem
@@ -1801,11 +1801,11 @@ Friend Class SlotMidAxisWorker
         oDoc = g_inventorApplication.ActiveDocument
         oCdef1 = oDoc.ComponentDefinition
 
-        Dim oPattern As RectangularPatternFeature = g_inventorApplication.CommandManager.Pick(CType(15884, SelectionFilterEnum), StringLookup.eh(-703964636))
+        Dim oPattern As RectangularPatternFeature = g_inventorApplication.CommandManager.Pick(CType(15884, SelectionFilterEnum), StringLookup.GetString(-703964636))
 
         Dim oParents As ObjectCollection = oPattern.ParentFeatures
 
-        Dim oAx As WorkAxis = g_inventorApplication.CommandManager.Pick(CType(16384, SelectionFilterEnum), StringLookup.eh(-703964458))
+        Dim oAx As WorkAxis = g_inventorApplication.CommandManager.Pick(CType(16384, SelectionFilterEnum), StringLookup.GetString(-703964458))
 
         oParents.Add(oAx)
 

@@ -1,8 +1,8 @@
 ''' <summary>
-''' The name under which the localizer and M_GlobalLanguage call StringLookup.
+''' The name under which the localizer, M_GlobalLanguage, the hot loader and the host call StringLookup.
 ''' </summary>
 Friend NotInheritable Class StringDecoder
-    Friend Shared Function eh(id As Integer) As String
-        Return StringLookup.eh(id)
+    Friend Shared Function GetString(id As Integer) As String
+        Return StringLookup.GetString(id)
     End Function
 End Class

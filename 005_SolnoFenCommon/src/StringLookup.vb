@@ -5,7 +5,7 @@ Imports System.Globalization
 ''' id resolves to its own decimal text.
 ''' </summary>
 Friend NotInheritable Class StringLookup
-    Friend Shared Function eh(id As Integer) As String
+    Friend Shared Function GetString(id As Integer) As String
         Return id.ToString(CultureInfo.InvariantCulture)
     End Function
 End Class

@@ -40,8 +40,8 @@ Friend Class VisualityWorker
     ''' </summary>
     Friend Sub New(oRules As Dictionary(Of String, Object))
         If oRules Is Nothing Then Return
-        sMode = ExtractValue(oRules, StringLookup.eh(-703964469))
-        bIsActive = ExtractBool(oRules, StringLookup.eh(-703964480))
+        sMode = ExtractValue(oRules, StringLookup.GetString(-703964469))
+        bIsActive = ExtractBool(oRules, StringLookup.GetString(-703964480))
     End Sub
 
     ''' <summary>
@@ -142,7 +142,7 @@ Friend Class VisualityWorker
 
                 ' In this mode a presentation is handled through its browser nodes. Other modes
                 ' fall through and act on the referenced assembly's occurrences.
-                If sMode = StringLookup.eh(-703964429) Then
+                If sMode = StringLookup.GetString(-703964429) Then
                     workingWorker_Presentation(sMode, bIsActive)
                     workingWorkerEnd()
                     Return
@@ -155,7 +155,7 @@ Friend Class VisualityWorker
 
 
             If bIsPresentation Then
-                GuiFactory.f_StatusBar(StringLookup.eh(-703964446) & oPresentationDoc.DisplayName & StringLookup.eh(-703964526))
+                GuiFactory.f_StatusBar(StringLookup.GetString(-703964446) & oPresentationDoc.DisplayName & StringLookup.GetString(-703964526))
                 oPresentationDoc.Update()
             End If
 
@@ -167,7 +167,7 @@ Friend Class VisualityWorker
 
         ' The rethrow in the Catch and the early Returns above skip this line and
         ' leave the UI restore to Run.
-        GuiFactory.f_StatusBar(StringLookup.eh(-703964483))
+        GuiFactory.f_StatusBar(StringLookup.GetString(-703964483))
         workingWorkerUIActive()
 
     End Sub
@@ -177,7 +177,7 @@ Friend Class VisualityWorker
     Private Sub workingWorkerStart(oDoc As Document, sMode As String)
         Try
             oTransaction = Nothing
-            GuiFactory.S_Start_Transaction(oTransaction, False, StringLookup.eh(-703964498) & sMode, oDoc)
+            GuiFactory.S_Start_Transaction(oTransaction, False, StringLookup.GetString(-703964498) & sMode, oDoc)
         Catch
             Err.Clear()
         End Try
@@ -219,7 +219,7 @@ Friend Class VisualityWorker
             workingWorker_AllLeafOccurence(oAsmDoc, bIsActive)
 
 
-            GuiFactory.f_StatusBar(StringLookup.eh(-703964446) & oAsm.DisplayName)
+            GuiFactory.f_StatusBar(StringLookup.GetString(-703964446) & oAsm.DisplayName)
             oAsm.Update()
 
         End If
@@ -313,13 +313,13 @@ Friend Class VisualityWorker
             ' Any other mode records the document but changes nothing and still returns True.
             Select Case sModeCurrent
 
-                Case StringLookup.eh(-703964429)
+                Case StringLookup.GetString(-703964429)
 
                     GuiFactory.f_OCCS_Occ_Visibility(oOcc, True, bIsActive)
 
                     Return True
 
-                Case StringLookup.eh(-703981643)
+                Case StringLookup.GetString(-703981643)
 
                     GuiFactory.f_Assembly_oCC_Supression_alsoifProxy(oOcc, bIsActive)
 
@@ -347,11 +347,11 @@ Friend Class VisualityWorker
     Private Function workingWorker_VisibleOccName(ByVal sOccName As String, iCounter As Integer, iTotal As Integer) As Boolean
         ' Text is built as prefix, position, separator, total, separator, name. For the 3rd of 40
         ' occurrences the numbers read 3 and 40.
-        Dim sMessage As String = StringLookup.eh(-703971969) &
+        Dim sMessage As String = StringLookup.GetString(-703971969) &
                                  CStr(iCounter) &
-                                 StringLookup.eh(-703971977) &
+                                 StringLookup.GetString(-703971977) &
                                  CStr(iTotal) &
-                                 StringLookup.eh(-703971985) &
+                                 StringLookup.GetString(-703971985) &
                                  sOccName
         Return GuiFactory.f_StatusBar(sMessage)
 
@@ -384,7 +384,7 @@ Friend Class VisualityWorker
 
         Dim oBNode As BrowserNode()
         Dim oBrowserNodeDef As BrowserNodesEnumerator
-        Dim oBrowserP As BrowserPane = GuiFactory.f_AI_Doc_GetBrowserPane(oPresentationDoc, StringLookup.eh(-703964327))
+        Dim oBrowserP As BrowserPane = GuiFactory.f_AI_Doc_GetBrowserPane(oPresentationDoc, StringLookup.GetString(-703964327))
 
         oBrowserNodeDef = GuiFactory.f_BNodes_TopNode(oBrowserP).BrowserNodes
         ' Upper bound 1 gives two slots: the top node and its first child.
@@ -403,7 +403,7 @@ Friend Class VisualityWorker
                 If oBrowserNodeDef.Count = 1 Then
                     oBNode(0) = oBrowserNodeDef(1)
                 Else
-                    MsgBox(StringLookup.eh(-703964345), MsgBoxStyle.Information, StringLookup.eh(-703964390))
+                    MsgBox(StringLookup.GetString(-703964345), MsgBoxStyle.Information, StringLookup.GetString(-703964390))
                     Return False
                 End If
             End Try
@@ -415,7 +415,7 @@ Friend Class VisualityWorker
             ' message.
             If oBNode(1).NativeObject.DesignViewAssociative = False Then
                 '-- ViewRep Not Associative =Exploded View
-                GuiFactory.f_StatusBar(StringLookup.eh(-703964409))
+                GuiFactory.f_StatusBar(StringLookup.GetString(-703964409))
                 Exit Function
             End If
 
@@ -423,7 +423,7 @@ Friend Class VisualityWorker
             ' When the child node cannot be read, the design view path takes over. The error is
             ' shown only if that path also fails.
             If Not workingWorker_PresentationDesignView(oAsmDoc, sMode, bIsActive) Then
-                workingWorker_LogError(ex, StringLookup.eh(-703964375))
+                workingWorker_LogError(ex, StringLookup.GetString(-703964375))
             End If
             Exit Function
         End Try
@@ -433,7 +433,7 @@ Friend Class VisualityWorker
             oPresentationSubCompo = oBNode(1).NativeObject
         Catch ex As Exception
             If Not workingWorker_PresentationDesignView(oAsmDoc, sMode, bIsActive) Then
-                workingWorker_LogError(ex, StringLookup.eh(-703964195))
+                workingWorker_LogError(ex, StringLookup.GetString(-703964195))
             End If
             Exit Function
         End Try
@@ -443,7 +443,7 @@ Friend Class VisualityWorker
             ' Errors while walking the components are shown but do not skip the update below.
             workingWorker_VisibleOccurrenceInPresentation(bIsActive)
         Catch ex As Exception
-            workingWorker_LogError(ex, StringLookup.eh(-703964214))
+            workingWorker_LogError(ex, StringLookup.GetString(-703964214))
         End Try
 
         Try
@@ -549,8 +549,8 @@ Friend Class VisualityWorker
     ''' </summary>
     Private Function VisualityWorker_ContentMember_Inspect() As MsgBoxResult
         Dim oMsgBoxRep As MsgBoxResult
-        oMsgBoxRep = MsgBox(StringLookup.eh(-703964165),
-                            MsgBoxStyle.YesNoCancel + MsgBoxStyle.ApplicationModal, StringLookup.eh(-703965089))
+        oMsgBoxRep = MsgBox(StringLookup.GetString(-703964165),
+                            MsgBoxStyle.YesNoCancel + MsgBoxStyle.ApplicationModal, StringLookup.GetString(-703965089))
         Return oMsgBoxRep
 
     End Function
@@ -560,7 +560,7 @@ Friend Class VisualityWorker
         sSelectedDesignView = workingWorker_GetDesignView_ViewRepFromAsmDefinition(oAsmDoc)
         ' The comparison with vbNullString is true for both Nothing and an empty name.
         If sSelectedDesignView = vbNullString Then
-            MsgBox(StringLookup.eh(-703965107), MsgBoxStyle.Information, StringLookup.eh(-703965133))
+            MsgBox(StringLookup.GetString(-703965107), MsgBoxStyle.Information, StringLookup.GetString(-703965133))
             Return False
         End If
 
@@ -597,7 +597,7 @@ Friend Class VisualityWorker
                     oPresentationScene.DesignViewAssociative = True
                 Catch
                     Err.Clear()
-                    MsgBox(StringLookup.eh(-703965151), MsgBoxStyle.Information, StringLookup.eh(-703965022))
+                    MsgBox(StringLookup.GetString(-703965151), MsgBoxStyle.Information, StringLookup.GetString(-703965022))
                     Return False
                 End Try
                 bDesignvView = True
@@ -615,7 +615,7 @@ Friend Class VisualityWorker
         Dim sReadOnlyInfo As String
         sReadOnlyInfo = GuiFactory.f_AI_Vis_GetAssemblyDesignViewInfo(oAsmDoc)
 
-        Dim sDesignViewName As String = StringLookup.eh(-703964860)
+        Dim sDesignViewName As String = StringLookup.GetString(-703964860)
 
         ' Without the marker this returns Nothing, which the caller treats as no design view.
         Dim iIndex As Integer = sReadOnlyInfo.IndexOf(sDesignViewName)
@@ -631,7 +631,7 @@ Friend Class VisualityWorker
         ' Reading starts one character past the end of the marker and stops as soon as the
         ' following character is the terminator.
         For i As Integer = iIndex + sDesignViewName.Length + 1 To sReadOnlyInfo.Length
-            If CStr(sReadOnlyInfo(i + 1)) = StringLookup.eh(-703975624) Then Exit For
+            If CStr(sReadOnlyInfo(i + 1)) = StringLookup.GetString(-703975624) Then Exit For
 
             Dim sAdd As String = sReadOnlyInfo(i).ToString
 

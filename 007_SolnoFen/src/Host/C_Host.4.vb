@@ -88,7 +88,7 @@ Namespace Host
                 ' Every published handler returns an empty string on success and a message
                 ' otherwise.
                 trustCheck = Function(folder As String, filePath As String) CheckTrustLevel(folder, filePath)
-                _broker.Publish(ae.ed(-509941432), trustCheck, callerAssembly)
+                _broker.Publish(StringDecoder.GetString(-509941432), trustCheck, callerAssembly)
                 loadHandler = Function(moduleName As String) LoadModuleByName(moduleName)
                 _broker.Publish(StringTable.GetString(-1473256844), loadHandler, callerAssembly)
                 unloadHandler = Function(moduleName As String) UnloadModuleByName(moduleName)

@@ -121,7 +121,7 @@ Namespace Host
                 Dim versionFolder = If(IO.Directory.Exists(versions), Logger.di(IO.Directory.GetDirectories(versions).ToList()), Nothing)
                 If versionFolder Is Nothing Then Return New ModuleEntry(moduleId, Nothing, "no version folder")
                 Dim dll = IO.Path.Combine(versionFolder, moduleId & ".dll")
-                Dim gate = TryCast(_broker.Resolve(ae.ed(-509941432)), Func(Of String, String, String))
+                Dim gate = TryCast(_broker.Resolve(StringDecoder.GetString(-509941432)), Func(Of String, String, String))
                 Dim refusal = If(gate Is Nothing, "no trust check", gate(versionFolder, dll))
                 If Not Logger.IsEmpty(refusal) Then
                     Logger.Log(E_Level.Warning, $"[AddInContext] [{moduleId}] not loaded ({refusal})")

@@ -33,12 +33,12 @@ Public Class HotLoaderTests
         Try
             Dim reason As String = Nothing
 
-            broker.Publish(ae.ed(-509941432), New Func(Of String, String, String)(Function(dir, file) "refused"), Nothing)
+            broker.Publish(StringDecoder.GetString(-509941432), New Func(Of String, String, String)(Function(dir, file) "refused"), Nothing)
             Assert.Null(M_HotLoader.f_load(dll, True, reason))
             Assert.NotEmpty(reason)
             Assert.Null(AppDomain.CurrentDomain.GetData("HotModule"))
 
-            broker.Publish(ae.ed(-509941432), New Func(Of String, String, String)(Function(dir, file) String.Empty), Nothing)
+            broker.Publish(StringDecoder.GetString(-509941432), New Func(Of String, String, String)(Function(dir, file) String.Empty), Nothing)
             Dim session As C_HotSession = M_HotLoader.f_load(dll, True, reason)
             Assert.Equal("Attach Launch " & E_Access.Full.ToString(), AppDomain.CurrentDomain.GetData("HotModule"))
             Assert.Equal({session}, M_HotLoader.f_sessions())

@@ -15,13 +15,13 @@ Public Class VisualityTests
             New ComponentOccurrence With {.Visible = True, .Parent = New ComponentOccurrence With {.Suppressed = True},
                                           .ReferencedDocumentDescriptor = New DocumentDescriptor With {.ReferencedDocument = d}})).ToArray()
         Dim rules As New Dictionary(Of String, Object) From {
-            {StringLookup.eh(-703964469), StringLookup.eh(-703964429)}, {StringLookup.eh(-703964480), False}}
+            {StringLookup.GetString(-703964469), StringLookup.GetString(-703964429)}, {StringLookup.GetString(-703964480), False}}
 
         Assert.True(New VisualityWorker(rules).Run())
 
         Assert.Equal({False, True, False}, occs.Select(Function(o) o.Visible))
-        rules(StringLookup.eh(-703964469)) = StringLookup.eh(-703981643)
-        rules(StringLookup.eh(-703964480)) = True
+        rules(StringLookup.GetString(-703964469)) = StringLookup.GetString(-703981643)
+        rules(StringLookup.GetString(-703964480)) = True
         Assert.True(New VisualityWorker(rules).Run())
         Assert.Equal({True, False, True}, occs.Select(Function(o) o.Suppressed))
     End Sub

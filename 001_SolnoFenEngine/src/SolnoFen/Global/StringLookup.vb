@@ -4,7 +4,7 @@ Namespace Global.SolnoFen.Global
     ''' id's own decimal text.
     ''' </summary>
     Friend Module StringLookup
-        Friend Function eh(id As Integer) As String
+        Friend Function GetString(id As Integer) As String
             Return id.ToString(Globalization.CultureInfo.InvariantCulture)
         End Function
     End Module

@@ -34,7 +34,7 @@ Friend NotInheritable Class ProductInfo
     Friend Shared ReadOnly Stamp As String = BuildStamp()
 
     Private Shared Function RelayLocation() As String
-        Return StringLookup.eh(-703971541)
+        Return StringLookup.GetString(-703971541)
     End Function
 
     Private Shared Function VersionRevision() As String
