@@ -5,10 +5,6 @@ Imports SolnoFen.Global
 ''' </summary>
 Friend Module Logger
 
-    Friend Sub di(level As E_Level, msg As String)
-        LorlatoLib.s_log(level, msg)
-    End Sub
-
     Friend Sub Log(level As E_Level, msg As String)
         LorlatoLib.s_log(level, msg)
     End Sub
@@ -20,10 +16,6 @@ Friend Module Logger
     Friend Sub s_writeLog(level As E_Level, msg As String)
         LorlatoLib.s_log(level, msg)
     End Sub
-
-    Friend Function tx(s As String) As Boolean
-        Return LorlatoLib.f_empty(s)
-    End Function
 
     Friend Function IsBlank(s As String) As Boolean
         Return LorlatoLib.f_empty(s)
@@ -41,10 +33,6 @@ Friend Module Logger
         Return LorlatoLib.f_now()
     End Function
 
-    Friend Function dj() As String
-        Return LorlatoLib.f_modulesRoot()
-    End Function
-
     Friend Function GetModulesRoot() As String
         Return LorlatoLib.f_modulesRoot()
     End Function
@@ -54,16 +42,16 @@ Friend Module Logger
     End Function
 
     ''' <summary>The newest v{version}_… folder of a list.</summary>
-    Friend Function di(folders As List(Of String)) As String
+    Friend Function NewestVersionFolder(folders As List(Of String)) As String
         Return LorlatoLib.f_latest(folders)
     End Function
 
     ''' <summary>The shared-library folder beside the version folders of an install root.</summary>
-    Friend Function dq(installRoot As String) As String
+    Friend Function GetPackagesRoot(installRoot As String) As String
         Return LorlatoLib.f_packagesRoot(installRoot)
     End Function
 
-    Friend Function dk() As String
+    Friend Function GetStatePath() As String
         Return LorlatoLib.f_statePath()
     End Function
 

@@ -36,7 +36,7 @@ Partial Public Class C_Host
                 End If
                 _lastChangeUtc = now
             End SyncLock
-            Logger.di(E_Level.cp, String.Format(StringTable.GetString(-1473277954), e.ChangeType, IO.Path.GetFileName(e.Name)))
+            Logger.Log(E_Level.cp, String.Format(StringTable.GetString(-1473277954), e.ChangeType, IO.Path.GetFileName(e.Name)))
             ' The two tasks below run independently, with no ordering between them. Each catches
             ' and logs its own exceptions, since nothing awaits them.
             Threading.Tasks.Task.Run(
@@ -44,7 +44,7 @@ Partial Public Class C_Host
                     Try
                         SyncModuleStates()
                     Catch ex As Exception
-                        Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473308310), ex.Message))
+                        Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473308310), ex.Message))
                     End Try
                 End Sub)
             Threading.Tasks.Task.Run(
@@ -52,22 +52,22 @@ Partial Public Class C_Host
                     Try
                         LaunchEnabledModules()
                     Catch ex As Exception
-                        Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473308385), ex.Message))
+                        Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473308385), ex.Message))
                     End Try
                 End Sub)
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473278093), ex.Message))
+            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473278093), ex.Message))
         End Try
     End Sub
 
     Private Shared Sub DeleteObsoleteFiles()
         Try
             For Each fileName In {StringTable.GetString(-1473278178)}
-                Dim fullPath = IO.Path.Combine(Logger.dk(), fileName)
+                Dim fullPath = IO.Path.Combine(Logger.GetStatePath(), fileName)
                 If IO.File.Exists(fullPath) Then
                     Try
                         IO.File.Delete(fullPath)
-                        Logger.di(E_Level.cp, String.Format(StringTable.GetString(-1473278160), fileName))
+                        Logger.Log(E_Level.cp, String.Format(StringTable.GetString(-1473278160), fileName))
                     Catch
                     End Try
                 End If
@@ -83,7 +83,7 @@ Partial Public Class C_Host
                 Return
             End If
             For Each moduleId In moduleIds
-                If Logger.tx(moduleId) Then
+                If Logger.IsEmpty(moduleId) Then
                     Continue For
                 End If
                 Dim settings = M_Settings.f_get(moduleId)
@@ -92,10 +92,10 @@ Partial Public Class C_Host
                     Continue For
                 End If
                 Try
-                    Dim moduleDir = IO.Path.Combine(Logger.dj(), moduleId)
+                    Dim moduleDir = IO.Path.Combine(Logger.GetModulesRoot(), moduleId)
                     If IO.Directory.Exists(moduleDir) Then
                         IO.Directory.Delete(moduleDir, True)
-                        Logger.di(E_Level.cp, String.Format(StringTable.GetString(-1473269532), moduleDir))
+                        Logger.Log(E_Level.cp, String.Format(StringTable.GetString(-1473269532), moduleDir))
                     End If
                     ' The flag is cleared only after the folder is gone or was never there. If the
                     ' delete fails, the flag stays set and the entry is tried again on a later
@@ -103,11 +103,11 @@ Partial Public Class C_Host
                     settings.PendingUninstall = False
                     M_Settings.s_write(moduleId, settings)
                 Catch ex As Exception
-                    Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473269691), moduleId, ex.Message))
+                    Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473269691), moduleId, ex.Message))
                 End Try
             Next
         Catch ex As Exception
-            Logger.di(E_Level.es, String.Format(StringTable.GetString(-1473269641), ex.Message))
+            Logger.Log(E_Level.es, String.Format(StringTable.GetString(-1473269641), ex.Message))
         End Try
     End Sub
 
@@ -121,14 +121,14 @@ Partial Public Class C_Host
             ' This is called before the loop, so it runs even if every install below fails.
             M_FirstRun.s_armConsent()
 
-            Logger.di(E_Level.cp, String.Format(StringTable.GetString(-1473269724), pending.Count))
+            Logger.Log(E_Level.cp, String.Format(StringTable.GetString(-1473269724), pending.Count))
             For Each moduleId In pending
-                If Logger.tx(moduleId) Then
+                If Logger.IsEmpty(moduleId) Then
                     Continue For
                 End If
                 Dim result = M_FirstRun.f_installBundled(moduleId, _pack)
                 If result IsNot Nothing AndAlso result.Success Then
-                    Logger.di(E_Level.cp, String.Format(StringTable.GetString(-1473269439), moduleId, result.Version))
+                    Logger.Log(E_Level.cp, String.Format(StringTable.GetString(-1473269439), moduleId, result.Version))
                     ' These are copied into locals so the background task captures this
                     ' iteration's values.
                     Dim appName = moduleId
@@ -146,11 +146,11 @@ Partial Public Class C_Host
                         End Sub)
                 Else
                     Dim reason = If(result IsNot Nothing, result.Reason, StringTable.GetString(-1473269497))
-                    Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473269481), moduleId, reason))
+                    Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473269481), moduleId, reason))
                 End If
             Next
         Catch ex As Exception
-            Logger.di(E_Level.es, String.Format(StringTable.GetString(-1473269184), ex.Message))
+            Logger.Log(E_Level.es, String.Format(StringTable.GetString(-1473269184), ex.Message))
         End Try
     End Sub
 
@@ -162,7 +162,7 @@ Partial Public Class C_Host
 
             ' When offline, this returns before asking, so nothing is applied or cleared.
             If Not C_NetStatus.f_isOnlineNow(700) Then
-                Logger.di(E_Level.cp, StringTable.GetString(-1473269140))
+                Logger.Log(E_Level.cp, StringTable.GetString(-1473269140))
                 Return
             End If
 
@@ -182,7 +182,7 @@ Partial Public Class C_Host
                     accepted = askUser()
                 End If
             Catch ex As Exception
-                Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268743), ex.Message))
+                Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268743), ex.Message))
                 ' If the dialog fails, consent is neither applied nor cleared.
                 Return
             End Try
@@ -191,9 +191,9 @@ Partial Public Class C_Host
             ' clearing always follows.
             ApplyConsentToAll(accepted)
             M_FirstRun.s_clearConsent()
-            Logger.di(E_Level.cp, String.Format(StringTable.GetString(-1473268914), If(accepted, StringTable.GetString(-1473268970), StringTable.GetString(-1473268877))))
+            Logger.Log(E_Level.cp, String.Format(StringTable.GetString(-1473268914), If(accepted, StringTable.GetString(-1473268970), StringTable.GetString(-1473268877))))
         Catch ex As Exception
-            Logger.di(E_Level.es, String.Format(StringTable.GetString(-1473268951), ex.Message))
+            Logger.Log(E_Level.es, String.Format(StringTable.GetString(-1473268951), ex.Message))
         End Try
     End Sub
 
@@ -201,11 +201,11 @@ Partial Public Class C_Host
         Try
             Dim moduleIds As New List(Of String)
             Try
-                Dim modulesRoot = Logger.dj()
+                Dim modulesRoot = Logger.GetModulesRoot()
                 If IO.Directory.Exists(modulesRoot) Then
                     For Each moduleDir In IO.Directory.GetDirectories(modulesRoot)
                         Dim folderName = IO.Path.GetFileName(moduleDir)
-                        If Not Logger.tx(folderName) Then
+                        If Not Logger.IsEmpty(folderName) Then
                             moduleIds.Add(folderName)
                         End If
                     Next
@@ -218,13 +218,13 @@ Partial Public Class C_Host
             ' This id is set even when the modules folder is missing or unreadable.
             SetAutoUpdateFor(StringTable.GetString(-1473268515), accepted)
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268490), ex.Message))
+            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268490), ex.Message))
         End Try
     End Sub
 
     Private Shared Sub SetAutoUpdateFor(moduleId As String, enabled As Boolean)
         Try
-            If Logger.tx(moduleId) Then
+            If Logger.IsEmpty(moduleId) Then
                 Return
             End If
             Dim settings = M_Settings.f_get(moduleId)
@@ -235,7 +235,7 @@ Partial Public Class C_Host
             settings.AutoUpdate = enabled
             M_Settings.s_write(moduleId, settings)
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268579), moduleId, ex.Message))
+            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268579), moduleId, ex.Message))
         End Try
     End Sub
 
@@ -247,9 +247,9 @@ Partial Public Class C_Host
             If _assemblyResolverHooked Then Exit Sub
             AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf ResolveAssemblyFromDisk
             _assemblyResolverHooked = True
-            Logger.di(E_Level.cp, StringTable.GetString(-1473268668))
+            Logger.Log(E_Level.cp, StringTable.GetString(-1473268668))
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268619), ex.Message))
+            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268619), ex.Message))
         End Try
     End Sub
 
@@ -268,7 +268,7 @@ Partial Public Class C_Host
         For Each candidate In candidates
             If candidate Is Nothing Then Continue For
             Dim path = candidate.Item1
-            If Logger.tx(path) Then Continue For
+            If Logger.IsEmpty(path) Then Continue For
 
             If path.IndexOf(excludedA, StringComparison.OrdinalIgnoreCase) >= 0 OrElse
                path.IndexOf(excludedB, StringComparison.OrdinalIgnoreCase) >= 0 Then
@@ -303,7 +303,7 @@ Partial Public Class C_Host
                 dllName = assemblyName
             End Try
 
-            If Logger.tx(dllName) Then Return Nothing
+            If Logger.IsEmpty(dllName) Then Return Nothing
 
             Dim pool As List(Of Tuple(Of String, Version)) = Nothing
             SyncLock _indexLock
@@ -318,11 +318,11 @@ Partial Public Class C_Host
             Dim resolved As String = PickBestVersionPath(FilterCandidateAssemblies(pool), reqVer)
             ' If filtering leaves nothing usable, the unfiltered pool is tried. In that case a
             ' path from the excluded build kind can still be chosen.
-            If Logger.tx(resolved) Then resolved = PickBestVersionPath(pool, reqVer)
+            If Logger.IsEmpty(resolved) Then resolved = PickBestVersionPath(pool, reqVer)
 
             ' The file is checked again because the index can be stale if a file was removed after
             ' it was scanned.
-            If Not Logger.tx(resolved) AndAlso IO.File.Exists(resolved) Then
+            If Not Logger.IsEmpty(resolved) AndAlso IO.File.Exists(resolved) Then
                 Return Reflection.Assembly.LoadFrom(resolved)
             End If
 
@@ -335,15 +335,15 @@ Partial Public Class C_Host
             End SyncLock
 
             resolved = PickBestVersionPath(FilterCandidateAssemblies(pool), reqVer)
-            If Logger.tx(resolved) Then resolved = PickBestVersionPath(pool, reqVer)
+            If Logger.IsEmpty(resolved) Then resolved = PickBestVersionPath(pool, reqVer)
 
-            If Not Logger.tx(resolved) AndAlso IO.File.Exists(resolved) Then
+            If Not Logger.IsEmpty(resolved) AndAlso IO.File.Exists(resolved) Then
                 Return Reflection.Assembly.LoadFrom(resolved)
             End If
 
             Return Nothing
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268683), assemblyName, ex.Message))
+            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268683), assemblyName, ex.Message))
             Return Nothing
         End Try
     End Function
@@ -389,7 +389,7 @@ Partial Public Class C_Host
                 End Try
                 ' Files whose assembly name cannot be read are skipped rather than failing the
                 ' whole scan.
-                If Logger.tx(simpleName) Then Continue For
+                If Logger.IsEmpty(simpleName) Then Continue For
                 ' Version-less entries get 0.0 so the comparisons in PickBestVersionPath never
                 ' meet Nothing.
                 If fileVersion Is Nothing Then fileVersion = New Version(0, 0)
@@ -401,7 +401,7 @@ Partial Public Class C_Host
                 entries.Add(Tuple.Create(filePath, fileVersion))
             Next
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268262), ex.Message))
+            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268262), ex.Message))
         End Try
         Return index
     End Function
@@ -411,7 +411,7 @@ Partial Public Class C_Host
             Dim requested = New Reflection.AssemblyName(args.Name)
             Dim simpleName = requested.Name
 
-            If Logger.tx(simpleName) Then
+            If Logger.IsEmpty(simpleName) Then
                 Return Nothing
             End If
 
@@ -430,9 +430,9 @@ Partial Public Class C_Host
                 ' RequestingAssembly can be Nothing, so the requester's folder is only tried when
                 ' a location is present. Failures here fall through to the host-folder search.
                 Dim requesterPath = args.RequestingAssembly?.Location
-                If Not Logger.tx(requesterPath) Then
+                If Not Logger.IsEmpty(requesterPath) Then
                     Dim requesterDir = IO.Path.GetDirectoryName(requesterPath)
-                    If Not Logger.tx(requesterDir) Then
+                    If Not Logger.IsEmpty(requesterDir) Then
                         Dim requesterCandidate = IO.Path.Combine(requesterDir, simpleName & StringTable.GetString(-1473268316))
                         If IO.File.Exists(requesterCandidate) Then
                             Return Reflection.Assembly.LoadFrom(requesterCandidate)
@@ -445,18 +445,18 @@ Partial Public Class C_Host
             ' The search order is: the requester's folder, the host folder, a folder derived from
             ' two levels above the host, then module version folders. The first hit wins.
             Dim hostPath = GetType(C_Host).Assembly.Location
-            Dim hostDir = If(Logger.tx(hostPath), String.Empty, IO.Path.GetDirectoryName(hostPath))
-            If Not Logger.tx(hostDir) Then
+            Dim hostDir = If(Logger.IsEmpty(hostPath), String.Empty, IO.Path.GetDirectoryName(hostPath))
+            If Not Logger.IsEmpty(hostDir) Then
                 Dim localCandidate = IO.Path.Combine(hostDir, simpleName & StringTable.GetString(-1473268316))
                 If IO.File.Exists(localCandidate) Then
                     Return Reflection.Assembly.LoadFrom(localCandidate)
                 End If
 
                 Dim parentDir = IO.Path.GetDirectoryName(hostDir)
-                If Not Logger.tx(parentDir) Then
+                If Not Logger.IsEmpty(parentDir) Then
                     Dim grandParentDir = IO.Path.GetDirectoryName(parentDir)
-                    If Not Logger.tx(grandParentDir) Then
-                        Dim sharedDir = Logger.dq(grandParentDir)
+                    If Not Logger.IsEmpty(grandParentDir) Then
+                        Dim sharedDir = Logger.GetPackagesRoot(grandParentDir)
                         If IO.Directory.Exists(sharedDir) Then
                             Dim indexed = LoadIndexedAssembly(sharedDir, args.Name)
                             If indexed IsNot Nothing Then
@@ -467,7 +467,7 @@ Partial Public Class C_Host
                 End If
             End If
 
-            Dim modulesRoot = Logger.dj()
+            Dim modulesRoot = Logger.GetModulesRoot()
             If IO.Directory.Exists(modulesRoot) Then
                 ' The first module whose chosen version folder holds the file wins. GetDirectories
                 ' does not promise any order.
@@ -482,8 +482,8 @@ Partial Public Class C_Host
                     Dim versionDirs = IO.Directory.GetDirectories(versionsDir).ToList()
                     If versionDirs.Count = 0 Then Continue For
 
-                    Dim chosenDir = Logger.di(versionDirs)
-                    If Logger.tx(chosenDir) Then Continue For
+                    Dim chosenDir = Logger.NewestVersionFolder(versionDirs)
+                    If Logger.IsEmpty(chosenDir) Then Continue For
 
                     Dim moduleCandidate = IO.Path.Combine(chosenDir, simpleName & StringTable.GetString(-1473268316))
                     If Not IO.File.Exists(moduleCandidate) Then Continue For
@@ -492,7 +492,7 @@ Partial Public Class C_Host
                 Next
             End If
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268305), args?.Name, ex.Message))
+            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268305), args?.Name, ex.Message))
         End Try
         ' Returning Nothing lets the runtime report its normal load failure. Exceptions above also
         ' end here.
@@ -501,23 +501,23 @@ Partial Public Class C_Host
 
     Private Sub RunStartupChecks()
         Try
-            Logger.di(E_Level.cp, StringTable.GetString(-1473268400))
+            Logger.Log(E_Level.cp, StringTable.GetString(-1473268400))
             Try
                 DeleteObsoleteFiles()
             Catch ex As Exception
-                Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268479), ex.Message))
+                Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268479), ex.Message))
             End Try
 
             Try
                 C_Install.s_sweepPending()
             Catch ex As Exception
-                Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473268437), ex.Message))
+                Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268437), ex.Message))
             End Try
 
             Try
                 CheckForPluginUpdate()
             Catch ex As Exception
-                Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473280437), ex.Message))
+                Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473280437), ex.Message))
             End Try
 
 
@@ -537,12 +537,12 @@ Partial Public Class C_Host
 
             Dim guardResult = _guard.f_evaluate(_vaultRecord, serverMoment)
             If Not guardResult.Clean Then
-                Logger.di(E_Level.cs, String.Format(StringTable.GetString(-1473268012), guardResult.Issues.Count))
+                Logger.Log(E_Level.cs, String.Format(StringTable.GetString(-1473268012), guardResult.Issues.Count))
             End If
 
             ' A refresh is forced when there is no relay response or it has expired.
             If _relayResponse Is Nothing OrElse IsRelayExpired() Then
-                Logger.di(E_Level.cp, StringTable.GetString(-1473267971))
+                Logger.Log(E_Level.cp, StringTable.GetString(-1473267971))
                 RefreshAccess(True)
             Else
                 RefreshAccess(False)
@@ -552,14 +552,14 @@ Partial Public Class C_Host
             If isActive Then
                 StartSession()
             Else
-                Logger.di(E_Level.cp, StringTable.GetString(-1473268194))
+                Logger.Log(E_Level.cp, StringTable.GetString(-1473268194))
             End If
 
             ' The timer and watchers start whether or not the session is active.
             StartPeriodicCheck()
 
             StartWatchers()
-            Logger.di(E_Level.cp, StringTable.GetString(-1473267805))
+            Logger.Log(E_Level.cp, StringTable.GetString(-1473267805))
 
             ' The consent prompt, catalog refresh and module updates run only for an active
             ' session, and in that order, off the calling thread.
@@ -571,13 +571,13 @@ Partial Public Class C_Host
                             RefreshModuleCatalog()
                             UpdateModules(Nothing)
                         Catch ex As Exception
-                            Logger.di(E_Level.es, String.Format(StringTable.GetString(-1473307966), ex.Message))
+                            Logger.Log(E_Level.es, String.Format(StringTable.GetString(-1473307966), ex.Message))
                         End Try
                     End Sub)
             End If
 
         Catch ex As Exception
-            Logger.di(E_Level.es, String.Format(StringTable.GetString(-1473267868), ex.Message))
+            Logger.Log(E_Level.es, String.Format(StringTable.GetString(-1473267868), ex.Message))
         End Try
     End Sub
 
@@ -593,7 +593,7 @@ Partial Public Class C_Host
                 60000,
                 60000)
         Catch ex As Exception
-            Logger.di(E_Level.ir, String.Format(StringTable.GetString(-1473267846), ex.Message))
+            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473267846), ex.Message))
         End Try
     End Sub
 

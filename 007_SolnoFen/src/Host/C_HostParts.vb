@@ -118,7 +118,7 @@ Namespace Host
             Dim moduleId = IO.Path.GetFileName(folder)
             Try
                 Dim versions = IO.Path.Combine(folder, _channel)
-                Dim versionFolder = If(IO.Directory.Exists(versions), Logger.di(IO.Directory.GetDirectories(versions).ToList()), Nothing)
+                Dim versionFolder = If(IO.Directory.Exists(versions), Logger.NewestVersionFolder(IO.Directory.GetDirectories(versions).ToList()), Nothing)
                 If versionFolder Is Nothing Then Return New ModuleEntry(moduleId, Nothing, "no version folder")
                 Dim dll = IO.Path.Combine(versionFolder, moduleId & ".dll")
                 Dim gate = TryCast(_broker.Resolve(StringDecoder.GetString(-509941432)), Func(Of String, String, String))

@@ -22,7 +22,7 @@ Namespace Host
         ''' </summary>
         Friend Sub PromptAndMigrate(clientId As String)
             Try
-                If Logger.tx(clientId) Then Return
+                If Logger.IsEmpty(clientId) Then Return
 
                 Dim folders As String() = Nothing
                 If Not _legacyClientMap.TryGetValue(clientId, folders) Then Return
@@ -32,7 +32,7 @@ Namespace Host
 
                 ' Build a note for the user.
                 Dim listing = String.Join(StringTable.GetString(-1473254238), addIns.Select(
-                    Function(item) String.Format(StringTable.GetString(-1473274414), If(Logger.tx(item.DisplayName), item.ModuleName, item.DisplayName))))
+                    Function(item) String.Format(StringTable.GetString(-1473274414), If(Logger.IsEmpty(item.DisplayName), item.ModuleName, item.DisplayName))))
                 ' The hidden owner form keeps the dialog from opening without a parent window. It
                 ' may be Nothing, and then MessageBox shows an unowned dialog.
                 Dim message = String.Format(StringTable.GetString(-1473254229), clientId) & StringTable.GetString(-1473254297) & listing & StringTable.GetString(-1473254379)
@@ -46,7 +46,7 @@ Namespace Host
                         ' Remember the source of the first entry for the stored settings.
                         Dim source As String = String.Empty
                         For Each addIn In addIns
-                            If Logger.tx(source) Then source = addIn.Location
+                            If Logger.IsEmpty(source) Then source = addIn.Location
                             For Each legacyFile In addIn.MatchingFiles
                                 Try
                                     Dim backup As String = legacyFile & StringTable.GetString(-1473310628)
@@ -60,9 +60,9 @@ Namespace Host
                                     ' Counts renamed files, not add-ins, so one add-in can add
                                     ' several.
                                     count += 1
-                                    Logger.di(E_Level.Info, String.Format(StringTable.GetString(-1473310612), addIn.ModuleName, legacyFile))
+                                    Logger.Log(E_Level.Info, String.Format(StringTable.GetString(-1473310612), addIn.ModuleName, legacyFile))
                                 Catch ex As Exception
-                                    Logger.di(E_Level.Warning, String.Format(StringTable.GetString(-1473310251), addIn.ModuleName, legacyFile, ex.Message))
+                                    Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473310251), addIn.ModuleName, legacyFile, ex.Message))
                                 End Try
                             Next
                         Next
@@ -78,7 +78,7 @@ Namespace Host
                                 settings.PendingLegacyConfigSource = source
                                 M_Settings.s_write(clientId, settings)
                             Catch ex As Exception
-                                Logger.di(E_Level.Warning, String.Format(StringTable.GetString(-1473308894), clientId, ex.Message))
+                                Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473308894), clientId, ex.Message))
                             End Try
 
                             ' Failure here is ignored because the settings write above has already
@@ -109,12 +109,12 @@ Namespace Host
                     End SyncLock
                     If pending IsNot Nothing Then pending.Invoke()
                 Catch ex As Exception
-                    Logger.di(E_Level.Warning, String.Format(StringTable.GetString(-1473308489), clientId, ex.Message))
+                    Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473308489), clientId, ex.Message))
                 End Try
 
             Catch ex As Exception
                 ' No exception escapes to the caller. Everything is logged instead.
-                Logger.di(E_Level.Error, String.Format(StringTable.GetString(-1473308612), clientId, ex.Message))
+                Logger.Log(E_Level.Error, String.Format(StringTable.GetString(-1473308612), clientId, ex.Message))
             End Try
         End Sub
 
@@ -150,12 +150,12 @@ Namespace Host
         Friend Shared Function GetAddInRootFolder() As String
             Try
                 Dim location = QuaneRia.oGF.f_File_Path(GetType(C_Host).Assembly.Location, False)
-                If Logger.tx(location) Then Return String.Empty
+                If Logger.IsEmpty(location) Then Return String.Empty
                 Try
                     ' For example, C:\A\B\C\D gives C:\A. Near a drive root GetDirectoryName
                     ' yields Nothing, and the location itself is returned instead.
                     Dim root = Path.GetDirectoryName(Path.GetDirectoryName(Path.GetDirectoryName(location)))
-                    If Not Logger.tx(root) Then Return root
+                    If Not Logger.IsEmpty(root) Then Return root
                 Catch
                 End Try
                 Return location
@@ -167,7 +167,7 @@ Namespace Host
         ''' <summary>Returns the loaded module registered under the given name.</summary>
         Private Function FindModule(moduleName As String) As I_Module
             Try
-                If Logger.tx(moduleName) OrElse _modules Is Nothing Then Return Nothing
+                If Logger.IsEmpty(moduleName) OrElse _modules Is Nothing Then Return Nothing
                 For Each entry In _modules
                     ' Entries that are Nothing, fail up(), or have no uq() are skipped. Names
                     ' compare case-insensitively and the first match wins.
@@ -183,7 +183,7 @@ Namespace Host
 
         ''' <summary>Keeps only the hex digits of a string, in lower case.</summary>
         Private Shared Function NormalizeHexDigits(text As String) As String
-            If Logger.tx(text) Then Return String.Empty
+            If Logger.IsEmpty(text) Then Return String.Empty
             Try
                 Dim builder As New StringBuilder()
                 For Each c As Char In text
@@ -206,11 +206,11 @@ Namespace Host
         Private Shared Function FindFilesContainingHash(startPath As String, value As String) As List(Of String)
             Dim matches As New List(Of String)()
             Try
-                If Logger.tx(value) Then Return matches
+                If Logger.IsEmpty(value) Then Return matches
                 Dim hexValue = NormalizeHexDigits(value)
                 ' Without this check, a value with no hex digits would leave an empty search
                 ' string, and Contains("") matches every file.
-                If Logger.tx(hexValue) Then Return matches
+                If Logger.IsEmpty(hexValue) Then Return matches
 
                 Dim folders As New List(Of String)()
 
@@ -218,7 +218,7 @@ Namespace Host
                 Dim commonData As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
 
                 For Each root In New String() {appData, commonData}
-                    If Logger.tx(root) Then Continue For
+                    If Logger.IsEmpty(root) Then Continue For
 
                     Dim configFolder As String = Path.Combine(root, StringTable.GetString(-1473277041), StringTable.GetString(-1473277026))
                     If Directory.Exists(configFolder) Then folders.Add(configFolder)
@@ -236,12 +236,12 @@ Namespace Host
                 Next
 
                 ' Walk up the parent chain of the given path.
-                If Not Logger.tx(startPath) Then
+                If Not Logger.IsEmpty(startPath) Then
                     Dim current As String = Path.GetDirectoryName(startPath)
                     ' Four folders at most: the path's own folder and three parents. For example,
                     ' C:\a\b\c\d\f.txt checks C:\a\b\c\d down to C:\a.
                     For level = 0 To 3
-                        If Logger.tx(current) Then Exit For
+                        If Logger.IsEmpty(current) Then Exit For
                         If Directory.Exists(current) AndAlso Not folders.Contains(current) Then folders.Add(current)
                         Try
                             current = Path.GetDirectoryName(current)
