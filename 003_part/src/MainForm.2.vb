@@ -153,14 +153,14 @@ Partial Friend NotInheritable Class MainForm
             updateLink.LinkVisited = True
             oGF.S_Start_website(StringTable.GetString(1110158907))
         Catch Exc As Exception
-            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.GetString(1110153482), Exc.Message))
+            FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format(StringTable.GetString(1110153482), Exc.Message))
         End Try
     End Sub
     Private Sub OnWebsiteButtonClick(sender As Object, e As EventArgs)
         Try
             oGF.S_Start_website(StringTable.GetString(1110153688))
         Catch Exc As Exception
-            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.GetString(1110153720), Exc.Message))
+            FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format(StringTable.GetString(1110153720), Exc.Message))
         End Try
     End Sub
     ''' <summary>
@@ -190,7 +190,7 @@ Partial Friend NotInheritable Class MainForm
                 End If
             End If
         Catch Exc As Exception
-            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.GetString(1110153623), Exc.Message))
+            FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format(StringTable.GetString(1110153623), Exc.Message))
         End Try
     End Sub
     Private Sub OnPrimaryActionClick(sender As Object, e As EventArgs)
@@ -199,7 +199,7 @@ Partial Friend NotInheritable Class MainForm
             SaveChanges(True)
         Catch Exc As Exception
             progressLabel.Text = StringTable.GetString(1110153647)
-            FileAndHashHelpers.WriteLogEntry(E_Level.wn, String.Format(StringTable.GetString(1110153342), Exc.Message))
+            FileAndHashHelpers.WriteLogEntry(E_Level.Warning, String.Format(StringTable.GetString(1110153342), Exc.Message))
         End Try
     End Sub
     Private Sub OnBackupToFolderClick(sender As Object, e As EventArgs)
@@ -219,11 +219,11 @@ Partial Friend NotInheritable Class MainForm
                 Dim targetDir As String = IO.Path.Combine(selectedPath, StringTable.GetString(1110153444))
                 Dim copied As Integer = CopyModuleFolders(IO.Path.Combine(FileAndHashHelpers.GetAppDataRoot(), StringTable.GetString(1110153444)), targetDir)
                 progressLabel.Text = String.Format(StringTable.GetString(1110153371), copied, targetDir)
-                FileAndHashHelpers.WriteLogEntry(E_Level.um, String.Format(StringTable.GetString(1110153390), copied, targetDir))
+                FileAndHashHelpers.WriteLogEntry(E_Level.Info, String.Format(StringTable.GetString(1110153390), copied, targetDir))
             End Using
         Catch Exc As Exception
             progressLabel.Text = StringTable.GetString(1110153069)
-            FileAndHashHelpers.WriteLogEntry(E_Level.wn, String.Format(StringTable.GetString(1110153016), Exc.Message))
+            FileAndHashHelpers.WriteLogEntry(E_Level.Warning, String.Format(StringTable.GetString(1110153016), Exc.Message))
         End Try
     End Sub
     Private Sub OnImportClick(sender As Object, e As EventArgs)
@@ -292,12 +292,12 @@ Partial Friend NotInheritable Class MainForm
             Next
             Dim skippedNote As String = If(skipped.Count > 0, String.Format(StringTable.GetString(1110152353), skipped.Count), String.Empty)
             progressLabel.Text = String.Format(StringTable.GetString(1110151946), total, sources.Count, skippedNote)
-            FileAndHashHelpers.WriteLogEntry(E_Level.um, String.Format(StringTable.GetString(1110152140), total) & String.Format(StringTable.GetString(1110152086), sources.Count, skipped.Count))
+            FileAndHashHelpers.WriteLogEntry(E_Level.Info, String.Format(StringTable.GetString(1110152140), total) & String.Format(StringTable.GetString(1110152086), sources.Count, skipped.Count))
             RefreshModules()
             RefreshDetails()
         Catch Exc As Exception
             progressLabel.Text = StringTable.GetString(1110152116)
-            FileAndHashHelpers.WriteLogEntry(E_Level.wn, String.Format(StringTable.GetString(1110151751), Exc.Message))
+            FileAndHashHelpers.WriteLogEntry(E_Level.Warning, String.Format(StringTable.GetString(1110151751), Exc.Message))
         End Try
     End Sub
     Private Sub OnExportClick(sender As Object, e As EventArgs)
@@ -337,7 +337,7 @@ Partial Friend NotInheritable Class MainForm
                     Return
                 End If
                 progressLabel.Text = String.Format(StringTable.GetString(1110151543), count)
-                FileAndHashHelpers.WriteLogEntry(E_Level.um, String.Format(StringTable.GetString(1110151622), zipPath, count))
+                FileAndHashHelpers.WriteLogEntry(E_Level.Info, String.Format(StringTable.GetString(1110151622), zipPath, count))
                 Dim nl As String = Environment.NewLine
                 MessageBox.Show(Me, String.Format(StringTable.GetString(1110151614), nl, zipPath, nl, nl) & String.Format(StringTable.GetString(1110151254), nl) &
                            String.Format(StringTable.GetString(1110151267), nl, nl) & StringTable.GetString(1110151171),
@@ -346,7 +346,7 @@ Partial Friend NotInheritable Class MainForm
             End Using
         Catch Exc As Exception
             progressLabel.Text = StringTable.GetString(1110151317)
-            FileAndHashHelpers.WriteLogEntry(E_Level.wn, String.Format(StringTable.GetString(1110175580), Exc.Message))
+            FileAndHashHelpers.WriteLogEntry(E_Level.Warning, String.Format(StringTable.GetString(1110175580), Exc.Message))
         End Try
     End Sub
     ''' <summary>
@@ -380,7 +380,7 @@ Partial Friend NotInheritable Class MainForm
                             End Using
                             count += 1
                         Catch Exc As Exception
-                            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.GetString(1110175519), configFile, Exc.Message))
+                            FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format(StringTable.GetString(1110175519), configFile, Exc.Message))
                         End Try
                     Next
                 End If
@@ -398,7 +398,7 @@ Partial Friend NotInheritable Class MainForm
                                 End Using
                             End Using
                         Catch Exc As Exception
-                            FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.GetString(1110175721), dataFile, Exc.Message))
+                            FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format(StringTable.GetString(1110175721), dataFile, Exc.Message))
                         End Try
                     Next
                 End If
@@ -410,7 +410,7 @@ Partial Friend NotInheritable Class MainForm
                         End Using
                     End Using
                 Catch Exc As Exception
-                    FileAndHashHelpers.WriteLogEntry(E_Level.er, String.Format(StringTable.GetString(1110175332), Exc.Message))
+                    FileAndHashHelpers.WriteLogEntry(E_Level.Error, String.Format(StringTable.GetString(1110175332), Exc.Message))
                 End Try
                 ' The readme is outside any Try, so a failure here reaches the caller's handler.
                 Using readmeStream As IO.Stream = archive.CreateEntry(StringTable.GetString(1110175425), IO.Compression.CompressionLevel.Optimal).Open()

@@ -36,7 +36,7 @@ Partial Public Class C_Host
                 End If
                 _lastChangeUtc = now
             End SyncLock
-            Logger.Log(E_Level.cp, String.Format(StringTable.GetString(-1473277954), e.ChangeType, IO.Path.GetFileName(e.Name)))
+            Logger.Log(E_Level.Info, String.Format(StringTable.GetString(-1473277954), e.ChangeType, IO.Path.GetFileName(e.Name)))
             ' The two tasks below run independently, with no ordering between them. Each catches
             ' and logs its own exceptions, since nothing awaits them.
             Threading.Tasks.Task.Run(
@@ -44,7 +44,7 @@ Partial Public Class C_Host
                     Try
                         SyncModuleStates()
                     Catch ex As Exception
-                        Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473308310), ex.Message))
+                        Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473308310), ex.Message))
                     End Try
                 End Sub)
             Threading.Tasks.Task.Run(
@@ -52,11 +52,11 @@ Partial Public Class C_Host
                     Try
                         LaunchEnabledModules()
                     Catch ex As Exception
-                        Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473308385), ex.Message))
+                        Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473308385), ex.Message))
                     End Try
                 End Sub)
         Catch ex As Exception
-            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473278093), ex.Message))
+            Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473278093), ex.Message))
         End Try
     End Sub
 
@@ -67,7 +67,7 @@ Partial Public Class C_Host
                 If IO.File.Exists(fullPath) Then
                     Try
                         IO.File.Delete(fullPath)
-                        Logger.Log(E_Level.cp, String.Format(StringTable.GetString(-1473278160), fileName))
+                        Logger.Log(E_Level.Info, String.Format(StringTable.GetString(-1473278160), fileName))
                     Catch
                     End Try
                 End If
@@ -95,7 +95,7 @@ Partial Public Class C_Host
                     Dim moduleDir = IO.Path.Combine(Logger.GetModulesRoot(), moduleId)
                     If IO.Directory.Exists(moduleDir) Then
                         IO.Directory.Delete(moduleDir, True)
-                        Logger.Log(E_Level.cp, String.Format(StringTable.GetString(-1473269532), moduleDir))
+                        Logger.Log(E_Level.Info, String.Format(StringTable.GetString(-1473269532), moduleDir))
                     End If
                     ' The flag is cleared only after the folder is gone or was never there. If the
                     ' delete fails, the flag stays set and the entry is tried again on a later
@@ -103,11 +103,11 @@ Partial Public Class C_Host
                     settings.PendingUninstall = False
                     M_Settings.s_write(moduleId, settings)
                 Catch ex As Exception
-                    Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473269691), moduleId, ex.Message))
+                    Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473269691), moduleId, ex.Message))
                 End Try
             Next
         Catch ex As Exception
-            Logger.Log(E_Level.es, String.Format(StringTable.GetString(-1473269641), ex.Message))
+            Logger.Log(E_Level.Error, String.Format(StringTable.GetString(-1473269641), ex.Message))
         End Try
     End Sub
 
@@ -121,14 +121,14 @@ Partial Public Class C_Host
             ' This is called before the loop, so it runs even if every install below fails.
             M_FirstRun.s_armConsent()
 
-            Logger.Log(E_Level.cp, String.Format(StringTable.GetString(-1473269724), pending.Count))
+            Logger.Log(E_Level.Info, String.Format(StringTable.GetString(-1473269724), pending.Count))
             For Each moduleId In pending
                 If Logger.IsEmpty(moduleId) Then
                     Continue For
                 End If
                 Dim result = M_FirstRun.f_installBundled(moduleId, _pack)
                 If result IsNot Nothing AndAlso result.Success Then
-                    Logger.Log(E_Level.cp, String.Format(StringTable.GetString(-1473269439), moduleId, result.Version))
+                    Logger.Log(E_Level.Info, String.Format(StringTable.GetString(-1473269439), moduleId, result.Version))
                     ' These are copied into locals so the background task captures this
                     ' iteration's values.
                     Dim appName = moduleId
@@ -146,11 +146,11 @@ Partial Public Class C_Host
                         End Sub)
                 Else
                     Dim reason = If(result IsNot Nothing, result.Reason, StringTable.GetString(-1473269497))
-                    Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473269481), moduleId, reason))
+                    Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473269481), moduleId, reason))
                 End If
             Next
         Catch ex As Exception
-            Logger.Log(E_Level.es, String.Format(StringTable.GetString(-1473269184), ex.Message))
+            Logger.Log(E_Level.Error, String.Format(StringTable.GetString(-1473269184), ex.Message))
         End Try
     End Sub
 
@@ -162,7 +162,7 @@ Partial Public Class C_Host
 
             ' When offline, this returns before asking, so nothing is applied or cleared.
             If Not C_NetStatus.f_isOnlineNow(700) Then
-                Logger.Log(E_Level.cp, StringTable.GetString(-1473269140))
+                Logger.Log(E_Level.Info, StringTable.GetString(-1473269140))
                 Return
             End If
 
@@ -182,7 +182,7 @@ Partial Public Class C_Host
                     accepted = askUser()
                 End If
             Catch ex As Exception
-                Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268743), ex.Message))
+                Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473268743), ex.Message))
                 ' If the dialog fails, consent is neither applied nor cleared.
                 Return
             End Try
@@ -191,9 +191,9 @@ Partial Public Class C_Host
             ' clearing always follows.
             ApplyConsentToAll(accepted)
             M_FirstRun.s_clearConsent()
-            Logger.Log(E_Level.cp, String.Format(StringTable.GetString(-1473268914), If(accepted, StringTable.GetString(-1473268970), StringTable.GetString(-1473268877))))
+            Logger.Log(E_Level.Info, String.Format(StringTable.GetString(-1473268914), If(accepted, StringTable.GetString(-1473268970), StringTable.GetString(-1473268877))))
         Catch ex As Exception
-            Logger.Log(E_Level.es, String.Format(StringTable.GetString(-1473268951), ex.Message))
+            Logger.Log(E_Level.Error, String.Format(StringTable.GetString(-1473268951), ex.Message))
         End Try
     End Sub
 
@@ -218,7 +218,7 @@ Partial Public Class C_Host
             ' This id is set even when the modules folder is missing or unreadable.
             SetAutoUpdateFor(StringTable.GetString(-1473268515), accepted)
         Catch ex As Exception
-            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268490), ex.Message))
+            Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473268490), ex.Message))
         End Try
     End Sub
 
@@ -235,7 +235,7 @@ Partial Public Class C_Host
             settings.AutoUpdate = enabled
             M_Settings.s_write(moduleId, settings)
         Catch ex As Exception
-            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268579), moduleId, ex.Message))
+            Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473268579), moduleId, ex.Message))
         End Try
     End Sub
 
@@ -247,9 +247,9 @@ Partial Public Class C_Host
             If _assemblyResolverHooked Then Exit Sub
             AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf ResolveAssemblyFromDisk
             _assemblyResolverHooked = True
-            Logger.Log(E_Level.cp, StringTable.GetString(-1473268668))
+            Logger.Log(E_Level.Info, StringTable.GetString(-1473268668))
         Catch ex As Exception
-            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268619), ex.Message))
+            Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473268619), ex.Message))
         End Try
     End Sub
 
@@ -343,7 +343,7 @@ Partial Public Class C_Host
 
             Return Nothing
         Catch ex As Exception
-            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268683), assemblyName, ex.Message))
+            Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473268683), assemblyName, ex.Message))
             Return Nothing
         End Try
     End Function
@@ -401,7 +401,7 @@ Partial Public Class C_Host
                 entries.Add(Tuple.Create(filePath, fileVersion))
             Next
         Catch ex As Exception
-            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268262), ex.Message))
+            Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473268262), ex.Message))
         End Try
         Return index
     End Function
@@ -492,7 +492,7 @@ Partial Public Class C_Host
                 Next
             End If
         Catch ex As Exception
-            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268305), args?.Name, ex.Message))
+            Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473268305), args?.Name, ex.Message))
         End Try
         ' Returning Nothing lets the runtime report its normal load failure. Exceptions above also
         ' end here.
@@ -501,23 +501,23 @@ Partial Public Class C_Host
 
     Private Sub RunStartupChecks()
         Try
-            Logger.Log(E_Level.cp, StringTable.GetString(-1473268400))
+            Logger.Log(E_Level.Info, StringTable.GetString(-1473268400))
             Try
                 DeleteObsoleteFiles()
             Catch ex As Exception
-                Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268479), ex.Message))
+                Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473268479), ex.Message))
             End Try
 
             Try
                 C_Install.s_sweepPending()
             Catch ex As Exception
-                Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473268437), ex.Message))
+                Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473268437), ex.Message))
             End Try
 
             Try
                 CheckForPluginUpdate()
             Catch ex As Exception
-                Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473280437), ex.Message))
+                Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473280437), ex.Message))
             End Try
 
 
@@ -537,12 +537,12 @@ Partial Public Class C_Host
 
             Dim guardResult = _guard.f_evaluate(_vaultRecord, serverMoment)
             If Not guardResult.Clean Then
-                Logger.Log(E_Level.cs, String.Format(StringTable.GetString(-1473268012), guardResult.Issues.Count))
+                Logger.Log(E_Level.Debug, String.Format(StringTable.GetString(-1473268012), guardResult.Issues.Count))
             End If
 
             ' A refresh is forced when there is no relay response or it has expired.
             If _relayResponse Is Nothing OrElse IsRelayExpired() Then
-                Logger.Log(E_Level.cp, StringTable.GetString(-1473267971))
+                Logger.Log(E_Level.Info, StringTable.GetString(-1473267971))
                 RefreshAccess(True)
             Else
                 RefreshAccess(False)
@@ -552,14 +552,14 @@ Partial Public Class C_Host
             If isActive Then
                 StartSession()
             Else
-                Logger.Log(E_Level.cp, StringTable.GetString(-1473268194))
+                Logger.Log(E_Level.Info, StringTable.GetString(-1473268194))
             End If
 
             ' The timer and watchers start whether or not the session is active.
             StartPeriodicCheck()
 
             StartWatchers()
-            Logger.Log(E_Level.cp, StringTable.GetString(-1473267805))
+            Logger.Log(E_Level.Info, StringTable.GetString(-1473267805))
 
             ' The consent prompt, catalog refresh and module updates run only for an active
             ' session, and in that order, off the calling thread.
@@ -571,13 +571,13 @@ Partial Public Class C_Host
                             RefreshModuleCatalog()
                             UpdateModules(Nothing)
                         Catch ex As Exception
-                            Logger.Log(E_Level.es, String.Format(StringTable.GetString(-1473307966), ex.Message))
+                            Logger.Log(E_Level.Error, String.Format(StringTable.GetString(-1473307966), ex.Message))
                         End Try
                     End Sub)
             End If
 
         Catch ex As Exception
-            Logger.Log(E_Level.es, String.Format(StringTable.GetString(-1473267868), ex.Message))
+            Logger.Log(E_Level.Error, String.Format(StringTable.GetString(-1473267868), ex.Message))
         End Try
     End Sub
 
@@ -593,7 +593,7 @@ Partial Public Class C_Host
                 60000,
                 60000)
         Catch ex As Exception
-            Logger.Log(E_Level.ir, String.Format(StringTable.GetString(-1473267846), ex.Message))
+            Logger.Log(E_Level.Warning, String.Format(StringTable.GetString(-1473267846), ex.Message))
         End Try
     End Sub
 
