@@ -54,14 +54,14 @@ Partial Friend Module ShellDialogHelper
             ' request below depends on.
             openfiledialognet.SetOptions(options)
 
-            If Not SettingsHelpers.yu(dialogTitle) Then
+            If Not SettingsHelpers.IsBlank(dialogTitle) Then
                 openfiledialognet.SetTitle(dialogTitle)
             End If
 
             'Set initial directory if provided.
             ' Only call SetFolder for paths that exist so a stale or deleted path
             ' falls back to the dialog default.
-            If Not SettingsHelpers.yu(initialDirectory) AndAlso
+            If Not SettingsHelpers.IsBlank(initialDirectory) AndAlso
                QuaneRia.oGF.f_Directory_exists(initialDirectory) Then
                 Dim dialogPlace As IShellItemNode = Nothing
                 Try
@@ -75,7 +75,7 @@ Partial Friend Module ShellDialogHelper
                         Runtime.InteropServices.Marshal.ReleaseComObject(dialogPlace)
                     End If
                 Catch ex2 As Exception
-                    SettingsHelpers.mz(E_Level.Info, String.Format(StringResolver.Resolve(-2098233544), ex2.Message))
+                    SettingsHelpers.Report(E_Level.Info, String.Format(StringResolver.Resolve(-2098233544), ex2.Message))
                 End Try
             End If
 
@@ -106,7 +106,7 @@ Partial Friend Module ShellDialogHelper
                 'Get path of item and add to list (SIGDN_FILESYSPATH)
                 Dim path As String = String.Empty
                 fileShellItem.GetDisplayName(&H80058000UI, path)
-                If Not SettingsHelpers.yu(path) Then
+                If Not SettingsHelpers.IsBlank(path) Then
                     filePaths.Add(path)
                 End If
                 ' Each item is released inside the loop, so the items are not held until the list
@@ -117,7 +117,7 @@ Partial Friend Module ShellDialogHelper
             Runtime.InteropServices.Marshal.ReleaseComObject(selectionResult)
 
         Catch ex As Exception
-            SettingsHelpers.mz(E_Level.Error, String.Format(StringResolver.Resolve(-2098233346), ex.Message))
+            SettingsHelpers.Report(E_Level.Error, String.Format(StringResolver.Resolve(-2098233346), ex.Message))
         Finally
             If Not openfiledialognet Is Nothing Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(openfiledialognet)

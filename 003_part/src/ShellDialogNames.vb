@@ -11,11 +11,11 @@ Friend Module StringResolver
 End Module
 
 Friend Module SettingsHelpers
-    Friend Function yu(value As String) As Boolean
+    Friend Function IsBlank(value As String) As Boolean
         Return FileAndHashHelpers.IsBlank(value)
     End Function
 
-    Friend Sub mz(level As SolnoFen.Global.E_Level, message As String)
+    Friend Sub Report(level As SolnoFen.Global.E_Level, message As String)
         FileAndHashHelpers.WriteLogEntry(level, message)
     End Sub
 End Module
