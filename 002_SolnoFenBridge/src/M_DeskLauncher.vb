@@ -58,12 +58,12 @@ Public Module M_DeskLauncher
             End Try
 
             Try
-                AppSettings2.ux()
+                AppSettings2.SubscribeGlobal()
             Catch
             End Try
 
             Try
-                AppSettings2.uv()
+                AppSettings2.ApplySavedCulture()
             Catch
             End Try
 

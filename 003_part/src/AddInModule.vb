@@ -65,8 +65,8 @@ Partial Friend NotInheritable Class AddInModule
             SettingsStore.ClearCacheDirectory()
 
             'Bind Events
-            Try : AppSettings2.ux() : Catch : End Try
-            Try : AppSettings2.uv() : Catch : End Try
+            Try : AppSettings2.SubscribeGlobal() : Catch : End Try
+            Try : AppSettings2.ApplySavedCulture() : Catch : End Try
             Try
                 If oApp IsNot Nothing Then
                     ' Assigning the WithEvents field attaches UI_ResetRibbonInterface through its
@@ -108,7 +108,7 @@ Partial Friend NotInheritable Class AddInModule
 
     Friend Sub Retire() Implements SolnoFen.Global.I_Module.Retire
         Try
-            Try : AppSettings2.uw() : Catch : End Try
+            Try : AppSettings2.UnsubscribeGlobal() : Catch : End Try
             For Each sRibbon As String In bm_Ribbons
                 Remove_BridgeWorkshopButton(sRibbon)
             Next

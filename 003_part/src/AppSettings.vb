@@ -33,17 +33,13 @@ Friend Module AppSettings2
         ApplySavedCulture()
     End Sub
 
-    ' Start-up: follow the language changes made in other modules, then apply the saved one.
-    Friend Sub ux()
+    ' Start-up: follow the language changes made in other modules.
+    Friend Sub SubscribeGlobal()
         m_Language.s_subscribeGlobal()
     End Sub
 
-    Friend Sub uv()
-        ApplySavedCulture()
-    End Sub
-
     ' Shut-down.
-    Friend Sub uw()
+    Friend Sub UnsubscribeGlobal()
         m_Language.s_unsubscribeGlobal()
     End Sub
 
