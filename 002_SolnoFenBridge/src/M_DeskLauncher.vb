@@ -43,10 +43,10 @@ Public Module M_DeskLauncher
                 Return
             End If
 
-            ' This one instance is shared by the welcome dialog and the control center. os()
+            ' This one instance is shared by the welcome dialog and the control center. Start()
             ' runs before either of them sees it.
-            Dim appSettings As New ServiceBroker()
-            appSettings.os()
+            Dim broker As New ServiceBroker()
+            broker.Start()
 
             ' The log hook and both startup steps are best-effort. A failure in any of them
             ' does not stop the launch.
@@ -67,16 +67,16 @@ Public Module M_DeskLauncher
             Catch
             End Try
 
-            ' The welcome dialog needs both a first run and ot() True. The Yes/No answer is
+            ' The welcome dialog needs both a first run and IsWelcomeDue() True. The Yes/No answer is
             ' passed to the dialog as wantDocs.
-            If firstRun AndAlso appSettings.ot() Then
+            If firstRun AndAlso broker.IsWelcomeDue() Then
                 Dim wantDocs As Boolean =
                     MessageBox.Show(
                         StringResolver.Resolve(-2098237290) & Environment.NewLine & Environment.NewLine & StringResolver.Resolve(-2098237090),
                         StringResolver.Resolve(-2098237022),
                         MessageBoxButtons.YesNo,
                         MessageBoxIcon.Question) = DialogResult.Yes
-                Using welcome As New Bd_WelcomeDialog(appSettings, wantDocs)
+                Using welcome As New Bd_WelcomeDialog(broker, wantDocs)
                     welcome.ShowDialog()
                 End Using
             End If
@@ -90,7 +90,7 @@ Public Module M_DeskLauncher
             ' Application.Run blocks until the control center closes. The Finally runs even if
             ' the message loop throws, and that exception then reaches the outer Catch.
             Try
-                Application.Run(New MainForm(appSettings))
+                Application.Run(New MainForm(broker))
             Finally
                 ' Deregistration comes before the server notice. Each has its own Try so that
                 ' one failing does not skip the other.
@@ -139,9 +139,9 @@ Public Module M_DeskLauncher
             ' Deregistration runs even if zh() throws. That exception is then logged at Error
             ' by the outer Catch.
             Try
-                Dim appSettings As New ServiceBroker()
+                Dim broker As New ServiceBroker()
 
-                Dim isValid As Boolean = appSettings.zh()
+                Dim isValid As Boolean = broker.zh()
                 FileAndHashHelpers.WriteLogEntry(
                     E_Level.Info,
                     String.Format(StringResolver.Resolve(-2098236741),

@@ -62,7 +62,7 @@ Partial Friend NotInheritable Class ServiceBroker
     ''' centre and the catalogue read, what the desktop serves without the CAD program: the catalogue and its install, trial
     ''' start, sign-in, the modules' access, its refresh and the refresh subscription. A change in the settings refreshes too.
     ''' </summary>
-    Friend Sub os()
+    Friend Sub Start()
         _pack = New SolnoFen.Engine.C_Pack()
         _device = New SolnoFen.Engine.C_Device()
         _courier = New SolnoFen.Engine.C_Courier(_pack)
@@ -143,7 +143,7 @@ Partial Friend NotInheritable Class ServiceBroker
     End Sub
 
     ''' <summary>True while this seat holds no trusted relay response, so the first-run welcome is due.</summary>
-    Friend Function ot() As Boolean
+    Friend Function IsWelcomeDue() As Boolean
         Return _relayResponse Is Nothing
     End Function
 
@@ -152,7 +152,7 @@ Partial Friend NotInheritable Class ServiceBroker
     ''' sync, else the last trusted one; valid when that answer grants a module (active or trial).
     ''' </summary>
     Friend Function zh() As Boolean
-        os()
+        Start()
         If FileAndHashHelpers.IsBlank(_device.f_id()) Then Return False
         If SolnoFen.Engine.C_Passport.f_exists() AndAlso _passport.f_load(_relayResponse?.RevokedCerts).Ok Then Return True
         Return SolnoFen.Engine.C_Courier.f_grants(If(_courier.f_sync(_device, _store), _relayResponse))

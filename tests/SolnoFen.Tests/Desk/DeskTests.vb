@@ -68,7 +68,7 @@ Public Class DeskTests
             Environment.SetEnvironmentVariable(C_Pack.Trust_Setting, fixture.Relay.PublicKey)
             M_Settings.s_write("ModA", New C_Settings())
             Dim broker As New ServiceBroker()
-            broker.os()
+            broker.Start()
             ' Resolved and cast as the catalogue window and the control centre do.
             Dim catalog As List(Of C_CatalogItem) = TryCast(broker.Resolve("bridge_ia_dispo_git"), Func(Of List(Of C_CatalogItem)))()
             Assert.Equal({"ModA", "ModB"}, catalog.Select(Function(i) i.ModuleId).OrderBy(Function(id) id))
@@ -110,7 +110,7 @@ Public Class DeskTests
         BridgeUi.s_run(Sub()
                            Directory.CreateDirectory(Path.Combine(LorlatoLib.f_modulesRoot(), "ModA", "Framework", "v1.2.0_20250101"))
                            Dim broker As New ServiceBroker()
-                           broker.os()
+                           broker.Start()
                            Dim frm As MainForm = BridgeUi.f_open(broker)
                            Assert.Equal({CObj(E_Access.Locked), Global.StringTable.Lookup(1110176762)}, {CObj(BridgeUi.f_row(frm, "ModA").State), frm.retryLabel.Text})
                        End Sub)
