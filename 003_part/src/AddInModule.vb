@@ -47,13 +47,13 @@ Partial Friend NotInheritable Class AddInModule
         End Get
     End Property
 
-    Friend Sub Attach(p0 As SolnoFen.Global.I_Broker) Implements SolnoFen.Global.I_Module.Attach
+    Friend Sub Attach(broker As SolnoFen.Global.I_Broker) Implements SolnoFen.Global.I_Module.Attach
         Try
             ' Store Broker
-            m_Broker = p0
+            m_Broker = broker
 
             'Store Inventor Application
-            oApp = TryCast(p0?.Resolve("INVENTOR_APP"), Inventor.Application)
+            oApp = TryCast(broker?.Resolve("INVENTOR_APP"), Inventor.Application)
             ' The global is set only on a successful resolve, so an earlier value is kept when the
             ' broker has no application.
             If oApp IsNot Nothing Then
@@ -81,13 +81,13 @@ Partial Friend NotInheritable Class AddInModule
         End Try
     End Sub
 
-    Friend Sub Launch(p0 As SolnoFen.Global.C_Access) Implements SolnoFen.Global.I_Module.Launch
+    Friend Sub Launch(access As SolnoFen.Global.C_Access) Implements SolnoFen.Global.I_Module.Launch
         Try
             ' Access is stored before the tab is resolved, and ApplyAccess then stores the same
             ' value again.
-            m_Access = p0
+            m_Access = access
             bm_Tab_resolve()
-            ApplyAccess(p0)
+            ApplyAccess(access)
             Try
                 ' The published command opens the window through the same path as the ribbon
                 ' button.
@@ -102,8 +102,8 @@ Partial Friend NotInheritable Class AddInModule
         End Try
     End Sub
 
-    Friend Sub ApplyAccess(p0 As SolnoFen.Global.C_Access) Implements SolnoFen.Global.I_Module.ApplyAccess
-        m_Access = p0
+    Friend Sub ApplyAccess(access As SolnoFen.Global.C_Access) Implements SolnoFen.Global.I_Module.ApplyAccess
+        m_Access = access
     End Sub
 
     Friend Sub Retire() Implements SolnoFen.Global.I_Module.Retire
@@ -271,7 +271,7 @@ Partial Friend NotInheritable Class AddInModule
         End Try
     End Sub
 
-    Private Sub bm_Button_BridgeWorkshop_Click(p0 As Inventor.NameValueMap) Handles bm_Button.OnExecute
+    Private Sub bm_Button_BridgeWorkshop_Click(context As Inventor.NameValueMap) Handles bm_Button.OnExecute
         Try
             ' DoEvents lets queued UI messages run before the window opens. Its failure does not
             ' block opening.
@@ -370,7 +370,7 @@ Partial Friend NotInheritable Class AddInModule
         End Try
     End Sub
 
-    Private Sub UI_ResetRibbonInterface(p0 As Inventor.NameValueMap) Handles oUIEvents.OnResetRibbonInterface
+    Private Sub UI_ResetRibbonInterface(context As Inventor.NameValueMap) Handles oUIEvents.OnResetRibbonInterface
         Try
             FileAndHashHelpers.WriteLogEntry(SolnoFen.Global.E_Level.Information, "ui_ResetRibbonInterface start")
 
