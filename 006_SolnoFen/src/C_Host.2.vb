@@ -408,13 +408,13 @@ Partial Public Class C_Host
     Private Sub NudgeBridge(ByVal krn As String)
         Try
             If _bridgeNudged OrElse Me.ServiceBroker Is Nothing Then Return
-            Dim omg As Action = TryCast(Me.ServiceBroker.Resolve("Action:OpenBridge"), Action)
-            If omg Is Nothing Then Return
+            Dim openBridge As Action = TryCast(Me.ServiceBroker.Resolve("Action:OpenBridge"), Action)
+            If openBridge Is Nothing Then Return
             ' Set before Invoke, so a throwing OpenBridge action still counts as the one nudge. If
             ' the action cannot be resolved, the flag stays False and a later call may retry.
             _bridgeNudged = True
             Logger.Write(E_Level.Debug, $"C_Host: nudging Bridge ({krn})")
-            omg.Invoke()
+            openBridge.Invoke()
         Catch nex As Exception
             Logger.Write(E_Level.Error, $"C_Host.s_triggerNudge: {nex.Message}")
         End Try

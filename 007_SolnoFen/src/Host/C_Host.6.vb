@@ -137,7 +137,7 @@ Namespace Host
 
         ''' <summary>Timer tick: a host that was not the session owner takes over once it can.</summary>
         Private Sub StopPollTimer()
-            If Not _activationState2.ck() Then Return
+            If Not _activationState2.TryActivate() Then Return
             SyncLock _timerLock
                 _idleTimer?.Dispose()
             End SyncLock

@@ -548,7 +548,7 @@ Partial Public Class C_Host
                 RefreshAccess(False)
             End If
 
-            Dim isActive = _activationState2.ck()
+            Dim isActive = _activationState2.TryActivate()
             If isActive Then
                 StartSession()
             Else

@@ -149,7 +149,7 @@ Namespace Host
 
         Private _lock As IO.FileStream
 
-        Friend Function ck() As Boolean
+        Friend Function TryActivate() As Boolean
             If _lock Is Nothing Then
                 Try
                     LorlatoLib.f_folder(LorlatoLib.f_statePath())

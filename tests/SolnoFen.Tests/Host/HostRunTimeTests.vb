@@ -131,7 +131,7 @@ Public Class HostRunTimeTests
         HostTests.mInstall("Alpha")
         Dim free As Func(Of Boolean) = Function()
                                            Using probe As New ActivationState()
-                                               Return probe.ck()
+                                               Return probe.TryActivate()
                                            End Using
                                        End Function
         ' A boot is done once its periodic check is set; the follower's 60-second check then comes at once.
