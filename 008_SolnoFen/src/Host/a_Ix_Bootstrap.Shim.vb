@@ -345,7 +345,7 @@ Namespace Host
                 versionRootFolder = f_resolveInventorVersionContainerFolder(hostRootFolder)
                 If Not Directory.Exists(versionRootFolder) Then Return Nothing
 
-                versionFolder = f_Returning_with_Allowing(binFolder, versionRootFolder)
+                versionFolder = f_selectVersionFolder(binFolder, versionRootFolder)
                 If String.IsNullOrEmpty(versionFolder) Then Return Nothing
 
                 versionFolder = Path.Combine(versionRootFolder, versionFolder)
@@ -409,7 +409,7 @@ Namespace Host
 
         End Function
 
-        Private Shared Function f_Returning_with_Allowing(ByVal rootFolder As String, ByVal shaFolderName As String) As String
+        Private Shared Function f_selectVersionFolder(ByVal rootFolder As String, ByVal versionRootFolder As String) As String
 
             ' Auswahl des Versionsordners: zuerst die Branch-Datei, sonst die höchste Version.
             Try
@@ -417,7 +417,7 @@ Namespace Host
                 If File.Exists(branchResolverFile) Then
                     Dim branchIndexRaw As String = File.ReadAllText(branchResolverFile).Trim()
                     If Not String.IsNullOrEmpty(branchIndexRaw) Then
-                        If Directory.Exists(Path.Combine(shaFolderName, branchIndexRaw)) Then
+                        If Directory.Exists(Path.Combine(versionRootFolder, branchIndexRaw)) Then
                             Return branchIndexRaw
                         End If
                     End If
@@ -428,16 +428,16 @@ Namespace Host
 
             Try
                 Dim x_Candidate As String
-                Dim k_x_Available_Shas As List(Of String)
-                k_x_Available_Shas = Directory.GetDirectories(shaFolderName).
+                Dim k_x_AvailableVersions As List(Of String)
+                k_x_AvailableVersions = Directory.GetDirectories(versionRootFolder).
                                     Select(Function(i) Path.GetFileName(i)).
                                     Where(Function(i) i.StartsWith("v", StringComparison.OrdinalIgnoreCase)).
-                                    Where(Function(i) Not File.Exists(Path.Combine(shaFolderName, i, "e_Reference.txt"))).
-                                    OrderByDescending(Function(i) f_rewarding_with_Allowing(i)).
+                                    Where(Function(i) Not File.Exists(Path.Combine(versionRootFolder, i, "e_Reference.txt"))).
+                                    OrderByDescending(Function(i) f_parseVersionLabel(i)).
                                     ThenByDescending(Function(i) i, StringComparer.OrdinalIgnoreCase).
                                     ToList()
-                If k_x_Available_Shas.Count > 0 Then
-                    x_Candidate = k_x_Available_Shas(0)
+                If k_x_AvailableVersions.Count > 0 Then
+                    x_Candidate = k_x_AvailableVersions(0)
                     Return x_Candidate
                 End If
             Catch
@@ -447,7 +447,7 @@ Namespace Host
 
         End Function
 
-        Private Shared Function f_rewarding_with_Allowing(ByVal versionLabel As String) As Version
+        Private Shared Function f_parseVersionLabel(ByVal versionLabel As String) As Version
             ' Versionsnummer aus dem Ordnernamen (vN_..).
             Dim parsedVersion As Version
             Dim versionText As String
