@@ -94,9 +94,9 @@ Module M_Draw_Dims_Overall_Dimensions
         If f_X = True Then 'xy
             ' Filter mode 2 is used when fliptop is True, 3 when it is False. The vertical branch
             ' always uses mode 1.
-            Dim fyx As Integer = 2
-            If fliptop = False Then fyx = 3
-            Dim obs = oAutoDim.f_GetfilteredIntentsofSimilarIntent(lisT, obInte, fyx)
+            Dim iSide As Integer = 2
+            If fliptop = False Then iSide = 3
+            Dim obs = oAutoDim.f_GetfilteredIntentsofSimilarIntent(lisT, obInte, iSide)
             Dim obsSorted = obs.OrderBy(Function(s) s.PointOnSheet.Y)
             If fliptop = True Then
                 _GFilter_from_Keypoint = obsSorted.First
@@ -222,18 +222,18 @@ Module M_Draw_Dims_Overall_Dimensions
     Private Function _Is_DrawCurve_nearkeypont(ByVal newintent As GeometryIntent) As Boolean
         Dim obs As DrawingCurve = newintent.Geometry
         Dim pObs = newintent.PointOnSheet
-        Dim x_1x(1) As Double
-        Dim u(-1) As Double
-        Dim beu(-1) As Double
-        Dim mao(-1) As Double
-        Dim uyj(-1) As SolutionNatureEnum
+        Dim oPoints(1) As Double
+        Dim oGuessParams(-1) As Double
+        Dim oMaxDeviations(-1) As Double
+        Dim oParams(-1) As Double
+        Dim oSolTypes(-1) As SolutionNatureEnum
 
-        x_1x(0) = pObs.X
-        x_1x(1) = pObs.Y
+        oPoints(0) = pObs.X
+        oPoints(1) = pObs.Y
 
         Try
             ' A throw here means the point does not lie on the curve, so the intent is rejected.
-            obs.Evaluator2D.GetParamAtPoint(x_1x, u, beu, mao, uyj)
+            obs.Evaluator2D.GetParamAtPoint(oPoints, oGuessParams, oMaxDeviations, oParams, oSolTypes)
         Catch
             Return False
         End Try
