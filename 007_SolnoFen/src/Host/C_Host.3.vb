@@ -70,7 +70,7 @@ Partial Public Class C_Host
                 Dim state = C_Connectivity.f_read()
                 Dim daysOffline = state?.DaysSinceOnline
                 If daysOffline.HasValue Then
-                    If daysOffline.Value >= 3 Then
+                    If daysOffline.Value >= ProductInfo.D_OfflineNudge Then
                         Static connectivityWarned As Boolean = False
                         If Not connectivityWarned Then
                             connectivityWarned = True
