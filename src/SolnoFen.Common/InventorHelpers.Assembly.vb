@@ -46,14 +46,14 @@ Partial Friend Class InventorHelpers
         For i As Integer = 1 To oAllOccs.Count
             oOcc = oAllOccs.Item(i)
             If Not (oOcc.Suppressed And i < oAllOccs.Count) Then
-                ' oIsACCMember holds the Suppressed value here, so the helper is called again with
-                ' False after the check only when it was called with True before it.
+                ' oIsACCMember holds the Suppressed value here, so a suppressed occurrence is
+                ' unsuppressed for the check and suppressed again after it.
                 If oOcc.Suppressed Then
                     oIsACCMember = oOcc.Suppressed
-                    f_Assembly_oCC_Supression_alsoifProxy(oOcc, True)
+                    f_Assembly_oCC_Supression_alsoifProxy(oOcc, False)
                 End If
                 Dim oRes As Boolean = f_Assembly_OCCS_IS_ContentCenterMember(oOcc)
-                If oIsACCMember Then f_Assembly_oCC_Supression_alsoifProxy(oOcc, False)
+                If oIsACCMember Then f_Assembly_oCC_Supression_alsoifProxy(oOcc, True)
                 Return oRes
             End If
         Next

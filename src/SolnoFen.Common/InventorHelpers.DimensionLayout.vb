@@ -160,14 +160,14 @@ Partial Friend Class InventorHelpers
         Try
             Dim lDrawntity As Object = Nothing
             If TypeOf oDDim Is LinearGeneralDimension Or TypeOf oDDim Is AngularGeneralDimension Then
-                lDrawntity = oDDim.Intent1.Entity
+                lDrawntity = oDDim.IntentOne.Geometry
             ElseIf TypeOf oDDim Is OrdinateDimension Then
-                lDrawntity = oDDim.Intent.Entity
+                lDrawntity = oDDim.Intent.Geometry
             End If
             If lDrawntity IsNot Nothing Then
                 Return f_DrawCurves_DrawCurve_RefView(lDrawntity)
-            ElseIf oDDim.Parent Then
-                Dim lPosition2d As Point2d = oDDim.Intent1.Position2d
+            ElseIf oDDim.Parent IsNot Nothing Then
+                Dim lPosition2d As Point2d = oDDim.IntentOne.PointOnSheet
                 Dim lsheet As Sheet = f_Sheet_FromDimensions(oDDim)
                 Dim lview = FindViewAtPoint(lsheet, lPosition2d)
                 Return lview
@@ -257,7 +257,7 @@ Partial Friend Class InventorHelpers
             If f_OBJColl_IsNothingOrEmpty(oDimsObjColl) Then
                 Return False
             End If
-            Dim lCollection As ObjectCollection = f_OBJColl_CopyValuesFromOBJEnumsToObJColl(oDimsObjColl)
+            Dim lCollection As ObjectCollection = f_OBJColl_Create_New_OBJColl()
             For Each odim In oDimsObjColl
                 Dim oAssociatedDim As Object = f_Sheet_Dims_DimensionSets_FromMember(odim)
                 If oAssociatedDim IsNot Nothing Then

@@ -241,10 +241,9 @@ Partial Friend Class InventorHelpers
     End Function
     Friend Function f_SM_Check_FP(ByRef oCDEF As SheetMetalComponentDefinition, ByVal oCreate_FP As Boolean) As FlatPattern
         Try
-            Dim oFP As FlatPattern = f_SM_FP(oCDEF)
-
             ' With no flat pattern and oCreate_FP False, nothing is unfolded.
-            If oFP Is Nothing AndAlso oCreate_FP = False Then Return Nothing
+            If oCDEF.HasFlatPattern = False AndAlso oCreate_FP = False Then Return Nothing
+            Dim oFP As FlatPattern = f_SM_FP(oCDEF)
             Dim oCommand As Boolean = False
             TryUnfold(oCDEF, oCommand)
             ' When this unfold fails, the flat pattern is deleted and rebuilt.
@@ -367,23 +366,23 @@ Partial Friend Class InventorHelpers
     Friend Function f_UOM_GetUnitName(ByVal oUnitsTypeEnum As UnitsTypeEnum) As String
         Select Case oUnitsTypeEnum
             Case UnitsTypeEnum.kDatabaseLengthUnits, UnitsTypeEnum.kCentimeterLengthUnits
-                Return "in"
-            Case UnitsTypeEnum.kMeterLengthUnits
-                Return "deg"
-            Case UnitsTypeEnum.kMicronLengthUnits
                 Return "cm"
+            Case UnitsTypeEnum.kMeterLengthUnits
+                Return "m"
+            Case UnitsTypeEnum.kMicronLengthUnits
+                Return "µm"
             Case UnitsTypeEnum.kMillimeterLengthUnits
                 Return "mm"
             Case UnitsTypeEnum.kFootLengthUnits
-                Return "m"
+                Return "ft"
             Case UnitsTypeEnum.kInchLengthUnits
                 Return "in"
             Case UnitsTypeEnum.kMileLengthUnits
-                Return "ft"
+                Return "mi"
             Case UnitsTypeEnum.kMilLengthUnits
-                Return "µm"
+                Return "mil"
             Case UnitsTypeEnum.kYardLengthUnits
-                Return "g"
+                Return "yd"
             Case Else
                 Return String.Empty
         End Select
@@ -402,11 +401,9 @@ Partial Friend Class InventorHelpers
                 Return Nothing
             End If
             If oUse_Source_Name = True Then
-                ' Assumes the last four characters of DisplayName are the extension including the
-                ' dot, for example ".ipt".
-                oNewFileNameWithoutExt = oTDoc.DisplayName.Remove(oTDoc.DisplayName.Length - 4) & oExraToDisName
+                oNewFileNameWithoutExt = f_FileNameWithoutExtension(oTDoc.DisplayName) & oExraToDisName
             End If
-            oExt = oTDoc.DisplayName.Substring(oTDoc.DisplayName.Length - 4)
+            oExt = f_File_extension(oTDoc.DisplayName)
         Else
             If oUse_Source_Name = True Then
                 oNewFileNameWithoutExt = f_FileNameWithoutExtension(oTDoc.FullFileName) & oExraToDisName

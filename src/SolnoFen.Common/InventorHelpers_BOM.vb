@@ -606,12 +606,11 @@ c_SkipCureentRowButtCheckChildRow:
         Dim oTActiveCDEF As ComponentDefinition = f_Document_CDEF(oActiveDoc)
 
         ' The export runs from an assembly that contains tube top-level assemblies, never from one
-        ' of them directly.
-        If f_TubesPipes_IsTopLevelAss(oActiveDoc) Then
+        ' of them directly, nor from a part.
+        If Not f_Is_Doc_an_Assembly(oActiveDoc) OrElse f_TubesPipes_IsTopLevelAss(oActiveDoc) Then
             Return f_BalloonTips_Simplified("Es befinden sich keine Top-Level Assemblies im Inputfile.")
         End If
 
-        ' The active document is passed as an AssemblyDocument, so it must be an assembly.
         Dim oTopLAssemblyDocs As ObjectCollection = CollectTopLevelTubeAssemblies(oActiveDoc)
         If oTopLAssemblyDocs Is Nothing Then
             Return f_BalloonTips_Simplified("Es befinden sich keine Top-Level Assemblies im Inputfile.")
@@ -623,6 +622,8 @@ c_SkipCureentRowButtCheckChildRow:
 
         For Each oAssemblyDoc As AssemblyDocument In oTopLAssemblyDocs
 
+            ' Each tube assembly is looked up from the active document, not from the last parent.
+            oTActiveCDEF = f_Document_CDEF(oActiveDoc)
             Dim oAssemblyDocOccs = f_Assembly_oCCS_Alloccurences_of_Document(oTActiveCDEF, oAssemblyDoc)
             If oAssemblyDocOccs Is Nothing Then Continue For
 
@@ -640,7 +641,7 @@ c_SkipCureentRowButtCheckChildRow:
             Else
 
                 oTAssemblyDoc = f_Assembly_OCCS_OCC_REF_Doc(oParentOcc)
-                oTAssemblyDoc = f_get_Document(oActiveDoc.FullDocumentName, True, False, False)
+                If oTAssemblyDoc IsNot Nothing Then oTAssemblyDoc = f_get_Document(oTAssemblyDoc.FullDocumentName, True, False, False)
                 oTSS = f_Document_SelectSet(oTAssemblyDoc)
 
 
@@ -713,7 +714,10 @@ c_SkipCureentRowButtCheckChildRow:
 
             ' True here collects the leaf tube documents at every depth below the sub-assembly.
             Dim oTExportDocs As ObjectCollection = CollectTubeOccurrences(oSubAssemblyDoc, True)
-            If oTExportDocs Is Nothing Then Continue For
+            If oTExportDocs Is Nothing Then
+                f_OCCS_Occ_ExitEdit(oTmpSubAssyOCC, ExitTypeEnum.kExitToParent)
+                Continue For
+            End If
 
             oOCCFolder = String.Empty
 

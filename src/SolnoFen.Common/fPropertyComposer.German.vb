@@ -168,7 +168,7 @@ Public Class fPropertyComposer
         ' cmbType is a drop-down list bound to the enum names, so its text always parses.
         ' Resetting the checkbox to unchecked also disables the custom input fields through
         ' chkAddCustom_CheckedChanged.
-        If CType([Enum].Parse(GetType(InventorHelpers.Enum_PropertySource), cmbType.Text), InventorHelpers.Enum_PropertySource) = InventorHelpers.Enum_PropertySource.Custom Then
+        If CType([Enum].Parse(GetType(InventorHelpers.Enum_PropertySource), cmbType.Text), InventorHelpers.Enum_PropertySource) = InventorHelpers.Enum_PropertySource.iProperty Then
             Me.chkAddCustom.Checked = False
             Me.chkAddCustom.Enabled = True
         Else
@@ -272,7 +272,7 @@ Public Class fPropertyComposer
 
         Dim oEnumType As InventorHelpers.Enum_PropertySource = Me.f_Form_get_PropTypeCmb()
         Select Case oEnumType
-            Case InventorHelpers.Enum_PropertySource.Custom
+            Case InventorHelpers.Enum_PropertySource.iProperty
                 If Me._oAllPropsList Is Nothing Then Me._oAllPropsList = New List(Of Object)
                 Call Me._oAllPropsList.Add(GuiFactory.f_iPropertyDescriptor_Iproperty_Create_Custom(Me.cmbTemplateDocuments.Text, Me.txtAddCustom.Text))
         End Select

@@ -844,7 +844,12 @@ Namespace Global.Inventor
         End Function
         Public Property AllLeafOccurrences As [ComponentOccurrencesEnumerator] = New ComponentOccurrencesEnumerator
         Public Function AllReferencedOccurrences(Optional a0 As Object = Nothing) As Object
-            Return Nothing
+            ' The top-level occurrences whose definition belongs to the document a0.
+            Dim found As New ComponentOccurrencesEnumerator
+            For Each occ As ComponentOccurrence In Items
+                If occ.Definition IsNot Nothing AndAlso occ.Definition.Document Is a0 Then found.Store(occ)
+            Next
+            Return found
         End Function
         Public Function ItemByName(Optional a0 As Object = Nothing) As [ComponentOccurrence]
             Return Nothing
@@ -2800,6 +2805,9 @@ Namespace Global.Inventor
         Public Property SheetMetalStyles As [SheetMetalStyles] = New SheetMetalStyles
         Public Property Thickness As [Parameter]
         Public Function Unfold() As Object
+            ' Unfolding makes the flat pattern that the part lacks.
+            If FlatPattern Is Nothing Then FlatPattern = New FlatPattern
+            HasFlatPattern = True
             Return Nothing
         End Function
         Public Function Unfold2(Optional a0 As Object = Nothing) As Object

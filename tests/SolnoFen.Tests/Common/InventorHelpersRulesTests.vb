@@ -118,6 +118,13 @@ Public Class InventorHelpersNameRulesTests
     End Sub
 
     <Fact>
+    Public Sub Each_length_unit_is_named_by_its_own_symbol()
+        Dim units = {UnitsTypeEnum.kCentimeterLengthUnits, UnitsTypeEnum.kMeterLengthUnits, UnitsTypeEnum.kMicronLengthUnits, UnitsTypeEnum.kFootLengthUnits,
+                     UnitsTypeEnum.kMileLengthUnits, UnitsTypeEnum.kMilLengthUnits, UnitsTypeEnum.kYardLengthUnits}
+        Assert.Equal({"cm", "m", "µm", "ft", "mi", "mil", "yd"}, units.Select(Function(u) helpers.f_UOM_GetUnitName(u)))
+    End Sub
+
+    <Fact>
     Public Sub The_part_number_is_read_from_set_three_the_design_tracking_properties()
         Dim doc As New Document
         doc.PropertySets.Add("Design Tracking Properties").Add("P-100", "Part Number")
@@ -190,5 +197,18 @@ Public Class InventorHelpersNoteRulesTests
         Dim note As HoleThreadNote = helpers.f_HoleAndThreadNotes_HoleThreadNote(sheet, circle)
         Assert.NotNull(note)
         Assert.Equal({note}, sheet.DrawingNotes.HoleThreadNotes.Items)
+    End Sub
+End Class
+
+''' <summary>Rules that read a part and leave it as it was.</summary>
+Public Class InventorHelpersModelRulesTests
+    Private ReadOnly helpers As New InventorHelpers
+
+    <Fact>
+    Public Sub Reading_the_faces_of_a_sheet_metal_part_makes_no_flat_pattern()
+        g_inventorApplication = New Application
+        Dim definition As New SheetMetalComponentDefinition
+        helpers.f_Faces_GetAllOrFilteredFaces(New PartDocument With {.SubType = "SM_COMPONENT_VERSION", .ComponentDefinition = definition})
+        Assert.False(definition.HasFlatPattern)
     End Sub
 End Class

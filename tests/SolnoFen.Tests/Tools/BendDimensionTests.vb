@@ -45,6 +45,18 @@ Public Class BendDimensionTests
     End Sub
 
     <Fact>
+    Public Sub ADimensionWithoutGeometryBelongsToTheViewAtItsPoint()
+        g_inventorApplication = New Application
+        Dim sheet As New Sheet
+        Dim view As DrawingView = sheet.DrawingViews.Store(New DrawingView With {.Parent = sheet, .Position = New Point2d With {.X = 5, .Y = 2}, .Width = 10, .Height = 4})
+        Dim dimension = sheet.DrawingDimensions.Store(New LinearGeneralDimension With {.Parent = sheet, .IntentOne = New GeometryIntent With {.PointOnSheet = New Point2d With {.X = 8, .Y = 3}}})
+
+        Dim byView = GuiFactory.f_Sheet_Dims_ViewsDimensionsToDrawViews(sheet)
+
+        Assert.Equal({dimension}, byView(view).Items)
+    End Sub
+
+    <Fact>
     Public Sub BendLinesOfMirroredSlopesAreNotGroupedAsOneDirection()
         Dim rising = GuiFactory.Vector2Angle(New UnitVector2d With {.X = 0.6, .Y = 0.8})
         Assert.NotEqual(rising, GuiFactory.Vector2Angle(New UnitVector2d With {.X = 0.6, .Y = -0.8}))

@@ -34,4 +34,10 @@ Public Class BomTests
         Assert.Equal({docs(0), docs(2), docs(3)}, tuples.Select(Function(t) t.Item3))
     End Sub
 
+    <Fact>
+    Public Sub TheTubeExportStartedFromAPartEndsWithoutAnError()
+        g_inventorApplication = New Application With {.ActiveDocument = New PartDocument With {.DocumentType = DocumentTypeEnum.kPartDocumentObject}}
+        Assert.Null(Record.Exception(Sub() GuiFactory.f_TubesPipes_Export_BendingMachineOutputs()))
+    End Sub
+
 End Class

@@ -34,4 +34,20 @@ Public Class BrowserNodeTests
         Assert.Equal({bolt}, sorted.BrowserNode.BrowserNodes.Items)
     End Sub
 
+    <Fact>
+    Public Sub ASuppressedOccurrenceStaysSuppressedAfterItsKindIsRead()
+        g_inventorApplication = New Application
+        Dim asm As New AssemblyDocument With {.DocumentType = DocumentTypeEnum.kAssemblyDocumentObject, .ComponentDefinition = New AssemblyComponentDefinition}
+        For i = 1 To 3
+            asm.BrowserPanes.Store(New BrowserPane)
+        Next
+        Dim doc As New PartDocument With {.FullFileName = "/p/a.ipt", .SubType = "PRODUCT_COMPONENT_VERSION"}
+        asm.ReferencedDocumentDescriptors.Store(New DocumentDescriptor With {.ReferencedDocument = doc})
+        Dim occ = asm.ComponentDefinition.Occurrences.Store(New ComponentOccurrence With {.Name = "a:1", .Definition = New PartComponentDefinition With {.Document = doc}, .Suppressed = True})
+
+        Call New BNodeRearrangeWorker(asm, Nothing).Run()
+
+        Assert.True(occ.Suppressed)
+    End Sub
+
 End Class
